@@ -137,10 +137,10 @@ Public Class Form1
         Dim url As String
         Dim file As String
         If m_mode = 0 Then
-            url = "https://www.vendor-update.example/download/wbws/update/Info2.zip"
+            url = My.Settings.UpdateURL + "Info2.zip"
             file = m_strWorkPath + "\info2.dat"
         Else
-            url = "https://www.vendor-update.example/download/wbws/update/" + m_file
+            url = My.Settings.UpdateURL + m_file
             file = Environment.GetFolderPath(Environment.SpecialFolder.Desktop) + "\" + m_file
         End If
 
