@@ -6,10 +6,6 @@ Partial Public Class Form1
 
 #Region "USB Drive Notification"
 
-    Private Const WM_DEVICECHANGE As Integer = &H219
-    Private Const DBT_DEVICEARRIVAL As Integer = &H8000
-    Private Const DBT_DEVICEREMOVECOMPLETE As Integer = &H8004
-
     ' Overriding Form.WndProc() and listening for WM_DEVICE_CHANGE
     '   event notification.
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
