@@ -80,7 +80,8 @@ Namespace ADODB
         Private m_Pos As Integer
         Private m_Cursor As CursorTypeEnum
 
-        ''' <summary>Source is SQL text with a Connection, or a Command.</summary>
+        ''' <summary>Source is SQL text with a Connection, or a Command. A statement that returns no
+        ''' rows runs and leaves the Recordset closed.</summary>
         Public Sub Open(ByVal Source As Object, Optional ByVal ActiveConnection As Object = Nothing, _
                         Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, _
                         Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, _
@@ -93,7 +94,6 @@ Namespace ADODB
             Else
                 Load(TryCast(ActiveConnection, Connection), CStr(Source), Nothing, CursorType, affected)
             End If
-            If m_Rows Is Nothing Then Throw Fail("The statement returns no records.")
         End Sub
 
         Friend Sub Load(ByVal cn As Connection, ByVal sql As String, ByVal params As Parameters, _

@@ -15,8 +15,8 @@ Namespace ADODB
         Friend Const DATE_FORMAT As String = "yyyy-MM-dd HH:mm:ss"
 
         Friend Function Fail(ByVal message As String, Optional ByVal inner As Exception = Nothing) As Exception
-            Dim ex As New COMException(message, inner)
-            Return ex
+            ' SQLite's messages run over two lines; Jet's are one.
+            Return New COMException(message.Replace(vbCr, "").Replace(vbLf, ": "), inner)
         End Function
 
         ''' <summary>The file named by "Data Source=" in a connection string, with Windows separators
