@@ -1,7 +1,6 @@
 using Microsoft.Win32;
 using System;
 using System.Windows;
-using IoSecure;
 using Microsoft.VisualBasic;
 using System.Windows.Controls;
 using System.Threading.Tasks;
@@ -212,12 +211,13 @@ namespace belneNo
                     }
                     else
                     {
-                        // A failed change still runs MountProc again, and the dialog closes either
-                        // way; its result then shows only whether that mount succeeded.
+                        // A failed change remounts with the current password, as cancel does, and
+                        // the dialog closes either way; its result then shows only whether that
+                        // mount succeeded.
                         CCommon.wbMessageBox(this, "パスワードを変更できませんでした。", CCommon.g_AppName, MessageBoxButton.OK);
                         LblCount.Content = "";
                         _Timer1.Start();
-                        flg = await Task.Run(() => MountProc());
+                        flg = await Task.Run(() => MountProc2());
                         _Timer1.Stop();
                         if (flg)
                             DialogResult = true;

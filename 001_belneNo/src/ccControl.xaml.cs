@@ -197,7 +197,7 @@ namespace belneNo
             public byte wReserved;
         }
 
-        private void Window_Loaded(object sender, RoutedEventArgs e)
+        protected void Window_Loaded(object sender, RoutedEventArgs e)
         {
             // WM_DEVICECHANGEを受信するイベントハンドラを追加
             HwndSource hWndSource=HwndSource.FromHwnd(new WindowInteropHelper(this).Handle);
@@ -479,7 +479,7 @@ namespace belneNo
                 なし
             備考
         ----------------------------------------------------*/
-        private void Window_Closing(object sender, System.ComponentModel.CancelEventArgs e)
+        protected void Window_Closing(object sender, System.ComponentModel.CancelEventArgs e)
         {
             CCommon.g_log.Print(0, "  ccControl Window_Closing()");
             // Several paths reach Close(): ForceExit, the server check and the device handlers.
@@ -499,6 +499,11 @@ namespace belneNo
             else
             {
                 ExitProc0();
+            }
+            // Set by the device handlers before ForceExit.
+            if (m_ExitMsg != "")
+            {
+                CCommon.wbMessageBox(this, m_ExitMsg, CCommon.g_AppName);
             }
         }
 

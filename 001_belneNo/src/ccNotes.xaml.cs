@@ -25,11 +25,11 @@ namespace belneNo
         {
         }
 
-        private void Window_Closed(object sender, EventArgs e)
+        protected void Window_Closed(object sender, EventArgs e)
         {
             try
             {
-                string sKey = string.Format(@"HKEY_CURRENT_USER\{0}", @"SOFTWARE\ZalveBex\selveZa\braraVo");
+                string sKey = string.Format(@"HKEY_CURRENT_USER\{0}", @"SOFTWARE\ZalveBex\wbWorkSS\wbUSBSys");
                 int iChk = (Checked == true) ? 1 : 0;
                 // An int is written as REG_DWORD and a missing key is created; showMsg reads 1
                 // back as checked.
@@ -144,7 +144,7 @@ namespace belneNo
 
             try
             {
-                string sKey = string.Format(@"HKEY_CURRENT_USER\{0}", @"SOFTWARE\ZalveBex\selveZa\braraVo");
+                string sKey = string.Format(@"HKEY_CURRENT_USER\{0}", @"SOFTWARE\ZalveBex\wbWorkSS\wbUSBSys");
                 // GetValue returns null when the key itself is absent, so the cast throws and the
                 // empty catch leaves Checked as it was; the default 0 applies only when the key
                 // exists but the value does not.

@@ -27,7 +27,7 @@ namespace belneNo
 		//---------------------------------
 		//	ロード
 		//---------------------------------
-		private void Window_Loaded(object sender, RoutedEventArgs e)
+		protected void Window_Loaded(object sender, RoutedEventArgs e)
 		{
 			// The window handle exists only after loading, so the hook is attached here.
 			var hwndSource = HwndSource.FromHwnd(new WindowInteropHelper(this).Handle);
