@@ -57,5 +57,18 @@ install_layout() {
     mkdir -p "$bin" "$XDG_DESKTOP_DIR" "$XDG_DATA_HOME"
     cp -r "$ROOT"/003_wbWSupdateZ/src/bin/Debug/net48/. "$bin"/
     cp "$ROOT"/stubs/wbUSBsys/bin/Debug/net48/wbUSBsys.exe "$bin"/
-    reg_write 'Software\STUD\wbWorkSS\Control' Version string 'Ver 5.1'
+    reg_write 'Software\STUD\wbWorkSS\Control' Version string 'Ver 5.1' Attest string 1 Memory string 1
+    console_layout "$bin"
+}
+
+# The console's part (002): briroZa.exe with the Jet library, fff.dat holding a neutral product
+# name encrypted as decryptProduct reads it (RC2, zero IV, key = MD5 of the password), the client's
+# registry value, the notepad.exe stand-in, and the file server \\localhost\wbWorkSS$, which
+# MONO_IOMAP maps to /localhost/wbWorkSS$.
+console_layout() {
+    cp -r "$ROOT"/002_briroZa/src/bin/Debug/net48/. "$1"/
+    cp "$ROOT"/stubs/notepad/notepad.exe "$1"/
+    FFF="$1/fff.dat" csharp -e 'var k = new System.Security.Cryptography.MD5CryptoServiceProvider().ComputeHash(System.Text.Encoding.UTF8.GetBytes("Win Bird")); var r = new System.Security.Cryptography.RC2CryptoServiceProvider { Key = k, IV = new byte[8] }; var n = System.Text.Encoding.GetEncoding(932).GetBytes("管理コンソール"); System.IO.File.WriteAllBytes(System.Environment.GetEnvironmentVariable("FFF"), r.CreateEncryptor().TransformFinalBlock(n, 0, n.Length));'
+    reg_write 'Software\STUD\wbWorkSS\Client' Attest string 1
+    mkdir -p '/localhost/wbWorkSS$/Env'
 }

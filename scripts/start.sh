@@ -1,5 +1,6 @@
 #!/usr/bin/env bash
 # The start command: bash scripts/start.sh update   (the update checker, 003)
+#                    bash scripts/start.sh console  (the administrator's console, 002)
 source "$(dirname "$0")/common.sh"
 setup
 display
@@ -14,8 +15,11 @@ update)
     sed -i "s|https://www.vendor-update.example/download/wbws/update/|http://127.0.0.1:$port/download/wbws/update/|" "$bin/wbWSupdateZ.exe.config"
     cd "$bin" && mono wbWSupdateZ.exe
     ;;
+console)
+    cd "$bin" && mono briroZa.exe
+    ;;
 *)
-    echo "usage: bash scripts/start.sh update" >&2
+    echo "usage: bash scripts/start.sh update|console" >&2
     exit 2
     ;;
 esac

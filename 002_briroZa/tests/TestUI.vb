@@ -20,11 +20,9 @@ Friend Module TestUI
         Directory.CreateDirectory(g_EnvPath)
         g_APPName = "Console"
         InitParam()
-        ' A stand-in for notepad.exe, which 管理者権限 starts as the given user.
-        Dim np As String = Path.Combine(Root, "notepad.exe")
-        File.WriteAllText(np, "#!/bin/sh" & vbLf & "exit 0" & vbLf)
-        Process.Start("chmod", "+x " & np).WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", Root & ":" & Environment.GetEnvironmentVariable("PATH"))
+        ' stubs/notepad stands in for notepad.exe, which 管理者権限 starts as the given user.
+        Dim np As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/notepad"))
+        Environment.SetEnvironmentVariable("PATH", np & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
     ''' <summary>Makes a new empty share with an Env folder and points the console at it.</summary>
