@@ -3,6 +3,9 @@ set -euo pipefail
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 RUN=$ROOT/.run
 export MONO_IOMAP=all
+# Processes that the command started (Xvfb, the update server) end with it.
+CLEANUP=()
+trap 'kill "${CLEANUP[@]}" 2>/dev/null || true' EXIT
 
 # Installs what a fresh Debian machine lacks, builds the native stand-in and every project.
 setup() {
@@ -31,6 +34,7 @@ display() {
         local n=99
         while [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
         Xvfb :$n -screen 0 1280x1024x24 >/dev/null 2>&1 &
+        CLEANUP+=($!)
         export DISPLAY=:$n
         sleep 1
     fi

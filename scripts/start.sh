@@ -10,8 +10,7 @@ case "${1:-}" in
 update)
     port=${UPDATE_PORT:-8765}
     python3 -m http.server --bind 127.0.0.1 "$port" --directory "$ROOT/stubs/update-server" >/dev/null 2>&1 &
-    server=$!
-    trap 'kill $server' EXIT
+    CLEANUP+=($!)
     sed -i "s|https://www.vendor-update.example/download/wbws/update/|http://127.0.0.1:$port/download/wbws/update/|" "$bin/wbWSupdateZ.exe.config"
     cd "$bin" && mono wbWSupdateZ.exe
     ;;
