@@ -53,8 +53,8 @@ Partial Public Class Form5
         Dim cond() As String = {"[FileName]", m_strCondition1, "[UserName]", m_strCondition2, "[PCName]", m_strCondition3}
         For i As Integer = 0 To 4 Step 2
             If cond(i + 1) <> "" Then
-                strSQL &= " AND InStr(" & cond(i) & ",?) > 0"
-                values.Add(cond(i + 1))
+                strSQL &= " AND " & cond(i) & " Like ?"
+                values.Add("%" & cond(i + 1) & "%")
             End If
         Next
         strSQL &= " Order By [DateTime] DESC"

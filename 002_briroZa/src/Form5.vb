@@ -101,4 +101,8 @@ Public Class Form5
         f.ShowDialog()
     End Sub
 
+    Private Sub 使用記録の検索SToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 使用記録の検索SToolStripMenuItem.Click
+        Call SearchLog()
+    End Sub
+
 End Class
