@@ -139,17 +139,20 @@ Public Class LogSearchTests
         Assert.Equal(2, Search(f, strUser:="hana").Count)
         Assert.Equal(3, Search(f, strPC:="pc-a").Count)
 
-        ' An end before the start, and no operation box, keep Form6 open; Cancel leaves the list.
+        ' Form6 comes back with the previous conditions. An end before the start, and no operation
+        ' box, keep it open; Cancel leaves the list.
         Dim bOpen As Boolean
+        Dim strPrev As String = ""
         Answer(Of Form6)(Sub(d)
                              Application.DoEvents()
+                             strPrev = d.TxtPC.Text
                              d.DTStart.Value = Today
                              d.DTEnd.Value = Today.AddDays(-1)
                              d.ButtonOK.PerformClick()
                              bOpen = d.Visible AndAlso d.DialogResult = DialogResult.None
                              d.DTEnd.Value = Today
                              d.ChkOp1.Checked = False : d.ChkOp2.Checked = False : d.ChkOp3.Checked = False : d.ChkOp4.Checked = False
-                             d.ButtonOK.PerformClick()
+                             d.BeginInvoke(New MethodInvoker(AddressOf d.ButtonOK.PerformClick))
                          End Sub)
         Answer(Of FormMsg)(AddressOf Ok)
         Answer(Of Form6)(Sub(d)
@@ -158,6 +161,7 @@ Public Class LogSearchTests
                          End Sub)
         f.使用記録の検索SToolStripMenuItem.PerformClick()
         Done()
+        Assert.Equal("pc-a", strPrev)
         Assert.True(bOpen)
         Assert.Equal("操作 が選択されていません。", Messages(0))
         Assert.Equal(3, f.ListViewLog.Items.Count)
