@@ -168,6 +168,8 @@ Module Module3
     ''' </summary>
     Private Sub DeleteLog()
 
+        ' 0 means the share's DataHold was never read (no server reached); Form3 allows 1 to 400.
+        If g_iHold < 1 Then Exit Sub
         Dim strFile As String = String.Format("{0}\Setting.ini", g_DataPath)
         Dim sb As New StringBuilder(1024)
         Dim strToday As String = Now.ToString("yyyy/MM/dd")
