@@ -4,14 +4,14 @@ Imports System.Globalization
 
 ''' <summary>
 ''' 使用記録の収集. The client writes one log per session and uploads it at exit as
-''' \\server\share\Log\host\V yyyyMMddHHmm.dat, followed by an empty .inf of the same name once the
+''' \\server\share\Log\{host}\V{yyyyMMddHHmm}.dat, followed by an empty .inf of the same name once the
 ''' copy is complete. CollectLog reads each complete log of the own server and of every checked
 ''' reference location into USBLog.mdb, and records it in LogFile so that it is read only once.
 ''' </summary>
 Module Module3
 
-    '// LogData.DataType: the kinds of Form6's operation boxes ChkOp1 to ChkOp4
-    Public Const LOG_ATTEST As Integer = 0      '// USB認証
+    '// LogData.DataType: the kinds of Form6's operation boxes ChkOp1 to ChkOp4 (0 USB認証, which
+    '// the client's log does not hold)
     Public Const LOG_USB As Integer = 1         '// USBメモリ使用 (B1, B2)
     Public Const LOG_FILE As Integer = 2        '// ファイル操作 (C)
     Public Const LOG_SYSTEM As Integer = 3      '// システム通知 (D)
