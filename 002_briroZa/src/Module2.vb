@@ -576,6 +576,61 @@ Module Module2
 
     End Function
 
+    ''' <summary>
+    ''' Creates the export file that Form2.ExportData fills and ImportData reads: one table
+    ''' USBDataM with the location name beside the memory's columns.
+    ''' </summary>
+    Public Function MakeCollectDB(ByVal strFile As String) As Boolean
+
+        Dim strCon As String
+        strCon = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strFile & ";Jet OLEDB:Database Password=" & DB_PASSWORD
+        Dim cat As ADOX.Catalog
+        Dim tbl As ADOX.Table
+
+        cat = New ADOX.Catalog
+        Try
+            cat.Create(strCon)
+
+            tbl = New ADOX.Table
+
+            With tbl
+                .Name = "USBDataM"
+                .Columns.Append("Location", ADOX.DataTypeEnum.adVarWChar, 250) '// 0
+                .Columns.Append("ID", ADOX.DataTypeEnum.adVarWChar, 250)       '// 1
+                .Columns.Append("Purchase", ADOX.DataTypeEnum.adDate, 0)       '// 2
+                .Columns.Append("Maker", ADOX.DataTypeEnum.adVarWChar, 250)    '// 3
+                .Columns.Append("Mode", ADOX.DataTypeEnum.adVarWChar, 250)     '// 4
+                .Columns.Append("Num", ADOX.DataTypeEnum.adVarWChar, 250)      '// 5
+                .Columns.Append("User", ADOX.DataTypeEnum.adVarWChar, 250)     '// 6
+                .Columns.Append("Type", ADOX.DataTypeEnum.adInteger, 0)        '// 7
+                .Columns("Location").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("Purchase").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("Maker").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("Mode").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("Num").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("User").Attributes = ColumnAttributesEnum.adColNullable
+                .Columns("Type").Attributes = ColumnAttributesEnum.adColNullable
+            End With
+
+            cat.Tables.Append(tbl)
+            tbl = Nothing
+
+            cat.ActiveConnection.Close()
+            cat = Nothing
+
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+
+            Return True
+
+        Catch ex As Exception
+            cat = Nothing
+            g_Log.Print(LL_ERR, " *MakeCollectDB({0}) {1}", strFile, ex.Message)
+            Return False
+        End Try
+
+    End Function
+
     Private Function MakeRefDB() As Boolean
 
         Dim strCon As String
@@ -1730,6 +1785,88 @@ Module Module2
         Catch ex As Exception
             Return ""
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Opens a location's database: TransServerData brings \\server\share\Env\Info5.dat into the
+    ''' Data folder and takes the info.lok lock, MakeInfoDB creates an empty one when the share has
+    ''' none, ConnectSelectDB opens it into cn and LoadParam reads the location's Setting.ini.
+    ''' strFile names a local database to open instead; "" opens the one brought from the share.
+    ''' Returns False, after telling the user why, when the share is locked or unreachable.
+    ''' </summary>
+    Public Function LoadInfoDB(ByVal strServer As String, ByVal strShare As String, ByVal strFile As String, _
+                               Optional ByRef cn As ADODB.Connection = Nothing) As Boolean
+
+        Dim strErrMsg As String = ""
+        If strFile = "" Then
+            Dim strDir As String = TransServerData(strServer, strShare, True, strErrMsg)
+            If strDir = "" Then
+                If strErrMsg <> "" Then wbMessageBox(strErrMsg, g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                Return False
+            End If
+            strFile = String.Format("{0}\{1}", strDir, INFO_DB)
+            If Not File.Exists(strFile) Then MakeInfoDB(strFile)
+        End If
+
+        If Not ConnectSelectDB(cn, strFile) Then
+            CheckExecControler(strServer, strShare, False, 1, False)
+            Return False
+        End If
+        LoadParam(strServer, strShare)
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' Saves a location opened by LoadInfoDB. When bChange is set, Setting.lst (and Setting2.lst
+    ''' where the authentication function is on) are rebuilt from cn and everything is sent back to
+    ''' the share's Env with TransServerData. cn is closed, and the info.lok lock is released.
+    ''' </summary>
+    Public Function SaveInfoDB(ByVal strServer As String, ByVal strShare As String, _
+                               Optional ByRef cn As ADODB.Connection = Nothing, _
+                               Optional ByVal bChange As Boolean = True) As Boolean
+
+        Dim bResult As Boolean = True
+        Dim strErrMsg As String = ""
+        If strServer = "" Or strShare = "" Then Return False
+
+        If bChange AndAlso Not IsNothing(cn) Then
+            bResult = MakeNewSettingDataMemory(cn, String.Format("{0}\Data\{1}.lst", g_DataPath, DB_MEMORY))
+            If g_bFuncAttest Then
+                bResult = MakeNewSettingDataAttest(cn, String.Format("{0}\Data\{1}.lst", g_DataPath, DB_ATTEST)) And bResult
+            End If
+        End If
+        If Not IsNothing(cn) Then
+            Try
+                cn.Close()
+            Catch ex As Exception
+            End Try
+            cn = Nothing
+        End If
+
+        If bChange Then
+            If TransServerData(strServer, strShare, False, strErrMsg) = "" Then
+                bResult = False
+                If strErrMsg <> "" Then wbMessageBox(strErrMsg, g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+            End If
+            '-- TransServerData sends Setting.*; the authentication list goes beside it.
+            For Each strExt As String In New String() {".lst", ".dat"}
+                Dim strLocal As String = String.Format("{0}\Data\{1}{2}", g_DataPath, DB_ATTEST, strExt)
+                If File.Exists(strLocal) Then
+                    Try
+                        File.Copy(strLocal, String.Format("\\{0}\{1}\Env\{2}{3}", strServer, strShare, DB_ATTEST, strExt), True)
+                        File.Delete(strLocal)
+                    Catch ex As Exception
+                        g_Log.Print(LL_ERR, " *SaveInfoDB() [{0}] {1}", strLocal, ex.Message)
+                        bResult = False
+                    End Try
+                End If
+            Next
+        End If
+
+        CheckExecControler(strServer, strShare, False, 1, False)
+        Return bResult
+
     End Function
 
 End Module
