@@ -101,4 +101,11 @@ Public Class Form5
         f.ShowDialog()
     End Sub
 
+    Private Sub USBメモリ一覧LToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles USBメモリ一覧LToolStripMenuItem.Click
+        Dim f As New Form2
+        f.ShowDialog()
+        ' 参照 may have left another location's settings in force.
+        If g_ServerName <> "" Then LoadParam(g_ServerName, g_ShareName)
+    End Sub
+
 End Class
