@@ -233,7 +233,7 @@ Partial Public Class Form2
     Private Sub 変更履歴ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 変更履歴ToolStripMenuItem.Click
         Dim f As New FormC
         f.m_cn = m_cn
-        f.m_strID = IIf(m_iSelectItem >= 0, SelText(Ix_ID), "")
+        f.m_strID = If(m_iSelectItem >= 0, SelText(Ix_ID), "")
         f.ShowDialog(Me)
     End Sub
 

@@ -215,6 +215,9 @@ Public Class FormMsg
     ''' Close so FormClosing lets the close through.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        ' Set first: Mono closes the dialog as soon as DialogResult is set, and FormClosing
+        ' would cancel that close while m_bClose is False.
+        Me.m_bClose = True
         Select Case Me.m_iButton
             Case System.Windows.Forms.MessageBoxButtons.AbortRetryIgnore
                 Me.DialogResult = DialogResult.Ignore
@@ -229,11 +232,13 @@ Public Class FormMsg
             Case System.Windows.Forms.MessageBoxButtons.YesNoCancel
                 Me.DialogResult = DialogResult.Cancel
         End Select
-        Me.m_bClose = True
         Me.Close()
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+        ' Set first: Mono closes the dialog as soon as DialogResult is set, and FormClosing
+        ' would cancel that close while m_bClose is False.
+        Me.m_bClose = True
         Select Case Me.m_iButton
             Case System.Windows.Forms.MessageBoxButtons.AbortRetryIgnore
                 Me.DialogResult = DialogResult.Retry
@@ -249,11 +254,13 @@ Public Class FormMsg
             Case System.Windows.Forms.MessageBoxButtons.YesNoCancel
                 Me.DialogResult = DialogResult.No
         End Select
-        Me.m_bClose = True
         Me.Close()
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
+        ' Set first: Mono closes the dialog as soon as DialogResult is set, and FormClosing
+        ' would cancel that close while m_bClose is False.
+        Me.m_bClose = True
         Select Case Me.m_iButton
             Case System.Windows.Forms.MessageBoxButtons.AbortRetryIgnore
                 Me.DialogResult = DialogResult.Abort
@@ -266,7 +273,6 @@ Public Class FormMsg
             Case System.Windows.Forms.MessageBoxButtons.YesNoCancel
                 Me.DialogResult = DialogResult.Yes
         End Select
-        Me.m_bClose = True
         Me.Close()
     End Sub
 
