@@ -318,6 +318,7 @@ Partial Public Class Form1
 
                 ListView3.Items(3).SubItems(1).Text = ""
                 ListView3.Items(4).SubItems(1).Text = ""
+                ListView3.Items(5).SubItems(1).Text = ""    '使用者
                 ListView3.Items(6).SubItems(1).Text = ""    '使用機能
                 ListView3.Items(7).SubItems(1).Text = ""    'ユーザー
                 ListView3.Items(8).SubItems(1).Text = ""

@@ -108,4 +108,11 @@ Public Class Form5
         If g_ServerName <> "" Then LoadParam(g_ServerName, g_ShareName)
     End Sub
 
+    Private Sub USBメモリ管理UToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles USBメモリ管理UToolStripMenuItem.Click
+        Dim f As New Form1
+        f.ShowDialog()
+        ' 参照 may have left another location's settings in force.
+        If g_ServerName <> "" Then LoadParam(g_ServerName, g_ShareName)
+    End Sub
+
 End Class
