@@ -1,0 +1,472 @@
+Imports System.IO
+Imports System.Threading
+Imports briroZa
+
+''' <summary>
+''' Form2 (USB memory list) and its dialogs Form4, FormJ, FormC, as Form5 opens them. The share is
+''' a folder: \\tmp\name is /tmp/name under MONO_IOMAP=all.
+''' </summary>
+<Collection("WinForms")>
+Public Class Form2Tests
+    Implements IDisposable
+
+    Private ReadOnly m_Root As String = Path.Combine(Path.GetTempPath(), "f2t" & Guid.NewGuid().ToString("N").Substring(0, 8))
+    Private ReadOnly m_Share As String = Path.GetFileName(m_Root) & "s"
+    Private ReadOnly m_Msgs As New List(Of String)
+    Private ReadOnly m_Done As New HashSet(Of Form)
+    Private ReadOnly m_Errors As New List(Of Exception)
+
+    Public Sub New()
+        g_DataPath = Path.Combine(m_Root, "Data")
+        Directory.CreateDirectory(Path.Combine(g_DataPath, "Data"))
+        Directory.CreateDirectory(Path.Combine("/tmp", m_Share, "Env"))
+        Directory.CreateDirectory(m_Root)
+        g_Log = New CLog(Path.Combine(m_Root, "log.txt"))
+        g_APPName = "test"
+        g_ServerName = "tmp"
+        g_ShareName = m_Share
+        g_bFuncAttest = True
+        g_bFuncMemory = True
+        g_RefDBFile = Path.Combine(m_Root, "Ref.dat")
+        g_LogDBFile = Path.Combine(m_Root, "Log.dat")
+        InitDB()
+        ConnectRefDB()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Close()
+        Next
+        Try
+            g_cnRef.Close()
+        Catch
+        End Try
+        g_Log = New CLog()
+        For Each d As String In Directory.GetDirectories("/tmp", Path.GetFileName(m_Root) & "*")
+            Directory.Delete(d, True)
+        Next
+        Assert.Empty(m_Errors)
+    End Sub
+
+#Region "helpers"
+    Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
+        Return Path.Combine("/tmp", If(share, m_Share), "Env", name)
+    End Function
+
+    ''' <summary>Writes memories into a share's Info5.dat: ID, Num, User, Halt, Invalid, UseDateE, Func.</summary>
+    Private Sub Seed(ByVal share As String, ParamArray rows()() As Object)
+        Directory.CreateDirectory(Path.GetDirectoryName(EnvFile(INFO_DB, share)))
+        Assert.True(MakeInfoDB(EnvFile(INFO_DB, share)))
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, EnvFile(INFO_DB, share)))
+        For Each r As Object() In rows
+            Dim cmd As New ADODB.Command
+            cmd.ActiveConnection = cn
+            cmd.CommandText = "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,?,?,#2020/01/01#,?,?,?,'')"
+            For Each v As Object In New Object() {r(0), r(1), r(2), r(3), If(r(4), DBNull.Value), r(5), r(6), r(0) & "u"}
+                Dim t As ADODB.DataTypeEnum = If(TypeOf v Is Date, ADODB.DataTypeEnum.adDate, If(TypeOf v Is Boolean, ADODB.DataTypeEnum.adBoolean, If(TypeOf v Is Integer, ADODB.DataTypeEnum.adInteger, ADODB.DataTypeEnum.adVarWChar)))
+                cmd.Parameters.Append(cmd.CreateParameter("", t, ADODB.ParameterDirectionEnum.adParamInput, 250, v))
+            Next
+            cmd.Execute()
+        Next
+        cn.Close()
+    End Sub
+
+    Private Shared ReadOnly Future As Date = #2099/12/31#
+
+    ''' <summary>The five states: invalid, halted, used, outside the period, kept by the administrator.</summary>
+    Private Sub SeedStates()
+        Seed(m_Share, New Object() {"A", "001", "佐藤", False, #2021/05/01#, Future, 1},
+                      New Object() {"B", "002", "鈴木", True, Nothing, Future, 1},
+                      New Object() {"C", "003", "高橋", False, Nothing, Future, 3},
+                      New Object() {"D", "004", "田中", False, Nothing, #2020/02/01#, 1},
+                      New Object() {"E", "005", "", False, Nothing, Future, 1},
+                      New Object() {"F", "006", "伊藤", False, Nothing, Future, 2})
+    End Sub
+
+    Private Function Open() As Form2
+        Dim f As New Form2
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>When a visible form of type T opens (also inside a modal loop), act on it once.</summary>
+    Private Sub Answer(Of T As Form)(ByVal act As Action(Of T), Optional ByVal foreign As Boolean = False)
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+        Dim seen As Integer = 0
+        AddHandler tm.Tick, Sub(s, e)
+                                For Each f As Form In Application.OpenForms
+                                    ' Acts once the form has been shown for a few ticks (after its Shown).
+                                    If TypeOf f Is T AndAlso f.Visible AndAlso (Not foreign OrElse f.GetType().Assembly IsNot GetType(Form2).Assembly) _
+                                        AndAlso Not m_Done.Contains(f) AndAlso Interlocked.Increment(seen) > 3 AndAlso m_Done.Add(f) Then
+                                        tm.Dispose()
+                                        ' Run outside the Tick, so that a dialog it opens is answered too.
+                                        Dim d As Form = f
+                                        d.BeginInvoke(New MethodInvoker(Sub()
+                                                                            Try
+                                                                                act(DirectCast(d, T))
+                                                                            Catch ex As Exception
+                                                                                m_Errors.Add(ex)
+                                                                                d.Close()
+                                                                            End Try
+                                                                        End Sub))
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        tm.Start()
+    End Sub
+
+    ''' <summary>Answers the next FormMsg with a result and records its text.</summary>
+    Private Sub AnswerMsg(ByVal result As DialogResult)
+        Answer(Of FormMsg)(Sub(m)
+                               m_Msgs.Add(m.Label1.Text)
+                               Dim caption As String = If(result = DialogResult.Yes, "はい", If(result = DialogResult.No, "いいえ", "OK"))
+                               Find(Of Button)(m).First(Function(b) b.Visible AndAlso b.Text.StartsWith(caption)).PerformClick()
+                           End Sub)
+    End Sub
+
+    ''' <summary>Answers the next file dialog with a path.</summary>
+    Private Sub AnswerFile(ByVal file As String)
+        Answer(Of Form)(Sub(d)
+                            Find(Of ComboBox)(d).Last(Function(c) c.GetType() Is GetType(ComboBox)).Text = file
+                            Find(Of Button)(d).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+                        End Sub, True)
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal c As Control) As IEnumerable(Of T)
+        Dim l As New List(Of T)
+        For Each x As Control In c.Controls
+            If TypeOf x Is T Then l.Add(DirectCast(x, T))
+            l.AddRange(Find(Of T)(x))
+        Next
+        Return l
+    End Function
+
+    Private Shared Function Row(ByVal f As Form2, ByVal id As String) As ListViewItem
+        Return f.ListViewUSB.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(i) i.Text = id)
+    End Function
+
+    Private Shared Sub SelectRow(ByVal f As Form2, ByVal id As String)
+        Row(f, id).Selected = True
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>First column of a query on the local copy of Info5.dat the form has open.</summary>
+    Private Function Query(ByVal sql As String, Optional ByVal file As String = Nothing) As List(Of String)
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, If(file, Path.Combine(g_DataPath, "Data", INFO_DB))))
+        Dim rs As New ADODB.Recordset
+        rs.Open(sql, cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+        Dim l As New List(Of String)
+        Do Until rs.EOF
+            l.Add(Convert.ToString(rs.Fields(0).Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+        Return l
+    End Function
+
+    Private Function LogModes(ByVal id As String) As String
+        Return String.Join(" ", Query(String.Format("SELECT [UpMode] From LogData WHERE [ID]='{0}' Order By [UpDate]", id)))
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub Job1_ListShowsStatesFiltersCountsSortsAndSwitchesLocation()
+        SeedStates()
+        Dim share2 As String = m_Share & "2"
+        Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
+        g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '拠点B','tmp','{0}',0,0", share2))
+        Dim f As Form2 = Open()
+        Try
+            Assert.Equal(Color.LightPink, Row(f, "A").BackColor)
+            Assert.Equal(Color.NavajoWhite, Row(f, "B").BackColor)
+            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+            Assert.Equal(Color.LightGreen, Row(f, "D").BackColor)
+            Assert.Equal(f.ListViewUSB.BackColor, Row(f, "E").BackColor)
+            Assert.Equal("003", Row(f, "C").SubItems(4).Text)
+            Assert.Equal("認証/暗号化", Row(f, "C").SubItems(7).Text)
+            Assert.Equal("Cu", Row(f, "C").SubItems(8).Text)
+            Assert.Equal("全 6 件", f.ToolStripStatusLabel1.Text)
+            Assert.Equal("使用中 2 件", f.ToolStripStatusLabel2.Text)
+            Assert.Equal("使用禁止 1 件", f.ToolStripStatusLabel5.Text)
+            Assert.True(File.Exists(EnvFile("info.lok")))
+
+            f.使用中ToolStripMenuItem.PerformClick()
+            Assert.Null(Row(f, "C"))
+            Assert.Equal(4, f.ListViewUSB.Items.Count)
+            f.使用中ToolStripMenuItem.PerformClick()
+            Assert.Equal(6, f.ListViewUSB.Items.Count)
+
+            GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(f.ListViewUSB, New Object() {New ColumnClickEventArgs(6)})
+            Assert.Equal("E", f.ListViewUSB.Items(0).Text)
+
+            f.参照OToolStripMenuItem.PerformClick()
+            f.m_RefMenu.Items(1).PerformClick()
+            Assert.Contains("拠点B", f.LblMsg.Text)
+            Assert.Equal("900", f.ListViewUSB.Items(0).SubItems(4).Text)
+            Assert.False(File.Exists(EnvFile("info.lok")))
+            Assert.True(File.Exists(EnvFile("info.lok", share2)))
+        Finally
+            f.Close()
+        End Try
+        Assert.False(File.Exists(EnvFile("info.lok", share2)))
+    End Sub
+
+    <Fact>
+    Public Sub Job2_AddWithReferenceListEditAndViewInvalid()
+        SeedStates()
+        g_iMAX_USB = 100
+        Dim f As Form2 = Open()
+        Try
+            Dim refRows As Integer = -1
+            Answer(Of Form4)(Sub(d)
+                                 d.ButtonRef.PerformClick()
+                                 Application.DoEvents()
+                                 refRows = Application.OpenForms.OfType(Of FormJ)().Single().List1.Items.Count
+                                 d.TxtData5.Text = "2024/04/01"
+                                 d.TxtData2.Text = "メーカーN"
+                                 d.TxtData3.Text = "型番N"
+                                 d.TxtData4a.Text = "K"
+                                 d.TxtData4b.Text = "041"
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            f.追加ToolStripMenuItem.PerformClick()
+            Assert.Equal(6, refRows)
+            Dim added As ListViewItem = f.ListViewUSB.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(4).Text = "K041")
+            Assert.Equal("メーカーN", added.SubItems(2).Text)
+            Assert.Equal("0", LogModes(added.Text))
+
+            ' The next add proposes the following number.
+            Dim proposed As String = ""
+            Answer(Of Form4)(Sub(d)
+                                 proposed = d.TxtData4a.Text & d.TxtData4b.Text
+                                 d.ButtonCancel.PerformClick()
+                             End Sub)
+            f.追加ToolStripMenuItem1.PerformClick()
+            Assert.Equal("K042", proposed)
+
+            SelectRow(f, "E")
+            Answer(Of Form4)(Sub(d)
+                                 Assert.Equal(1, d.m_iMode)
+                                 d.TxtData2.Text = "新メーカー"
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            f.編集EToolStripMenuItem2.PerformClick()
+            Assert.Equal("新メーカー", Row(f, "E").SubItems(2).Text)
+            Assert.Equal("1", LogModes("E"))
+
+            ' An invalid memory opens in mode 2 and nothing is written.
+            SelectRow(f, "A")
+            Dim mode As Integer = -1
+            Answer(Of Form4)(Sub(d)
+                                 mode = d.m_iMode
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            f.編集EToolStripMenuItem.PerformClick()
+            Assert.Equal(2, mode)
+            Assert.Equal("", LogModes("A"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job3_UserFunctionLogonAsksWhenLogonUserIsTaken()
+        SeedStates()
+        Dim f As Form2 = Open()
+        Try
+            SelectRow(f, "E")
+            Answer(Of Form4)(Sub(d)
+                                 Assert.Equal(4, d.m_iMode)
+                                 d.TxtUser.Text = "山田"
+                                 d.ChkMemory.Checked = True
+                                 d.ChkAttest.Checked = True
+                                 d.TxtLogonUser.Text = "CU"
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            AnswerMsg(DialogResult.Yes)
+            f.使用者ToolStripMenuItem.PerformClick()
+            Assert.Contains("同じユーザーの認証キーが複数になります。", m_Msgs.Single())
+            Assert.Equal("山田", Row(f, "E").SubItems(6).Text)
+            Assert.Equal("認証/暗号化", Row(f, "E").SubItems(7).Text)
+            Assert.Equal("CU", Row(f, "E").SubItems(8).Text)
+            Assert.Equal(Color.LightSkyBlue, Row(f, "E").BackColor)
+            Assert.Equal("2", LogModes("E"))
+            Assert.False(f.CheckLogonUser("cu", "", "X"))
+            Assert.True(f.CheckLogonUser("nobody", "", "X"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job4_HaltResumeInvalidateLiftDeleteWithTheirCodes()
+        SeedStates()
+        Dim f As Form2 = Open()
+        Try
+            SelectRow(f, "C")
+            f.使用停止SToolStripMenuItem.PerformClick()
+            Assert.Equal(Color.NavajoWhite, Row(f, "C").BackColor)
+            SelectRow(f, "C")
+            f.使用再開GToolStripMenuItem1.PerformClick()
+            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+
+            AnswerMsg(DialogResult.Yes)
+            f.すべて使用停止AToolStripMenuItem.PerformClick()
+            Assert.True(f.ListViewUSB.Items.Cast(Of ListViewItem)().Where(Function(i) i.Text <> "A").All(Function(i) i.BackColor = Color.NavajoWhite))
+            AnswerMsg(DialogResult.Yes)
+            f.すべて使用再開BToolStripMenuItem.PerformClick()
+            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+            Assert.Equal("6 7 6 7", LogModes("C"))
+            Assert.Equal("7", LogModes("B"))
+
+            SelectRow(f, "D")
+            Answer(Of Form4)(Sub(d)
+                                 Assert.Equal(3, d.m_iMode)
+                                 d.TxtNO1.Text = "2024/04/01"
+                                 d.TxtNO2.Text = "紛失"
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            f.無効IToolStripMenuItem.PerformClick()
+            Assert.Equal(Color.LightPink, Row(f, "D").BackColor)
+            Assert.Equal("2024/04/01", Row(f, "D").SubItems(10).Text)
+            Assert.Equal("紛失", Row(f, "D").SubItems(11).Text)
+            SelectRow(f, "D")
+            Assert.Equal("無効解除(&I)...", f.無効ToolStripMenuItem.Text)
+            Answer(Of Form4)(Sub(d)
+                                 Assert.Equal(5, d.m_iMode)
+                                 d.TxtNO1.Text = "2024/05/01"
+                                 d.TxtNO2.Text = "発見"
+                                 d.ButtonOK.PerformClick()
+                             End Sub)
+            f.無効ToolStripMenuItem.PerformClick()
+            Assert.Equal("", Row(f, "D").SubItems(10).Text)
+            Assert.Equal("6 7 4 8", LogModes("D"))
+
+            SelectRow(f, "E")
+            AnswerMsg(DialogResult.No)
+            f.削除ToolStripMenuItem.PerformClick()
+            Assert.NotNull(Row(f, "E"))
+            SelectRow(f, "E")
+            AnswerMsg(DialogResult.Yes)
+            f.削除ToolStripMenuItem1.PerformClick()
+            Assert.Null(Row(f, "E"))
+            Assert.Equal("6 7 9", LogModes("E"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job5_SelectWriteExportImportUpToTheLimit()
+        SeedStates()
+        Dim f As Form2 = Open()
+        Dim txt As String = Path.Combine(m_Root, "list.txt")
+        Dim dat As String = Path.Combine(m_Root, "out.dat")
+        Try
+            f.選択ToolStripMenuItem.PerformClick()
+            Assert.Equal(6, f.ListViewUSB.CheckedItems.Count)
+            f.解除ToolStripMenuItem.PerformClick()
+            Assert.Equal(0, f.ListViewUSB.CheckedItems.Count)
+            Row(f, "A").Checked = True
+            Row(f, "C").Checked = True
+            Row(f, "E").Checked = True
+
+            AnswerFile(txt)
+            AnswerMsg(DialogResult.OK)
+            f.ファイル書出ToolStripMenuItem.PerformClick()
+            Assert.Equal({"使用禁止,001,M,X,佐藤", "使用中,003,M,X,高橋", "管理者保管,005,M,X,"},
+                         File.ReadAllLines(txt, System.Text.Encoding.GetEncoding("shift_jis")))
+
+            AnswerFile(dat)
+            AnswerMsg(DialogResult.OK)
+            f.エクスポートToolStripMenuItem.PerformClick()
+            Assert.Equal("エクスポートを終了しました。", m_Msgs.Last())
+            Assert.Equal(3, Query("SELECT [ID] From USBDataM", dat).Count)
+        Finally
+            f.Close()
+        End Try
+
+        ' Into another location that holds one memory, with room for one more.
+        Dim share2 As String = m_Share & "2"
+        Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
+        File.WriteAllText(EnvFile("Setting.ini", share2), "[System]" & vbCrLf & "USB=2" & vbCrLf)
+        g_ShareName = share2
+        f = Open()
+        Try
+            Assert.Equal(2, g_iMAX_USB)
+            AnswerFile(dat)
+            AnswerMsg(DialogResult.OK)
+            AnswerMsg(DialogResult.OK)
+            f.インポートToolStripMenuItem.PerformClick()
+            Assert.Equal("管理可能なUSBメモリの上限に達しました。", m_Msgs(m_Msgs.Count - 2))
+            Assert.Contains("1/1 件追加", m_Msgs.Last())
+            Assert.Equal(2, f.ListViewUSB.Items.Count)
+            Assert.Equal("10", LogModes("A"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job6_HistoryOfOneMemoryAndOfAll()
+        SeedStates()
+        Dim f As Form2 = Open()
+        Try
+            For Each id As String In {"C", "D"}
+                SelectRow(f, id)
+                f.使用停止SToolStripMenuItem1.PerformClick()
+            Next
+            SelectRow(f, "C")
+            Dim rows As New List(Of String)
+            Answer(Of FormC)(Sub(c)
+                                 rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text & i.SubItems(7).Text))
+                                 c.Close()
+                             End Sub)
+            f.変更履歴ToolStripMenuItem.PerformClick()
+            Assert.Equal({"使用停止003"}, rows)
+
+            f.ListViewUSB.SelectedItems.Clear()
+            Application.DoEvents()
+            rows.Clear()
+            Answer(Of FormC)(Sub(c)
+                                 rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(7).Text))
+                                 c.Close()
+                             End Sub)
+            f.変更履歴ToolStripMenuItem.PerformClick()
+            Assert.Equal({"003", "004"}, rows.OrderBy(Function(s) s))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Job7_CloseSavesListsToTheShareAndReleasesTheLock()
+        SeedStates()
+        Dim f As Form2 = Open()
+        SelectRow(f, "F")
+        f.使用停止SToolStripMenuItem.PerformClick()
+        f.Close()
+
+        For Each name As String In {INFO_DB, "Setting.lst", "Setting.dat", "Setting2.lst", "Setting2.dat"}
+            Assert.True(File.Exists(EnvFile(name)), name)
+        Next
+        Assert.False(File.Exists(EnvFile("info.lok")))
+        ' Only a user, not halted, not invalid, with the encryption function (1 or 3); B is halted.
+        Assert.Equal({"00000000", "C", "D"}, Query("SELECT [Key] From USBList Order By [Key]", EnvFile("Setting.lst")))
+        Assert.Equal({"00000000", "C"}, Query("SELECT [Key] From UserList Order By [Key]", EnvFile("Setting2.lst")))
+
+        f = Open()
+        Try
+            Assert.Equal(Color.NavajoWhite, Row(f, "F").BackColor)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+End Class
