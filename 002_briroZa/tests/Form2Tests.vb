@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Threading
-Imports briroZa
-
 ''' <summary>
 ''' Form2 (USB memory list) and its dialogs Form4, FormJ, FormC, as Form5 opens them. The share is
 ''' a folder: \\tmp\name is /tmp/name under MONO_IOMAP=all.
@@ -10,25 +6,10 @@ Imports briroZa
 Public Class Form2Tests
     Implements IDisposable
 
-    Private ReadOnly m_Root As String = Path.Combine(Path.GetTempPath(), "f2t" & Guid.NewGuid().ToString("N").Substring(0, 8))
-    Private ReadOnly m_Share As String = Path.GetFileName(m_Root) & "s"
-    Private ReadOnly m_Msgs As New List(Of String)
-    Private ReadOnly m_Done As New HashSet(Of Form)
-    Private ReadOnly m_Errors As New List(Of Exception)
-
     Public Sub New()
-        g_DataPath = Path.Combine(m_Root, "Data")
-        Directory.CreateDirectory(Path.Combine(g_DataPath, "Data"))
-        Directory.CreateDirectory(Path.Combine("/tmp", m_Share, "Env"))
-        Directory.CreateDirectory(m_Root)
-        g_Log = New CLog(Path.Combine(m_Root, "log.txt"))
-        g_APPName = "test"
-        g_ServerName = "tmp"
-        g_ShareName = m_Share
+        NewShare()
         g_bFuncAttest = True
         g_bFuncMemory = True
-        g_RefDBFile = Path.Combine(m_Root, "Ref.dat")
-        g_LogDBFile = Path.Combine(m_Root, "Log.dat")
         InitDB()
         ConnectRefDB()
     End Sub
@@ -41,16 +22,12 @@ Public Class Form2Tests
             g_cnRef.Close()
         Catch
         End Try
-        g_Log = New CLog()
-        For Each d As String In Directory.GetDirectories("/tmp", Path.GetFileName(m_Root) & "*")
-            Directory.Delete(d, True)
-        Next
-        Assert.Empty(m_Errors)
+        Done()
     End Sub
 
 #Region "helpers"
     Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
-        Return Path.Combine("/tmp", If(share, m_Share), "Env", name)
+        Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
     End Function
 
     ''' <summary>Writes memories into a share's Info5.dat: ID, Num, User, Halt, Invalid, UseDateE, Func.</summary>
@@ -76,7 +53,7 @@ Public Class Form2Tests
 
     ''' <summary>The five states: invalid, halted, used, outside the period, kept by the administrator.</summary>
     Private Sub SeedStates()
-        Seed(m_Share, New Object() {"A", "001", "佐藤", False, #2021/05/01#, Future, 1},
+        Seed(Share, New Object() {"A", "001", "佐藤", False, #2021/05/01#, Future, 1},
                       New Object() {"B", "002", "鈴木", True, Nothing, Future, 1},
                       New Object() {"C", "003", "高橋", False, Nothing, Future, 3},
                       New Object() {"D", "004", "田中", False, Nothing, #2020/02/01#, 1},
@@ -91,58 +68,14 @@ Public Class Form2Tests
         Return f
     End Function
 
-    ''' <summary>When a visible form of type T opens (also inside a modal loop), act on it once.</summary>
-    Private Sub Answer(Of T As Form)(ByVal act As Action(Of T), Optional ByVal foreign As Boolean = False)
-        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
-        Dim seen As Integer = 0
-        AddHandler tm.Tick, Sub(s, e)
-                                For Each f As Form In Application.OpenForms
-                                    ' Acts once the form has been shown for a few ticks (after its Shown).
-                                    If TypeOf f Is T AndAlso f.Visible AndAlso (Not foreign OrElse f.GetType().Assembly IsNot GetType(Form2).Assembly) _
-                                        AndAlso Not m_Done.Contains(f) AndAlso Interlocked.Increment(seen) > 3 AndAlso m_Done.Add(f) Then
-                                        tm.Dispose()
-                                        ' Run outside the Tick, so that a dialog it opens is answered too.
-                                        Dim d As Form = f
-                                        d.BeginInvoke(New MethodInvoker(Sub()
-                                                                            Try
-                                                                                act(DirectCast(d, T))
-                                                                            Catch ex As Exception
-                                                                                m_Errors.Add(ex)
-                                                                                d.Close()
-                                                                            End Try
-                                                                        End Sub))
-                                        Exit For
-                                    End If
-                                Next
-                            End Sub
-        tm.Start()
-    End Sub
-
     ''' <summary>Answers the next FormMsg with a result and records its text.</summary>
     Private Sub AnswerMsg(ByVal result As DialogResult)
         Answer(Of FormMsg)(Sub(m)
-                               m_Msgs.Add(m.Label1.Text)
+                               Messages.Add(m.Label1.Text)
                                Dim caption As String = If(result = DialogResult.Yes, "はい", If(result = DialogResult.No, "いいえ", "OK"))
                                Find(Of Button)(m).First(Function(b) b.Visible AndAlso b.Text.StartsWith(caption)).PerformClick()
                            End Sub)
     End Sub
-
-    ''' <summary>Answers the next file dialog with a path.</summary>
-    Private Sub AnswerFile(ByVal file As String)
-        Answer(Of Form)(Sub(d)
-                            Find(Of ComboBox)(d).Last(Function(c) c.GetType() Is GetType(ComboBox)).Text = file
-                            Find(Of Button)(d).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
-                        End Sub, True)
-    End Sub
-
-    Private Shared Function Find(Of T As Control)(ByVal c As Control) As IEnumerable(Of T)
-        Dim l As New List(Of T)
-        For Each x As Control In c.Controls
-            If TypeOf x Is T Then l.Add(DirectCast(x, T))
-            l.AddRange(Find(Of T)(x))
-        Next
-        Return l
-    End Function
 
     Private Shared Function Row(ByVal f As Form2, ByVal id As String) As ListViewItem
         Return f.ListViewUSB.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(i) i.Text = id)
@@ -177,7 +110,7 @@ Public Class Form2Tests
     <Fact>
     Public Sub Job1_ListShowsStatesFiltersCountsSortsAndSwitchesLocation()
         SeedStates()
-        Dim share2 As String = m_Share & "2"
+        Dim share2 As String = Share & "2"
         Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
         g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '拠点B','tmp','{0}',0,0", share2))
         Dim f As Form2 = Open()
@@ -291,7 +224,7 @@ Public Class Form2Tests
                              End Sub)
             AnswerMsg(DialogResult.Yes)
             f.使用者ToolStripMenuItem.PerformClick()
-            Assert.Contains("同じユーザーの認証キーが複数になります。", m_Msgs.Single())
+            Assert.Contains("同じユーザーの認証キーが複数になります。", Messages.Single())
             Assert.Equal("山田", Row(f, "E").SubItems(6).Text)
             Assert.Equal("認証/暗号化", Row(f, "E").SubItems(7).Text)
             Assert.Equal("CU", Row(f, "E").SubItems(8).Text)
@@ -366,8 +299,8 @@ Public Class Form2Tests
     Public Sub Job5_SelectWriteExportImportUpToTheLimit()
         SeedStates()
         Dim f As Form2 = Open()
-        Dim txt As String = Path.Combine(m_Root, "list.txt")
-        Dim dat As String = Path.Combine(m_Root, "out.dat")
+        Dim txt As String = Path.Combine(Root, "list.txt")
+        Dim dat As String = Path.Combine(Root, "out.dat")
         Try
             f.選択ToolStripMenuItem.PerformClick()
             Assert.Equal(6, f.ListViewUSB.CheckedItems.Count)
@@ -386,14 +319,14 @@ Public Class Form2Tests
             AnswerFile(dat)
             AnswerMsg(DialogResult.OK)
             f.エクスポートToolStripMenuItem.PerformClick()
-            Assert.Equal("エクスポートを終了しました。", m_Msgs.Last())
+            Assert.Equal("エクスポートを終了しました。", Messages.Last())
             Assert.Equal(3, Query("SELECT [ID] From USBDataM", dat).Count)
         Finally
             f.Close()
         End Try
 
         ' Into another location that holds one memory, with room for one more.
-        Dim share2 As String = m_Share & "2"
+        Dim share2 As String = Share & "2"
         Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
         File.WriteAllText(EnvFile("Setting.ini", share2), "[System]" & vbCrLf & "USB=2" & vbCrLf)
         g_ShareName = share2
@@ -404,8 +337,8 @@ Public Class Form2Tests
             AnswerMsg(DialogResult.OK)
             AnswerMsg(DialogResult.OK)
             f.インポートToolStripMenuItem.PerformClick()
-            Assert.Equal("管理可能なUSBメモリの上限に達しました。", m_Msgs(m_Msgs.Count - 2))
-            Assert.Contains("1/1 件追加", m_Msgs.Last())
+            Assert.Equal("管理可能なUSBメモリの上限に達しました。", Messages(Messages.Count - 2))
+            Assert.Contains("1/1 件追加", Messages.Last())
             Assert.Equal(2, f.ListViewUSB.Items.Count)
             Assert.Equal("10", LogModes("A"))
         Finally

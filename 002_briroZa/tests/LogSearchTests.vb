@@ -1,13 +1,10 @@
 ''' <summary>使用記録の検索: client logs on the share, collected and listed through Form5 and Form6.</summary>
 Public Class LogSearchTests
 
-    ''' <summary>A fresh share, log database and retention day; console started with the memory function.</summary>
+    ''' <summary>A fresh installation and share; console started with the memory function.</summary>
     Private Shared Function Start(Optional strHold As String = "") As Form5
         Dim env As String = NewShare()
         If strHold <> "" Then WritePrivateProfileString("Info", "DataHold", strHold, env & "Setting.ini")
-        If File.Exists(g_LogDBFile) Then File.Delete(g_LogDBFile)
-        If File.Exists(g_RefDBFile) Then File.Delete(g_RefDBFile)
-        WritePrivateProfileString("LogData", "Delete", "", g_DataPath & "\Setting.ini")
         g_bFuncMemory = True
         Using k As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\STUD\wbWorkSS")
             k.SetValue("ProductKey", LCase(makeMD5("pass")))
@@ -191,10 +188,10 @@ Public Class LogSearchTests
     Public Sub Job4_CheckedReferenceLocationCollected_UncheckedNot()
         Dim f As Form5 = Start()
         Dim strOwn As String = Share
-        Dim strOn As String = NewShare()
-        strOn = Share
-        Dim strOff As String = NewShare()
-        strOff = Share
+        NewShare(False)
+        Dim strOn As String = Share
+        NewShare(False)
+        Dim strOff As String = Share
         g_ShareName = strOwn
         g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '営業部','tmp','{0}',True,0", strOn))
         g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '経理部','tmp','{0}',False,1", strOff))

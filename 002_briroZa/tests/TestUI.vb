@@ -3,33 +3,50 @@
 ''' <summary>
 ''' The console's globals and folders for the tests: an installation under a temporary folder, and
 ''' a file server \\tmp\share that MONO_IOMAP maps to /tmp/share. Answers dialogs from a timer.
+''' Each test starts with NewShare, or Init when it needs no share, so that it sees no other's state.
 ''' </summary>
 Friend Module TestUI
     Public Root As String
     Public Share As String
-    Private m_bInit As Boolean = False
+    Private m_Made As New List(Of String)
 
+    ''' <summary>Makes the installation anew and reads the console's globals from it, as the program starts.</summary>
     Public Sub Init()
-        If m_bInit Then Return
-        m_bInit = True
+        If Root Is Nothing Then
+            Root = Path.Combine(Path.GetTempPath(), "brz" & Process.GetCurrentProcess().Id)
+            m_Made.Add(Root)
+            ' Folders are removed at the end of the run only: a test's globals never point at a removed one.
+            AddHandler AppDomain.CurrentDomain.DomainUnload,
+                Sub()
+                    For Each d As String In m_Made
+                        For Each s As String In Directory.GetDirectories(Path.GetDirectoryName(d), Path.GetFileName(d) & "*")
+                            Directory.Delete(s, True)
+                        Next
+                    Next
+                End Sub
+            ' stubs/notepad stands in for notepad.exe, which 管理者権限 starts as the given user.
+            Dim np As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/notepad"))
+            Environment.SetEnvironmentVariable("PATH", np & ":" & Environment.GetEnvironmentVariable("PATH"))
+        End If
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP", False)
-        Root = Path.Combine(Path.GetTempPath(), "brz" & Process.GetCurrentProcess().Id)
+        If Directory.Exists(Root) Then Directory.Delete(Root, True)
         g_AppPath = Root & "\WinBird\Bin"
         g_DataPath = Root & "\WinBird\Data\wbWorkSS"
         g_EnvPath = Root & "\WinBird\Env\wbWorkSS"
         Directory.CreateDirectory(g_EnvPath)
         g_APPName = "Console"
         InitParam()
-        ' stubs/notepad stands in for notepad.exe, which 管理者権限 starts as the given user.
-        Dim np As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/notepad"))
-        Environment.SetEnvironmentVariable("PATH", np & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
-    ''' <summary>Makes a new empty share with an Env folder and points the console at it.</summary>
-    Public Function NewShare() As String
-        Init()
+    ''' <summary>
+    ''' Makes a new empty share with an Env folder and points the console at it, after a new
+    ''' installation unless bInit is False (a further share in the same test).
+    ''' </summary>
+    Public Function NewShare(Optional bInit As Boolean = True) As String
+        If bInit Then Init()
         Share = "brz" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Directory.CreateDirectory("/tmp/" & Share & "/Env")
+        m_Made.Add("/tmp/" & Share)
         g_ServerName = "tmp"
         g_ShareName = Share
         Return "/tmp/" & Share & "/Env/"
@@ -41,14 +58,28 @@ Friend Module TestUI
         Return sb.ToString
     End Function
 
-    '--- dialogs answered from a timer, in order, each on the first visible open form of its type
-    Private m_Steps As New List(Of KeyValuePair(Of Type, Action(Of Form)))
+    '--- dialogs answered from a timer, in order, each on the first visible open form that fits
+    Private m_Steps As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
+    Private m_Errors As New List(Of Exception)
     Private WithEvents m_Timer As Timer
     Private m_dtLast As DateTime
     Public Messages As New List(Of String)
 
     Public Sub Answer(Of T As Form)(act As Action(Of T))
-        m_Steps.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) act(CType(f, T))))
+        Answer(Function(f) f.GetType() Is GetType(T), Sub(f) act(CType(f, T)))
+    End Sub
+
+    ''' <summary>Answers the next file dialog (Mono's own form) with a path.</summary>
+    Public Sub AnswerFile(strFile As String)
+        Answer(Function(f) f.GetType().Assembly Is GetType(Form).Assembly,
+               Sub(d)
+                   Find(Of ComboBox)(d).Last(Function(c) c.GetType() Is GetType(ComboBox)).Text = strFile
+                   Find(Of Button)(d).First(Function(b) b.Text = "Save" Or b.Text = "Open").PerformClick()
+               End Sub)
+    End Sub
+
+    Private Sub Answer(fits As Func(Of Form, Boolean), act As Action(Of Form))
+        m_Steps.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(fits, act))
         If m_Timer Is Nothing Then
             m_Timer = New Timer With {.Interval = 50}
             Messages.Clear()
@@ -63,12 +94,24 @@ Friend Module TestUI
         f.Button1.PerformClick()
     End Sub
 
-    ''' <summary>Stops the timer; fails when a queued answer found no dialog.</summary>
+    Public Function Find(Of T As Control)(c As Control) As List(Of T)
+        Dim l As New List(Of T)
+        For Each x As Control In c.Controls
+            If TypeOf x Is T Then l.Add(CType(x, T))
+            l.AddRange(Find(Of T)(x))
+        Next
+        Return l
+    End Function
+
+    ''' <summary>Stops the timer; fails when an answer failed or a queued answer found no dialog.</summary>
     Public Sub Done()
         Dim n As Integer = m_Steps.Count
+        Dim errs() As Exception = m_Errors.ToArray()
         m_Steps.Clear()
+        m_Errors.Clear()
         If m_Timer IsNot Nothing Then m_Timer.Dispose()
         m_Timer = Nothing
+        Assert.Empty(errs)
         Assert.Equal(0, n)
     End Sub
 
@@ -76,11 +119,19 @@ Friend Module TestUI
         If m_Steps.Count = 0 Then Return
         Dim s = m_Steps(0)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-            If f.GetType() Is s.Key AndAlso f.Visible Then
+            If f.Visible AndAlso s.Key.Invoke(f) Then
                 m_Steps.RemoveAt(0)
                 m_dtLast = Now
-                ' Run after the tick, so that a dialog it opens is answered by later ticks.
-                f.BeginInvoke(s.Value, f)
+                ' Run after the tick, so that a dialog it opens is answered by later ticks. A failed
+                ' answer closes its dialog and fails the test in Done.
+                f.BeginInvoke(New MethodInvoker(Sub()
+                                                    Try
+                                                        s.Value.Invoke(f)
+                                                    Catch ex As Exception
+                                                        m_Errors.Add(ex)
+                                                        f.Close()
+                                                    End Try
+                                                End Sub))
                 Return
             End If
         Next
