@@ -419,7 +419,7 @@ Partial Public Class Form1
             Dim strName As String = Strings.Left(m_strUserName, 30)
             Dim chars(59) As Char
             For i As Integer = 0 To 29
-                chars(i * 2) = IIf(i < strName.Length, strName(i), ChrW(0))
+                If i < strName.Length Then chars(i * 2) = strName(i)
             Next
             Dim byInfo() As Byte = System.Text.Encoding.Unicode.GetBytes(chars)
             Dim byAry(INFO_FILE_SIZE - 1) As Byte

@@ -81,6 +81,9 @@ Module Module1
     Public Declare Function GetPrivateProfileString Lib "KERNEL32.dll" Alias "GetPrivateProfileString" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Public Declare Function WritePrivateProfileString Lib "KERNEL32.dll" Alias "WritePrivateProfileString" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Public Declare Function GetVersionEx Lib "KERNEL32.dll" Alias "GetVersionEx" (ByRef lpVersionInformation As OSVERSIONINFOEX) As Integer
-    Public Declare Function FindWindow Lib "user32.dll" Alias "FindWindow" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    ' A Declare passes a String ByRef to Mono's marshaller, which fails on Nothing (lpWindowName).
+    <DllImport("user32.dll", EntryPoint:="FindWindow", CharSet:=CharSet.Ansi)> _
+    Public Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    End Function
     Public Declare Function PostMessage Lib "user32.dll" Alias "PostMessage" (ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
 End Module

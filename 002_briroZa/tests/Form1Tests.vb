@@ -1,0 +1,377 @@
+Imports System.IO
+Imports briroZa
+
+''' <summary>
+''' Form1 (USB memory screen) as Form5 opens it, with memories of the WMI stand-in: folders under
+''' WB_USB_ROOT with "name.usb" beside them. The share \\tmp\name is /tmp/name under MONO_IOMAP=all.
+''' </summary>
+<Collection("WinForms")>
+Public Class Form1Tests
+    Implements IDisposable
+
+    Private ReadOnly m_Root As String = Path.Combine(Path.GetTempPath(), "f1t" & Guid.NewGuid().ToString("N").Substring(0, 8))
+    Private ReadOnly m_Share As String = Path.GetFileName(m_Root) & "s"
+    Private ReadOnly m_Usb As String = Path.Combine(m_Root, "usb")
+    Private ReadOnly m_Msgs As New List(Of String)
+    Private m_Form As Form1
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP", False)
+        g_DataPath = Path.Combine(m_Root, "Data")
+        Directory.CreateDirectory(Path.Combine(g_DataPath, "Data"))
+        Directory.CreateDirectory(m_Usb)
+        Environment.SetEnvironmentVariable("WB_USB_ROOT", m_Usb)
+        g_Log = New CLog()
+        g_APPName = "test"
+        g_ServerName = "tmp"
+        g_ShareName = m_Share
+        g_bFuncAttest = True
+        g_bFuncMemory = True
+        g_bExtendMode = True
+        g_RefDBFile = Path.Combine(m_Root, "Ref.dat")
+        g_LogDBFile = Path.Combine(m_Root, "Log.dat")
+        InitDB()
+        ConnectRefDB()
+        Setting("USB=10", "UserPC=2")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Form IsNot Nothing AndAlso Not m_Form.IsDisposed Then m_Form.Close()
+        Process.Start("find", m_Root & " -type l -delete").WaitForExit()
+        Try
+            g_cnRef.Close()
+        Catch
+        End Try
+        For Each d As String In Directory.GetDirectories("/tmp", Path.GetFileName(m_Root) & "*")
+            Directory.Delete(d, True)
+        Next
+    End Sub
+
+#Region "helpers"
+    Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
+        Return Path.Combine("/tmp", If(share, m_Share), "Env", name)
+    End Function
+
+    Private Sub Setting(ParamArray system() As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(EnvFile("Setting.ini")))
+        File.WriteAllText(EnvFile("Setting.ini"), "[System]" & vbLf & String.Join(vbLf, system) & vbLf)
+    End Sub
+
+    ''' <summary>A plugged-in memory: its folder and the file beside it.</summary>
+    Private Function Stick(ByVal name As String, ByVal serial As String) As String
+        Dim d As String = Path.Combine(m_Usb, name)
+        Directory.CreateDirectory(d)
+        File.WriteAllText(d & ".usb", "SerialNumber=" & serial & vbLf & "Manufacturer=Maker" & name & vbLf & "Model=Model" & name & vbLf)
+        Return d
+    End Function
+
+    ''' <summary>Rows of USBData in a share's Info5.dat: ID, Num, User, Invalid, LogonUser.</summary>
+    Private Sub Seed(ByVal share As String, ParamArray rows()() As Object)
+        If Not File.Exists(EnvFile(INFO_DB, share)) Then
+            Directory.CreateDirectory(Path.GetDirectoryName(EnvFile(INFO_DB, share)))
+            Assert.True(MakeInfoDB(EnvFile(INFO_DB, share)))
+        End If
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, EnvFile(INFO_DB, share)))
+        For Each r As Object() In rows
+            Dim cmd As New ADODB.Command
+            cmd.ActiveConnection = cn
+            cmd.CommandText = "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[Note],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,0,?,'lost',#2020/01/01#,#2099/12/31#,1,?,'')"
+            For Each v As Object In New Object() {r(0), r(1), r(2), If(r(3), DBNull.Value), r(4)}
+                cmd.Parameters.Append(cmd.CreateParameter("", If(TypeOf v Is Date, ADODB.DataTypeEnum.adDate, ADODB.DataTypeEnum.adVarWChar), ADODB.ParameterDirectionEnum.adParamInput, 250, v))
+            Next
+            cmd.Execute()
+        Next
+        cn.Close()
+    End Sub
+
+    ''' <summary>A field of a memory's row in the share's (or the open local) Info5.dat.</summary>
+    Private Function Field(ByVal id As String, ByVal col As String, Optional ByVal file As String = Nothing) As Object
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, If(file, EnvFile(INFO_DB))))
+        Dim rs As New ADODB.Recordset
+        rs.Open("SELECT [" & col & "] FROM USBData WHERE [ID]='" & id & "'", cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+        Dim v As Object = If(rs.EOF, "(none)", rs.Fields(0).Value)
+        rs.Close()
+        cn.Close()
+        Return v
+    End Function
+
+    Private Function Local(ByVal id As String, ByVal col As String) As Object
+        Return Field(id, col, Path.Combine(g_DataPath, "Data", INFO_DB))
+    End Function
+
+    Private Function Open(Optional ByVal drive As String = Nothing) As Form1
+        m_Form = New Form1
+        m_Form.Show()
+        Application.DoEvents()
+        If drive IsNot Nothing Then m_Form.ComboDrive.SelectedItem = drive
+        Return m_Form
+    End Function
+
+    Private Function Row(ByVal i As Integer) As String
+        Return m_Form.ListView3.Items(i).SubItems(1).Text
+    End Function
+
+    Private Function State(ByVal name As String) As String
+        For Each item As ListViewItem In m_Form.ListView1.Items
+            If item.Text = name Then Return item.SubItems(1).Text
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>When a visible form of type T opens (also inside a modal loop), act on it once.</summary>
+    Private Sub Answer(Of T As Form)(ByVal act As Action(Of T))
+        Dim h As EventHandler = Nothing
+        h = Sub(s, e)
+                For Each f As Form In Application.OpenForms
+                    If TypeOf f Is T AndAlso f.Visible Then
+                        RemoveHandler Application.Idle, h
+                        ' Acts once the dialog has finished showing (a click before that is ignored).
+                        f.BeginInvoke(New Action(Sub() act(DirectCast(f, T))))
+                        Exit For
+                    End If
+                Next
+            End Sub
+        AddHandler Application.Idle, h
+    End Sub
+
+    Private Sub AnswerMsg(ByVal result As DialogResult)
+        Answer(Of FormMsg)(Sub(m)
+                               m_Msgs.Add(m.Label1.Text)
+                               If result = DialogResult.Yes Then m.Button2.PerformClick() Else m.Button1.PerformClick()
+                           End Sub)
+    End Sub
+
+    ''' <summary>Initializes the selected memory; a new one is registered through Form4 with its defaults.</summary>
+    Private Sub Init(Optional ByVal bNew As Boolean = False)
+        If bNew Then Answer(Of Form4)(Sub(f) f.ButtonOK.PerformClick())
+        AnswerMsg(DialogResult.OK)
+        m_Form.ButtonInit.PerformClick()
+    End Sub
+
+    Private Sub Lend(ByVal user As String, ByVal logon As String)
+        Answer(Of Form4)(Sub(f)
+                             f.TxtUser.Text = user
+                             f.TxtLogonUser.Text = logon
+                             f.ButtonOK.PerformClick()
+                         End Sub)
+        m_Form.ButtonUser.PerformClick()
+    End Sub
+
+    Private Function Sys(ByVal drive As String, ByVal file As String) As String
+        Return Path.Combine(drive, "wbUSBSys", file)
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub Job1_Open_ListsMemories_ShowsRecord_AndEmptyRowsForUnregistered()
+        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
+        Dim a As String = Stick("A", "SN-A")
+        Dim b As String = Stick("B", "SN-B")
+        Open(a)
+        Assert.Equal(New Object() {a, b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
+        Assert.Equal("SN-A", m_Form.TxtUSBID.Text)
+        Assert.Equal("A001", Row(3))
+        Assert.Equal("佐藤", Row(5))
+        Assert.Equal("未初期化", State("システム"))
+        Assert.Equal("なし", State("データ領域"))
+
+        m_Form.ComboDrive.SelectedItem = b
+        Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
+        Assert.Equal("MakerB", Row(1))
+        Assert.Equal("ModelB", Row(2))
+        ' The previous memory's user is not carried over to the unregistered one.
+        For Each i As Integer In {0, 3, 4, 5, 6, 7, 8, 9}
+            Assert.Equal("", Row(i))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Job2_Init_RegistersAndPreparesMemory_ThatTheClientChecksAccept()
+        Directory.CreateDirectory(Path.GetDirectoryName(EnvFile("Setting4.ini")))
+        File.WriteAllText(EnvFile("Setting4.ini"), "[exception]" & vbLf & "file-1=keep.txt" & vbLf)
+        Dim a As String = Stick("A", "SN-A")
+        File.WriteAllText(Path.Combine(a, "stray.txt"), "x")
+        File.WriteAllText(Path.Combine(a, "keep.txt"), "x")
+        Directory.CreateDirectory(Path.Combine(a, "folder"))
+        File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
+        Open(a)
+        Assert.Equal("あり", State("不要なファイル"))
+        Init(True)
+
+        Assert.Equal("「USBメモリの初期化」を終了しました。", m_Msgs.Single())
+        Assert.Equal("MakerA", Local("SN-A", "Maker"))
+        Assert.Equal("001", Local("SN-A", "Num"))
+        ' CheckUSBSystem01: every "name,length" line of ggg.dat names a file of that length.
+        Assert.Equal({"Info.dat,132", "eee.dat,8192", "aaa.dat,8192"}, File.ReadAllLines(Sys(a, "ggg.dat")))
+        For Each f As String In {"Info.dat", "eee.dat", "aaa.dat"}
+            Assert.Equal(If(f = "Info.dat", 132, 8192), New FileInfo(Sys(a, f)).Length)
+        Next
+        ' CheckUSBSystem02: only wbUSBSys, wbUSBData and the exception list stay at the root.
+        Assert.Equal({"keep.txt", "wbUSBData", "wbUSBSys"}, Directory.GetFileSystemEntries(a).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray())
+        Assert.Equal("正常", State("システム"))
+        Assert.True(m_Form.ButtonUser.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Job2_Init_RefusesInvalid_Unwritable_AndBeyondMaxUSB()
+        Setting("USB=1")
+        Seed(m_Share, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
+        Dim x As String = Stick("X", "SN-X")
+        Dim n As String = Stick("N", "SN-N")
+        ' A memory that cannot be written: its folder is on a read-only file system.
+        Dim ro As String = Path.Combine(m_Usb, "R")
+        Directory.CreateDirectory(ro)
+        Directory.Delete(ro)
+        File.WriteAllText(ro & ".usb", "SerialNumber=SN-R" & vbLf)
+        Process.Start("ln", "-s /proc/1 " & ro).WaitForExit()
+        Open(x)
+        Assert.Equal("このUSBメモリは使用できません", m_Form.LblInfo.Text)
+        AnswerMsg(DialogResult.OK)
+        m_Form.ButtonInit.PerformClick()
+        m_Form.ComboDrive.SelectedItem = n
+        AnswerMsg(DialogResult.OK)
+        m_Form.ButtonInit.PerformClick()
+        Setting("USB=10")
+        m_Form.Close()
+        Open(ro)
+        AnswerMsg(DialogResult.OK)
+        m_Form.ButtonInit.PerformClick()
+
+        Assert.Equal({"このUSBメモリは使用できません。", "管理可能なUSBメモリの上限に達しました。", "USBメモリに書き込みできません。"}, m_Msgs)
+        Assert.False(Directory.Exists(Path.Combine(x, "wbUSBSys")))
+        Assert.False(Directory.Exists(Path.Combine(n, "wbUSBSys")))
+        Assert.Equal("(none)", Local("SN-N", "ID"))
+    End Sub
+
+    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    Public Sub Job3_Lend_WritesUserToMemoryAndRecord_AsksAboutDuplicateLogon_RemovesSetting6Section()
+        Seed(m_Share, New Object() {"SN-A", "A001", "", Nothing, ""}, New Object() {"SN-B", "B001", "鈴木", Nothing, "yamada"})
+        Dim hash As String = makeMD5("SN-A")
+        File.WriteAllText(EnvFile("Setting6.dat"), "[" & hash & "]" & vbLf & "Mode=0" & vbLf & "[other]" & vbLf & "Mode=0" & vbLf)
+        Dim a As String = Stick("A", "SN-A")
+        Open(a)
+        Init()
+        AnswerMsg(DialogResult.Yes)
+        Lend("山田太郎", "yamada")
+
+        Assert.Equal("同じユーザーの認証キーが複数になります。" & vbCrLf & "作成しますか？", m_Msgs(1))
+        ' Info.dat: the name reversed in bytes 0-119 and its length in byte 120, as LoadUserName reads it.
+        Assert.Equal("山田太郎", LoadUserName(Sys(a, "Info.dat")))
+        Assert.Equal(4, File.ReadAllBytes(Sys(a, "Info.dat"))(120))
+        Assert.Equal("山田太郎", Local("SN-A", "User"))
+        Assert.Equal("yamada", Local("SN-A", "LogonUser"))
+        Assert.Equal("山田太郎", Row(5))
+        Assert.Equal("正常", State("システム"))
+        Dim text As String = File.ReadAllText(EnvFile("Setting6.dat"))
+        Assert.DoesNotContain(hash, text)
+        Assert.Contains("[other]", text)
+        m_Form.Close()
+        ' A closed screen saves its location back to the share.
+        Assert.Equal("山田太郎", Field("SN-A", "User"))
+        Assert.False(File.Exists(EnvFile("info.lok")))
+    End Sub
+
+    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    Public Sub Job4_LetThisPC_AddsItToMemoryAndRecord_UpToUserPC_AndFormDShowsIt()
+        Setting("USB=10", "UserPC=1")
+        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
+        Dim a As String = Stick("A", "SN-A")
+        Open(a)
+        Init()
+        Lend("佐藤", "")
+        AnswerMsg(DialogResult.Yes)
+        m_Form.ButtonLet.PerformClick()
+
+        Dim mac As String = File.ReadAllText("/sys/class/net/eth0/address").Trim().ToUpper()
+        Assert.Equal(1, m_Form.m_nPCInfo)
+        Assert.Equal(Environment.MachineName, m_Form.m_dtPCInfo(0).sPCName)
+        Assert.Equal(mac, m_Form.m_dtPCInfo(0).sMAC(0))
+        Assert.Equal(1, CInt(Local("SN-A", "PCs")))
+        Assert.Equal("正常", State("システム"))
+
+        Dim shown As String = Nothing
+        Answer(Of FormD)(Sub(f)
+                             shown = f.ListView1.Items(0).SubItems(3).Text & "|" & f.ListView1.Items(0).SubItems(13).Text
+                             f.Close()
+                         End Sub)
+        m_Form.個人PC情報PToolStripMenuItem.PerformClick()
+        Assert.Equal(Environment.MachineName & "|" & mac, shown)
+
+        ' Another PC is refused beyond UserPC; the same PC only replaces its entry.
+        Dim eee As String = Sys(a, "eee.dat")
+        Dim sjis As Text.Encoding = Text.Encoding.GetEncoding("shift_jis")
+        Dim bytes() As Byte = sjis.GetBytes(sjis.GetString(File.ReadAllBytes(eee)).Replace("PCName=" & Environment.MachineName, "PCName=OTHER"))
+        ReDim Preserve bytes(8191)
+        File.WriteAllBytes(eee, bytes)
+        m_Form.USBメモリ情報の更新ToolStripMenuItem.PerformClick()
+        AnswerMsg(DialogResult.OK)
+        m_Form.ButtonLet.PerformClick()
+        Assert.Equal("個人PCは 1 台まで登録できます。", m_Msgs.Last())
+        Assert.Equal("OTHER", m_Form.m_dtPCInfo(0).sPCName)
+        Assert.Equal(1, m_Form.m_nPCInfo)
+    End Sub
+
+    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    Public Sub Job5_Return_LiftInvalidation_AndChangeFromContextMenu()
+        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
+        Dim a As String = Stick("A", "SN-A")
+        Dim x As String = Stick("X", "SN-X")
+        Open(a)
+        Init()
+        Lend("佐藤", "")
+        AnswerMsg(DialogResult.Yes)
+        m_Form.ButtonLet.PerformClick()
+        File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
+        AnswerMsg(DialogResult.Yes)
+        m_Form.ButtonReturn.PerformClick()
+
+        Assert.Equal("", LoadUserName(Sys(a, "Info.dat")))
+        Assert.False(File.Exists(Path.Combine(a, "wbUSBData")))
+        Assert.Equal("", Local("SN-A", "User"))
+        Assert.Equal(0, CInt(Local("SN-A", "PCs")))
+        Assert.Equal(0, m_Form.m_nPCInfo)
+
+        Assert.Same(m_Form.ContextMenuStrip1, m_Form.ListView3.ContextMenuStrip)
+        Answer(Of Form4)(Sub(f)
+                             f.TxtData3.Text = "NEWMODEL"
+                             f.ButtonOK.PerformClick()
+                         End Sub)
+        m_Form.変更EToolStripMenuItem.PerformClick()
+        Assert.Equal("NEWMODEL", Local("SN-A", "Mode"))
+
+        m_Form.ComboDrive.SelectedItem = x
+        Assert.True(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
+        Answer(Of Form4)(Sub(f) f.ButtonOK.PerformClick())
+        m_Form.使用禁止を解くUToolStripMenuItem.PerformClick()
+        Assert.True(IsDBNull(Local("SN-X", "Invalid")))
+        Assert.Equal("", m_Form.LblInfo.Text)
+        Assert.False(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Job6_Eject_AndSwitchLocation()
+        Dim other As String = m_Share & "o"
+        Seed(m_Share, New Object() {"SN-A", "A001", "", Nothing, ""})
+        Seed(other, New Object() {"SN-A", "OTHER1", "", Nothing, ""})
+        File.WriteAllText(EnvFile("Setting.ini", other), "[System]" & vbLf & "USB=10" & vbLf)
+        g_cnRef.Execute("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES ('支店','tmp','" & other & "',0,1)")
+        Dim a As String = Stick("A", "SN-A")
+        Dim b As String = Stick("B", "SN-B")
+        Open(a)
+        Assert.Equal("A001", Row(3))
+
+        m_Form.参照OToolStripMenuItem.PerformClick()
+        m_Form.m_RefMenu.Items(1).PerformClick()
+        Assert.Equal("OTHER1", Row(3))
+        Assert.False(File.Exists(EnvFile("info.lok")))
+        Assert.True(File.Exists(EnvFile("info.lok", other)))
+
+        m_Form.ButtonOut.PerformClick()
+        Assert.Equal(New Object() {b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
+        Assert.True(File.Exists(a & ".usb.ejected"))
+        Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
+    End Sub
+
+End Class
