@@ -79,13 +79,11 @@ Module Module1
     End Structure
 
     Public Declare Function GetPrivateProfileString Lib "KERNEL32.dll" Alias "GetPrivateProfileString" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    ' LPStr lets Nothing reach the call as NULL (delete the key or section, or flush); a plain
-    ' ByVal String of a Declare is passed by reference, which Mono cannot do for Nothing.
+    ' LPStr lets Nothing reach the call as NULL (for WritePrivateProfileString: delete the key or
+    ' section, or flush); a plain ByVal String of a Declare is passed by reference, which Mono
+    ' cannot do for Nothing.
     Public Declare Function WritePrivateProfileString Lib "KERNEL32.dll" Alias "WritePrivateProfileString" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpAppName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, ByVal lpFileName As String) As Integer
     Public Declare Function GetVersionEx Lib "KERNEL32.dll" Alias "GetVersionEx" (ByRef lpVersionInformation As OSVERSIONINFOEX) As Integer
-    ' A Declare passes a String ByRef to Mono's marshaller, which fails on Nothing (lpWindowName).
-    <DllImport("user32.dll", EntryPoint:="FindWindow", CharSet:=CharSet.Ansi)> _
-    Public Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
-    End Function
+    Public Declare Function FindWindow Lib "user32.dll" Alias "FindWindow" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
     Public Declare Function PostMessage Lib "user32.dll" Alias "PostMessage" (ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
 End Module
