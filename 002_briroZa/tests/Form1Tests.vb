@@ -245,7 +245,7 @@ Public Class Form1Tests
         Assert.Equal("(none)", Local("SN-N", "ID"))
     End Sub
 
-    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    <Fact>
     Public Sub Job3_Lend_WritesUserToMemoryAndRecord_AsksAboutDuplicateLogon_RemovesSetting6Section()
         Seed(m_Share, New Object() {"SN-A", "A001", "", Nothing, ""}, New Object() {"SN-B", "B001", "鈴木", Nothing, "yamada"})
         Dim hash As String = makeMD5("SN-A")
@@ -273,7 +273,7 @@ Public Class Form1Tests
         Assert.False(File.Exists(EnvFile("info.lok")))
     End Sub
 
-    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    <Fact>
     Public Sub Job4_LetThisPC_AddsItToMemoryAndRecord_UpToUserPC_AndFormDShowsIt()
         Setting("USB=10", "UserPC=1")
         Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
@@ -313,7 +313,7 @@ Public Class Form1Tests
         Assert.Equal(1, m_Form.m_nPCInfo)
     End Sub
 
-    <Fact(Skip:="Form4 (mode 4) does not close on OK here yet: under investigation")>
+    <Fact>
     Public Sub Job5_Return_LiftInvalidation_AndChangeFromContextMenu()
         Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim a As String = Stick("A", "SN-A")
