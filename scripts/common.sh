@@ -63,6 +63,19 @@ install_layout() {
     cp "$ROOT"/stubs/wbUSBsys/bin/Debug/net48/wbUSBsys.exe "$bin"/
     reg_write 'Software\STUD\wbWorkSS\Control' Version string 'Ver 5.1' Attest string 1 Memory string 1
     console_layout "$bin"
+    usb_memories
+}
+
+# Two plugged-in USB memories of the WMI stand-in (a folder each, with its serial number, maker and
+# model in the .usb file beside it). An ejected memory is plugged in again.
+usb_memories() {
+    export WB_USB_ROOT=$RUN/usb
+    local n
+    for n in 1 2; do
+        mkdir -p "$WB_USB_ROOT/STICK$n"
+        rm -f "$WB_USB_ROOT/STICK$n.usb.ejected"
+        printf 'SerialNumber=WB000000000%s\nManufacturer=Generic\nModel=USB Flash Disk %s\n' $n $n > "$WB_USB_ROOT/STICK$n.usb"
+    done
 }
 
 # The console's part (002): briroZa.exe with the Jet library, fff.dat holding a neutral product
