@@ -71,25 +71,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub 参照OToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 参照OToolStripMenuItem.Click
-        m_RefMenu = New ContextMenuStrip
-        m_RefMenu.Items.Add(MY_GROUP).Tag = New String() {MY_GROUP, g_ServerName, g_ShareName}
-        Dim rs As New ADODB.Recordset
-        Dim strSQL As String = "SELECT [Name],[Server],[Share] From LocationData Order By [Num]"
-        Try
-            rs.Open(strSQL, g_cnRef, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-            Do Until rs.EOF
-                Dim s() As String = {rs.Fields(0).Value & "", rs.Fields(1).Value & "", rs.Fields(2).Value & ""}
-                m_RefMenu.Items.Add(s(0)).Tag = s
-                rs.MoveNext()
-            Loop
-            rs.Close()
-        Catch ex As Exception
-            g_Log.Print(0, " *Form1::参照() [{0}] {1}", strSQL, ex.Message)
-        End Try
-        For Each item As ToolStripItem In m_RefMenu.Items
-            item.Enabled = (item.Text <> IIf(m_strGroup = "", MY_GROUP, m_strGroup))
-            AddHandler item.Click, AddressOf RefLocation_Click
-        Next
+        m_RefMenu = NewLocationMenu(IIf(m_strGroup = "", MY_GROUP, m_strGroup), AddressOf RefLocation_Click)
         m_RefMenu.Show(Me, New Point(12, MenuStrip1.Bottom))
     End Sub
 
@@ -664,39 +646,13 @@ Partial Public Class Form1
     ''' same logon user and domain (compared without case).
     ''' </summary>
     Public Function CheckLogonUser(ByVal strUser As String, ByVal strDomain As String, ByVal strID As String) As Boolean
-        Dim rs As New ADODB.Recordset
-        Dim strSQL As String = "SELECT [ID],[LogonUser],[LogonDom] From USBData"
-        Dim bResult As Boolean = True
-        Try
-            rs.Open(strSQL, m_cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-            Do Until rs.EOF
-                If rs.Fields(0).Value & "" <> strID _
-                    AndAlso UCase(rs.Fields(1).Value & "") = UCase(strUser) _
-                    AndAlso UCase(rs.Fields(2).Value & "") = UCase(strDomain) Then
-                    bResult = False
-                End If
-                rs.MoveNext()
-            Loop
-            rs.Close()
-        Catch ex As Exception
-            g_Log.Print(0, " *Form1::CheckLogonUser() [{0}] {1}", strSQL, ex.Message)
-        End Try
-        Return bResult
+        Return Module2.CheckLogonUser(m_cn, strUser, strDomain, strID)
     End Function
 
     ' 値を ? のパラメータで渡して SQL を実行する
     Private Function DB_Execute(ByVal strSQL As String, ByVal ParamArray values() As Object) As Boolean
-        Dim cmd As New ADODB.Command
         Try
-            cmd.ActiveConnection = m_cn
-            cmd.CommandText = strSQL
-            For Each v As Object In values
-                Dim iType As ADODB.DataTypeEnum = ADODB.DataTypeEnum.adVarWChar
-                If TypeOf v Is Date Then iType = ADODB.DataTypeEnum.adDate
-                If TypeOf v Is Integer Then iType = ADODB.DataTypeEnum.adInteger
-                cmd.Parameters.Append(cmd.CreateParameter("", iType, ADODB.ParameterDirectionEnum.adParamInput, 250, v))
-            Next
-            cmd.Execute()
+            NewCommand(m_cn, strSQL, values).Execute()
             m_bChangeDB = True
             m_bChangeLetUSB = True
             Return True
@@ -708,9 +664,10 @@ Partial Public Class Form1
 
     ' 変更履歴（FormC の UpMode）: 選んだUSBメモリの行を写す
     Private Sub DB_Log(ByVal iUpMode As Integer)
-        DB_Execute("INSERT INTO LogData([UpDate],[UpHost],[UpUser],[UpMode],[ID],[Purchase],[Maker],[Mode],[Num],[Type],[Invalid],[Note],[User],[PCs],[Halt],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) " &
-                   "SELECT ?,?,?,?,[ID],[Purchase],[Maker],[Mode],[Num],[Type],[Invalid],[Note],[User],[PCs],[Halt],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom] FROM USBData WHERE [ID]=?",
-                   Now, My.Computer.Name, My.User.Name, iUpMode, m_SelectUSBID)
+        If Module2.DB_Log(m_cn, iUpMode, m_SelectUSBID) Then
+            m_bChangeDB = True
+            m_bChangeLetUSB = True
+        End If
     End Sub
 #End Region
 

@@ -1869,4 +1869,97 @@ Module Module2
 
     End Function
 
+    ''' <summary>
+    ''' A command on cn whose ? marks take the values in order, typed by the value: Date, Integer,
+    ''' Boolean, else text. Nothing and DBNull go in as NULL.
+    ''' </summary>
+    Public Function NewCommand(ByVal cn As ADODB.Connection, ByVal strSql As String, ByVal ParamArray values() As Object) As ADODB.Command
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = cn
+        cmd.CommandText = strSql
+        For Each v As Object In values
+            Dim iType As ADODB.DataTypeEnum
+            If TypeOf v Is Date Then
+                iType = ADODB.DataTypeEnum.adDate
+            ElseIf TypeOf v Is Integer Then
+                iType = ADODB.DataTypeEnum.adInteger
+            ElseIf TypeOf v Is Boolean Then
+                iType = ADODB.DataTypeEnum.adBoolean
+            Else
+                iType = ADODB.DataTypeEnum.adVarWChar
+            End If
+            If IsNothing(v) Then v = DBNull.Value
+            cmd.Parameters.Append(cmd.CreateParameter("", iType, ADODB.ParameterDirectionEnum.adParamInput, 255, v))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>
+    ''' Writes a LogData row of the location's database in cn with the UpMode code that FormC
+    ''' shows, copying the memory strID's USBData row as it stands. False, logged, on failure.
+    ''' </summary>
+    Public Function DB_Log(ByVal cn As ADODB.Connection, ByVal iUpMode As Integer, ByVal strID As String) As Boolean
+        Try
+            NewCommand(cn, "INSERT INTO LogData([UpDate],[UpHost],[UpUser],[UpMode],[ID],[Purchase],[Maker],[Mode],[Num],[Type],[Invalid],[Note],[User],[PCs],[Halt],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) " &
+                       "SELECT ?,?,?,?,[ID],[Purchase],[Maker],[Mode],[Num],[Type],[Invalid],[Note],[User],[PCs],[Halt],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom] FROM USBData WHERE [ID]=?",
+                       Now, My.Computer.Name, My.User.Name, iUpMode, strID).Execute()
+            Return True
+        Catch ex As Exception
+            g_Log.Print(LL_ERR, " *DB_Log({0}, {1}) {2}", iUpMode, strID, ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Form4 asks this (through Form1 or Form2) before it keeps a logon user: False when another
+    ''' memory in cn already has the same logon user and domain (compared without case).
+    ''' </summary>
+    Public Function CheckLogonUser(ByVal cn As ADODB.Connection, ByVal strUser As String, ByVal strDomain As String, ByVal strID As String) As Boolean
+        Dim rs As New ADODB.Recordset
+        Dim strSQL As String = "SELECT [ID],[LogonUser],[LogonDom] From USBData"
+        Dim bResult As Boolean = True
+        Try
+            rs.Open(strSQL, cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+            Do Until rs.EOF
+                If rs.Fields(0).Value & "" <> strID _
+                    AndAlso UCase(rs.Fields(1).Value & "") = UCase(strUser) _
+                    AndAlso UCase(rs.Fields(2).Value & "") = UCase(strDomain) Then
+                    bResult = False
+                End If
+                rs.MoveNext()
+            Loop
+            rs.Close()
+        Catch ex As Exception
+            g_Log.Print(LL_ERR, " *CheckLogonUser() [{0}] {1}", strSQL, ex.Message)
+        End Try
+        Return bResult
+    End Function
+
+    ''' <summary>
+    ''' 参照 of Form1 and Form2: a menu of the own location and those of LocationData, each item's
+    ''' Tag its {name, server, share}; the location shown now (strNow) is disabled.
+    ''' </summary>
+    Public Function NewLocationMenu(ByVal strNow As String, ByVal onClick As EventHandler) As ContextMenuStrip
+        Dim menu As New ContextMenuStrip
+        menu.Items.Add(MY_GROUP).Tag = New String() {MY_GROUP, g_ServerName, g_ShareName}
+        Dim rs As New ADODB.Recordset
+        Dim strSQL As String = "SELECT [Name],[Server],[Share] From LocationData Order By [Num]"
+        Try
+            rs.Open(strSQL, g_cnRef, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+            Do Until rs.EOF
+                Dim s() As String = {rs.Fields(0).Value & "", rs.Fields(1).Value & "", rs.Fields(2).Value & ""}
+                menu.Items.Add(s(0)).Tag = s
+                rs.MoveNext()
+            Loop
+            rs.Close()
+        Catch ex As Exception
+            g_Log.Print(LL_ERR, " *NewLocationMenu() [{0}] {1}", strSQL, ex.Message)
+        End Try
+        For Each item As ToolStripItem In menu.Items
+            item.Enabled = (item.Text <> strNow)
+            AddHandler item.Click, onClick
+        Next
+        Return menu
+    End Function
+
 End Module

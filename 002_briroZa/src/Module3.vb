@@ -191,26 +191,4 @@ Module Module3
 
     End Sub
 
-    ''' <summary>
-    ''' A command on cn whose ? marks take the values in order. Nothing and DBNull go in as NULL.
-    ''' </summary>
-    Public Function NewCommand(ByVal cn As ADODB.Connection, ByVal strSql As String, ByVal ParamArray values() As Object) As ADODB.Command
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = cn
-        cmd.CommandText = strSql
-        For Each v As Object In values
-            Dim iType As ADODB.DataTypeEnum
-            If TypeOf v Is Date Then
-                iType = ADODB.DataTypeEnum.adDate
-            ElseIf TypeOf v Is Integer Then
-                iType = ADODB.DataTypeEnum.adInteger
-            Else
-                iType = ADODB.DataTypeEnum.adVarWChar
-            End If
-            If IsNothing(v) Then v = DBNull.Value
-            cmd.Parameters.Append(cmd.CreateParameter("", iType, ADODB.ParameterDirectionEnum.adParamInput, 255, v))
-        Next
-        Return cmd
-    End Function
-
 End Module
