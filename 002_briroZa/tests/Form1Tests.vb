@@ -1,35 +1,18 @@
-Imports System.IO
-Imports briroZa
-
 ''' <summary>
 ''' Form1 (USB memory screen) as Form5 opens it, with memories of the WMI stand-in: folders under
-''' WB_USB_ROOT with "name.usb" beside them. The share \\tmp\name is /tmp/name under MONO_IOMAP=all.
+''' WB_USB_ROOT (TestUI.Usb) with "name.usb" beside them. The share \\tmp\name is /tmp/name under MONO_IOMAP=all.
 ''' </summary>
 <Collection("WinForms")>
 Public Class Form1Tests
     Implements IDisposable
 
-    Private ReadOnly m_Root As String = Path.Combine(Path.GetTempPath(), "f1t" & Guid.NewGuid().ToString("N").Substring(0, 8))
-    Private ReadOnly m_Share As String = Path.GetFileName(m_Root) & "s"
-    Private ReadOnly m_Usb As String = Path.Combine(m_Root, "usb")
-    Private ReadOnly m_Msgs As New List(Of String)
     Private m_Form As Form1
 
     Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP", False)
-        g_DataPath = Path.Combine(m_Root, "Data")
-        Directory.CreateDirectory(Path.Combine(g_DataPath, "Data"))
-        Directory.CreateDirectory(m_Usb)
-        Environment.SetEnvironmentVariable("WB_USB_ROOT", m_Usb)
-        g_Log = New CLog()
-        g_APPName = "test"
-        g_ServerName = "tmp"
-        g_ShareName = m_Share
+        NewShare()
         g_bFuncAttest = True
         g_bFuncMemory = True
         g_bExtendMode = True
-        g_RefDBFile = Path.Combine(m_Root, "Ref.dat")
-        g_LogDBFile = Path.Combine(m_Root, "Log.dat")
         InitDB()
         ConnectRefDB()
         Setting("USB=10", "UserPC=2")
@@ -37,19 +20,17 @@ Public Class Form1Tests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_Form IsNot Nothing AndAlso Not m_Form.IsDisposed Then m_Form.Close()
-        Process.Start("find", m_Root & " -type l -delete").WaitForExit()
+        Process.Start("find", Usb & " -type l -delete").WaitForExit()
         Try
             g_cnRef.Close()
         Catch
         End Try
-        For Each d As String In Directory.GetDirectories("/tmp", Path.GetFileName(m_Root) & "*")
-            Directory.Delete(d, True)
-        Next
+        Done()
     End Sub
 
 #Region "helpers"
     Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
-        Return Path.Combine("/tmp", If(share, m_Share), "Env", name)
+        Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
     End Function
 
     Private Sub Setting(ParamArray system() As String)
@@ -59,7 +40,7 @@ Public Class Form1Tests
 
     ''' <summary>A plugged-in memory: its folder and the file beside it.</summary>
     Private Function Stick(ByVal name As String, ByVal serial As String) As String
-        Dim d As String = Path.Combine(m_Usb, name)
+        Dim d As String = Path.Combine(Usb, name)
         Directory.CreateDirectory(d)
         File.WriteAllText(d & ".usb", "SerialNumber=" & serial & vbLf & "Manufacturer=Maker" & name & vbLf & "Model=Model" & name & vbLf)
         Return d
@@ -120,42 +101,29 @@ Public Class Form1Tests
         Return Nothing
     End Function
 
-    ''' <summary>When a visible form of type T opens (also inside a modal loop), act on it once.</summary>
-    Private Sub Answer(Of T As Form)(ByVal act As Action(Of T))
-        Dim h As EventHandler = Nothing
-        h = Sub(s, e)
-                For Each f As Form In Application.OpenForms
-                    If TypeOf f Is T AndAlso f.Visible Then
-                        RemoveHandler Application.Idle, h
-                        ' Acts once the dialog has finished showing (a click before that is ignored).
-                        f.BeginInvoke(New Action(Sub() act(DirectCast(f, T))))
-                        Exit For
-                    End If
-                Next
-            End Sub
-        AddHandler Application.Idle, h
-    End Sub
-
     Private Sub AnswerMsg(ByVal result As DialogResult)
         Answer(Of FormMsg)(Sub(m)
-                               m_Msgs.Add(m.Label1.Text)
-                               If result = DialogResult.Yes Then m.Button2.PerformClick() Else m.Button1.PerformClick()
+                               If result <> DialogResult.Yes Then Ok(m) : Return
+                               Messages.Add(m.Label1.Text)
+                               m.Button2.PerformClick()
                            End Sub)
     End Sub
 
     ''' <summary>Initializes the selected memory; a new one is registered through Form4 with its defaults.</summary>
-    Private Sub Init(Optional ByVal bNew As Boolean = False)
+    Private Sub InitMemory(Optional ByVal bNew As Boolean = False)
         If bNew Then Answer(Of Form4)(Sub(f) f.ButtonOK.PerformClick())
         AnswerMsg(DialogResult.OK)
         m_Form.ButtonInit.PerformClick()
     End Sub
 
-    Private Sub Lend(ByVal user As String, ByVal logon As String)
+    ''' <summary>Lends the memory through Form4; bAsked answers Yes to the question that Form4's OK asks.</summary>
+    Private Sub Lend(ByVal user As String, ByVal logon As String, Optional ByVal bAsked As Boolean = False)
         Answer(Of Form4)(Sub(f)
                              f.TxtUser.Text = user
                              f.TxtLogonUser.Text = logon
                              f.ButtonOK.PerformClick()
                          End Sub)
+        If bAsked Then AnswerMsg(DialogResult.Yes)
         m_Form.ButtonUser.PerformClick()
     End Sub
 
@@ -166,7 +134,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub Job1_Open_ListsMemories_ShowsRecord_AndEmptyRowsForUnregistered()
-        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
+        Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim b As String = Stick("B", "SN-B")
         Open(a)
@@ -198,9 +166,9 @@ Public Class Form1Tests
         File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
         Open(a)
         Assert.Equal("あり", State("不要なファイル"))
-        Init(True)
+        InitMemory(True)
 
-        Assert.Equal("「USBメモリの初期化」を終了しました。", m_Msgs.Single())
+        Assert.Equal("「USBメモリの初期化」を終了しました。", Messages.Single())
         Assert.Equal("MakerA", Local("SN-A", "Maker"))
         Assert.Equal("001", Local("SN-A", "Num"))
         ' CheckUSBSystem01: every "name,length" line of ggg.dat names a file of that length.
@@ -217,11 +185,11 @@ Public Class Form1Tests
     <Fact>
     Public Sub Job2_Init_RefusesInvalid_Unwritable_AndBeyondMaxUSB()
         Setting("USB=1")
-        Seed(m_Share, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
+        Seed(Share, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim x As String = Stick("X", "SN-X")
         Dim n As String = Stick("N", "SN-N")
         ' A memory that cannot be written: its folder is on a read-only file system.
-        Dim ro As String = Path.Combine(m_Usb, "R")
+        Dim ro As String = Path.Combine(Usb, "R")
         Directory.CreateDirectory(ro)
         Directory.Delete(ro)
         File.WriteAllText(ro & ".usb", "SerialNumber=SN-R" & vbLf)
@@ -239,7 +207,7 @@ Public Class Form1Tests
         AnswerMsg(DialogResult.OK)
         m_Form.ButtonInit.PerformClick()
 
-        Assert.Equal({"このUSBメモリは使用できません。", "管理可能なUSBメモリの上限に達しました。", "USBメモリに書き込みできません。"}, m_Msgs)
+        Assert.Equal({"このUSBメモリは使用できません。", "管理可能なUSBメモリの上限に達しました。", "USBメモリに書き込みできません。"}, Messages)
         Assert.False(Directory.Exists(Path.Combine(x, "wbUSBSys")))
         Assert.False(Directory.Exists(Path.Combine(n, "wbUSBSys")))
         Assert.Equal("(none)", Local("SN-N", "ID"))
@@ -247,16 +215,15 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub Job3_Lend_WritesUserToMemoryAndRecord_AsksAboutDuplicateLogon_RemovesSetting6Section()
-        Seed(m_Share, New Object() {"SN-A", "A001", "", Nothing, ""}, New Object() {"SN-B", "B001", "鈴木", Nothing, "yamada"})
+        Seed(Share, New Object() {"SN-A", "A001", "", Nothing, ""}, New Object() {"SN-B", "B001", "鈴木", Nothing, "yamada"})
         Dim hash As String = makeMD5("SN-A")
         File.WriteAllText(EnvFile("Setting6.dat"), "[" & hash & "]" & vbLf & "Mode=0" & vbLf & "[other]" & vbLf & "Mode=0" & vbLf)
         Dim a As String = Stick("A", "SN-A")
         Open(a)
-        Init()
-        AnswerMsg(DialogResult.Yes)
-        Lend("山田太郎", "yamada")
+        InitMemory()
+        Lend("山田太郎", "yamada", True)
 
-        Assert.Equal("同じユーザーの認証キーが複数になります。" & vbCrLf & "作成しますか？", m_Msgs(1))
+        Assert.Equal("同じユーザーの認証キーが複数になります。" & vbCrLf & "作成しますか？", Messages(1))
         ' Info.dat: the name reversed in bytes 0-119 and its length in byte 120, as LoadUserName reads it.
         Assert.Equal("山田太郎", LoadUserName(Sys(a, "Info.dat")))
         Assert.Equal(4, File.ReadAllBytes(Sys(a, "Info.dat"))(120))
@@ -276,10 +243,10 @@ Public Class Form1Tests
     <Fact>
     Public Sub Job4_LetThisPC_AddsItToMemoryAndRecord_UpToUserPC_AndFormDShowsIt()
         Setting("USB=10", "UserPC=1")
-        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
+        Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
         Open(a)
-        Init()
+        InitMemory()
         Lend("佐藤", "")
         AnswerMsg(DialogResult.Yes)
         m_Form.ButtonLet.PerformClick()
@@ -308,18 +275,18 @@ Public Class Form1Tests
         m_Form.USBメモリ情報の更新ToolStripMenuItem.PerformClick()
         AnswerMsg(DialogResult.OK)
         m_Form.ButtonLet.PerformClick()
-        Assert.Equal("個人PCは 1 台まで登録できます。", m_Msgs.Last())
+        Assert.Equal("個人PCは 1 台まで登録できます。", Messages.Last())
         Assert.Equal("OTHER", m_Form.m_dtPCInfo(0).sPCName)
         Assert.Equal(1, m_Form.m_nPCInfo)
     End Sub
 
     <Fact>
     Public Sub Job5_Return_LiftInvalidation_AndChangeFromContextMenu()
-        Seed(m_Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
+        Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim x As String = Stick("X", "SN-X")
         Open(a)
-        Init()
+        InitMemory()
         Lend("佐藤", "")
         AnswerMsg(DialogResult.Yes)
         m_Form.ButtonLet.PerformClick()
@@ -352,8 +319,8 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub Job6_Eject_AndSwitchLocation()
-        Dim other As String = m_Share & "o"
-        Seed(m_Share, New Object() {"SN-A", "A001", "", Nothing, ""})
+        Dim other As String = Share & "o"
+        Seed(Share, New Object() {"SN-A", "A001", "", Nothing, ""})
         Seed(other, New Object() {"SN-A", "OTHER1", "", Nothing, ""})
         File.WriteAllText(EnvFile("Setting.ini", other), "[System]" & vbLf & "USB=10" & vbLf)
         g_cnRef.Execute("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES ('支店','tmp','" & other & "',0,1)")

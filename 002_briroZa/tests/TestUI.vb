@@ -8,6 +8,7 @@
 Friend Module TestUI
     Public Root As String
     Public Share As String
+    Public Usb As String
     Private m_Made As New List(Of String)
 
     ''' <summary>Makes the installation anew and reads the console's globals from it, as the program starts.</summary>
@@ -34,6 +35,10 @@ Friend Module TestUI
         g_DataPath = Root & "\WinBird\Data\wbWorkSS"
         g_EnvPath = Root & "\WinBird\Env\wbWorkSS"
         Directory.CreateDirectory(g_EnvPath)
+        ' The plugged-in memories of the WMI stand-in: none until a test makes one.
+        Usb = Path.Combine(Root, "usb")
+        Directory.CreateDirectory(Usb)
+        Environment.SetEnvironmentVariable("WB_USB_ROOT", Usb)
         g_APPName = "Console"
         InitParam()
     End Sub
