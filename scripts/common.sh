@@ -11,6 +11,7 @@ trap 'kill "${CLEANUP[@]}" 2>/dev/null || true' EXIT
 setup() {
     local missing=()
     command -v mono >/dev/null || missing+=(mono-devel)
+    command -v csharp >/dev/null || missing+=(mono-csharp-shell)
     command -v Xvfb >/dev/null || missing+=(xvfb)
     command -v xauth >/dev/null || missing+=(xauth)
     [ -d /usr/share/fonts/opentype/ipafont-gothic ] || missing+=(fonts-ipafont-gothic)
