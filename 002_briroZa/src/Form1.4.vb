@@ -571,9 +571,6 @@ Partial Public Class Form1
             wbMessageBox(String.Format("個人PCは {0} 台まで登録できます。", m_nMAXPC), g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
-        If wbMessageBox(String.Format("このPC（{0}）の使用を許可しますか？", pc.sPCName), g_APPName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, 2) <> Windows.Forms.DialogResult.Yes Then
-            Return False
-        End If
 
         m_dtPCInfo(iIndex) = pc
         If iIndex = m_nPCInfo Then m_nPCInfo += 1
@@ -590,9 +587,6 @@ Partial Public Class Form1
     Private Sub ReturnUSB()
         Dim strDrive As String = ComboDrive.Text
         If strDrive = "" OrElse m_SelectUSBID = "" Then Exit Sub
-        If wbMessageBox("USBメモリを返却しますか？" & vbCrLf & "使用者、個人PCの情報と個人用データは消去されます。", g_APPName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, 2) <> Windows.Forms.DialogResult.Yes Then
-            Exit Sub
-        End If
         Me.Cursor = Cursors.WaitCursor
 
         Call ClearPCInfo()

@@ -324,8 +324,6 @@ Partial Public Class Form2
 
     Private Sub すべて使用停止AToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles すべて使用停止AToolStripMenuItem.Click, すべて使用再開BToolStripMenuItem.Click
         Dim bHalt As Boolean = (sender Is すべて使用停止AToolStripMenuItem)
-        Dim strMsg As String = IIf(bHalt, "すべてのUSBメモリを使用停止にしますか？", "すべてのUSBメモリの使用を再開しますか？")
-        If wbMessageBox(strMsg, g_APPName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, 2) <> Windows.Forms.DialogResult.Yes Then Exit Sub
         Dim ids As New List(Of String)
         Dim rs As New ADODB.Recordset
         Dim strSQL As String = "SELECT [ID],[Halt] From USBData"
@@ -348,8 +346,6 @@ Partial Public Class Form2
     Private Sub 削除ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 削除ToolStripMenuItem.Click, 削除ToolStripMenuItem1.Click
         If m_iSelectItem < 0 Then Exit Sub
         Dim strID As String = SelText(Ix_ID)
-        Dim strMsg As String = String.Format("管理番号 {0} のUSBメモリを削除しますか？", SelText(Ix_SN))
-        If wbMessageBox(strMsg, g_APPName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, 2) <> Windows.Forms.DialogResult.Yes Then Exit Sub
         ' The log row copies the memory, so it is written before the memory goes.
         DB_Log(9, strID)
         DB_Execute("DELETE FROM USBData WHERE [ID]=?", strID)

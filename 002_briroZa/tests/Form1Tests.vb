@@ -248,7 +248,6 @@ Public Class Form1Tests
         Open(a)
         InitMemory()
         Lend("佐藤", "")
-        AnswerMsg(DialogResult.Yes)
         m_Form.ButtonLet.PerformClick()
 
         Dim mac As String = File.ReadAllText("/sys/class/net/eth0/address").Trim().ToUpper()
@@ -288,10 +287,8 @@ Public Class Form1Tests
         Open(a)
         InitMemory()
         Lend("佐藤", "")
-        AnswerMsg(DialogResult.Yes)
         m_Form.ButtonLet.PerformClick()
         File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
-        AnswerMsg(DialogResult.Yes)
         m_Form.ButtonReturn.PerformClick()
 
         Assert.Equal("", LoadUserName(Sys(a, "Info.dat")))

@@ -249,10 +249,8 @@ Public Class Form2Tests
             f.使用再開GToolStripMenuItem1.PerformClick()
             Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
 
-            AnswerMsg(DialogResult.Yes)
             f.すべて使用停止AToolStripMenuItem.PerformClick()
             Assert.True(f.ListViewUSB.Items.Cast(Of ListViewItem)().Where(Function(i) i.Text <> "A").All(Function(i) i.BackColor = Color.NavajoWhite))
-            AnswerMsg(DialogResult.Yes)
             f.すべて使用再開BToolStripMenuItem.PerformClick()
             Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
             Assert.Equal("6 7 6 7", LogModes("C"))
@@ -282,11 +280,6 @@ Public Class Form2Tests
             Assert.Equal("6 7 4 8", LogModes("D"))
 
             SelectRow(f, "E")
-            AnswerMsg(DialogResult.No)
-            f.削除ToolStripMenuItem.PerformClick()
-            Assert.NotNull(Row(f, "E"))
-            SelectRow(f, "E")
-            AnswerMsg(DialogResult.Yes)
             f.削除ToolStripMenuItem1.PerformClick()
             Assert.Null(Row(f, "E"))
             Assert.Equal("6 7 9", LogModes("E"))
