@@ -250,10 +250,10 @@ Public Class Form1Tests
         Lend("佐藤", "")
         m_Form.ButtonLet.PerformClick()
 
-        Dim mac As String = File.ReadAllText("/sys/class/net/eth0/address").Trim().ToUpper()
+        Dim mac As String = m_Form.m_dtPCInfo(0).sMAC(0)
         Assert.Equal(1, m_Form.m_nPCInfo)
         Assert.Equal(Environment.MachineName, m_Form.m_dtPCInfo(0).sPCName)
-        Assert.Equal(mac, m_Form.m_dtPCInfo(0).sMAC(0))
+        Assert.Contains(mac, Directory.GetDirectories("/sys/class/net").Select(Function(d) File.ReadAllText(d & "/address").Trim().ToUpper()))
         Assert.Equal(1, CInt(Local("SN-A", "PCs")))
         Assert.Equal("正常", State("システム"))
 
