@@ -579,7 +579,7 @@ Partial Public Class Form1
         For i As Integer = 0 To m_nPCInfo - 1
             If m_dtPCInfo(i).bAllow Then nOK += 1
         Next
-        If DB_Execute("UPDATE USBData SET [PCs]=?,[LastDate]=? WHERE [ID]=?", nOK, Now, m_SelectUSBID) Then DB_Log(2)
+        If DB_Execute("UPDATE USBData SET [PCs]=?,[LastDate]=? WHERE [ID]=?", nOK, Now, m_SelectUSBID) Then DB_Log(5)
         Return True
     End Function
 
@@ -599,7 +599,7 @@ Partial Public Class Form1
             g_Log.Print(0, " *Form1::ReturnUSB() {0} {1}", strDrive, ex.Message)
         End Try
         If DB_SetUserName2(m_SelectUSBID, "", g_strUSBStart, g_strUSBEnd) Then
-            If DB_Execute("UPDATE USBData SET [PCs]=0,[LastDate]=? WHERE [ID]=?", Now, m_SelectUSBID) Then DB_Log(2)
+            If DB_Execute("UPDATE USBData SET [PCs]=0,[LastDate]=? WHERE [ID]=?", Now, m_SelectUSBID) Then DB_Log(3)
         End If
     End Sub
 

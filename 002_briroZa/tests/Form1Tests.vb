@@ -82,6 +82,22 @@ Public Class Form1Tests
         Return Field(id, col, Path.Combine(g_DataPath, "Data", INFO_DB))
     End Function
 
+    ''' <summary>The UpMode codes of the memory's history rows (FormC), in the order written.</summary>
+    Private Function Modes(ByVal id As String) As String
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, Path.Combine(g_DataPath, "Data", INFO_DB)))
+        Dim rs As New ADODB.Recordset
+        rs.Open("SELECT [UpMode] FROM LogData WHERE [ID]='" & id & "'", cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+        Dim list As New List(Of String)
+        Do Until rs.EOF
+            list.Add(rs.Fields(0).Value.ToString)
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+        Return String.Join(" ", list)
+    End Function
+
     Private Function Open(Optional ByVal drive As String = Nothing) As Form1
         m_Form = New Form1
         m_Form.Show()
@@ -296,6 +312,8 @@ Public Class Form1Tests
         Assert.Equal("", Local("SN-A", "User"))
         Assert.Equal(0, CInt(Local("SN-A", "PCs")))
         Assert.Equal(0, m_Form.m_nPCInfo)
+        ' ＰＣ許可, then the return: clearing the user (許可) and the return itself (返却).
+        Assert.EndsWith("5 2 3", Modes("SN-A"))
 
         Assert.Same(m_Form.ContextMenuStrip1, m_Form.ListView3.ContextMenuStrip)
         Answer(Of Form4)(Sub(f)

@@ -103,7 +103,7 @@ Public Class Form2Tests
     End Function
 
     Private Function LogModes(ByVal id As String) As String
-        Return String.Join(" ", Query(String.Format("SELECT [UpMode] From LogData WHERE [ID]='{0}' Order By [UpDate]", id)))
+        Return String.Join(" ", Query(String.Format("SELECT [UpMode] From LogData WHERE [ID]='{0}'", id)))
     End Function
 #End Region
 
