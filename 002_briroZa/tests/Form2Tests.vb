@@ -375,7 +375,7 @@ Public Class Form2Tests
     Public Sub Job7_CloseSavesListsToTheShareAndReleasesTheLock()
         SeedStates()
         Dim f As Form2 = Open()
-        SelectRow(f, "F")
+        SelectRow(f, "E")
         f.使用停止SToolStripMenuItem.PerformClick()
         f.Close()
 
@@ -383,13 +383,14 @@ Public Class Form2Tests
             Assert.True(File.Exists(EnvFile(name)), name)
         Next
         Assert.False(File.Exists(EnvFile("info.lok")))
-        ' Only a user, not halted, not invalid, with the encryption function (1 or 3); B is halted.
+        ' Only a user, not halted, not invalid, with the encryption function (1 or 3): B is halted, E
+        ' has no user, F has the authentication function alone.
         Assert.Equal({"00000000", "C", "D"}, Query("SELECT [Key] From USBList Order By [Key]", EnvFile("Setting.lst")))
-        Assert.Equal({"00000000", "C"}, Query("SELECT [Key] From UserList Order By [Key]", EnvFile("Setting2.lst")))
+        Assert.Equal({"00000000", "C", "F"}, Query("SELECT [Key] From UserList Order By [Key]", EnvFile("Setting2.lst")))
 
         f = Open()
         Try
-            Assert.Equal(Color.NavajoWhite, Row(f, "F").BackColor)
+            Assert.Equal(Color.NavajoWhite, Row(f, "E").BackColor)
         Finally
             f.Close()
         End Try
