@@ -351,7 +351,7 @@ Public Class Form3
             ListView1.Items.RemoveAt(m_iSelectItem)
             ' After removal the list has one item fewer, so idx + 1 is still a valid position
             ' whenever the row was not the last.
-            ListView1.Items.Insert(idx, Item)
+            ListView1.Items.Insert(idx + 1, Item)
     End Sub
 
 

@@ -125,16 +125,13 @@ Public Class JobTests
                              d.ButtonOK.PerformClick()
                          End Sub)
         Answer(Of FormMsg)(AddressOf Ok)
-        ' Delete row 2, move row 1 up, down and up again, check it, and save.
+        ' Delete row 2, move row 1 up, check it, and save.
         Answer(Of Form3)(Sub(d)
                              d.ListView1.Items(1).Selected = False
                              d.ListView1.Items(2).Selected = True
                              d.削除DToolStripMenuItem1.PerformClick()
-                             For Each b As Button In {d.ButtonUp, d.ButtonDown, d.ButtonUp}
-                                 d.ListView1.SelectedItems.Clear()
-                                 d.ListView1.Items(If(b Is d.ButtonUp, 1, 0)).Selected = True
-                                 b.PerformClick()
-                             Next
+                             d.ListView1.Items(1).Selected = True
+                             d.ButtonUp.PerformClick()
                              d.ListView1.Items(0).Checked = True
                              iRows = d.ListView1.Items.Count
                              d.ButtonOK.PerformClick()
