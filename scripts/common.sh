@@ -12,6 +12,7 @@ setup() {
     local missing=()
     command -v mono >/dev/null || missing+=(mono-devel)
     command -v csharp >/dev/null || missing+=(mono-csharp-shell)
+    command -v gcc >/dev/null || missing+=(gcc)
     command -v Xvfb >/dev/null || missing+=(xvfb)
     command -v xauth >/dev/null || missing+=(xauth)
     [ -d /usr/share/fonts/opentype/ipafont-gothic ] || missing+=(fonts-ipafont-gothic)

@@ -80,7 +80,7 @@ Public Class Form1
         Dim strVerS As String = ""
         Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\STUD\wbWorkSS\Control", False)
         If IsNothing(regKey) = False Then
-            strVerS = DirectCast(regKey.GetValue("Version"), String)
+            strVerS = DirectCast(regKey.GetValue("Version", ""), String)
             regKey.Close()
         End If
         strVerS = strVerS.Trim()

@@ -175,7 +175,7 @@ Public Class Form1Tests
         Dim moved As String = Path.Combine(m_appPath, missing + ".away")
         If missing = "Version" Then
             Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\STUD\wbWorkSS\Control")
-                key.SetValue("Version", "")
+                key.DeleteValue("Version")
             End Using
         Else
             File.Move(Path.Combine(m_appPath, missing), moved)
