@@ -29,10 +29,6 @@ Public Class Form1Tests
     End Sub
 
 #Region "helpers"
-    Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
-        Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
-    End Function
-
     Private Sub Setting(ParamArray system() As String)
         Directory.CreateDirectory(Path.GetDirectoryName(EnvFile("Setting.ini")))
         File.WriteAllText(EnvFile("Setting.ini"), "[System]" & vbLf & String.Join(vbLf, system) & vbLf)

@@ -26,10 +26,6 @@ Public Class Form2Tests
     End Sub
 
 #Region "helpers"
-    Private Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
-        Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
-    End Function
-
     ''' <summary>Writes memories into a share's Info5.dat: ID, Num, User, Halt, Invalid, UseDateE, Func.</summary>
     Private Sub Seed(ByVal share As String, ParamArray rows()() As Object)
         Directory.CreateDirectory(Path.GetDirectoryName(EnvFile(INFO_DB, share)))

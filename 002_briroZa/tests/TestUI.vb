@@ -57,6 +57,11 @@ Friend Module TestUI
         Return "/tmp/" & Share & "/Env/"
     End Function
 
+    ''' <summary>A file in the Env folder of the test's share, or of another share.</summary>
+    Public Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
+        Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
+    End Function
+
     Public Function Ini(strFile As String, strSection As String, strKey As String) As String
         Dim sb As New Text.StringBuilder(1024)
         GetPrivateProfileString(strSection, strKey, "", sb, sb.Capacity, strFile)
