@@ -270,13 +270,7 @@ Namespace ADODB
 
         Default Public ReadOnly Property Item(ByVal Index As Object) As Parameter
             Get
-                If TypeOf Index Is String Then
-                    Dim p As Parameter = m_List.Find(Function(x) String.Compare(x.Name, CStr(Index), True) = 0)
-                    If p IsNot Nothing Then Return p
-                ElseIf CInt(Index) >= 0 AndAlso CInt(Index) < m_List.Count Then
-                    Return m_List(CInt(Index))
-                End If
-                Throw Fail("Item cannot be found in the collection corresponding to the requested name or ordinal.")
+                Return FindItem(m_List, Index, Function(x) x.Name)
             End Get
         End Property
 

@@ -136,13 +136,7 @@ Namespace ADOX
         ''' <summary>A column by name or by ordinal.</summary>
         Default Public ReadOnly Property Item(ByVal Index As Object) As Column
             Get
-                If TypeOf Index Is String Then
-                    Dim col As Column = m_List.Find(Function(c) String.Compare(c.Name, CStr(Index), True) = 0)
-                    If col IsNot Nothing Then Return col
-                ElseIf CInt(Index) >= 0 AndAlso CInt(Index) < m_List.Count Then
-                    Return m_List(CInt(Index))
-                End If
-                Throw ADODB.JetSql.Fail("Item cannot be found in the collection corresponding to the requested name or ordinal.")
+                Return ADODB.JetSql.FindItem(m_List, Index, Function(c) c.Name)
             End Get
         End Property
 

@@ -14,6 +14,17 @@ Namespace ADODB
         ' Dates are kept as text in this form, so that they compare and sort as dates.
         Friend Const DATE_FORMAT As String = "yyyy-MM-dd HH:mm:ss"
 
+        ''' <summary>An item of a collection by name (ignoring case) or by ordinal, as ADO looks it up.</summary>
+        Friend Function FindItem(Of T As Class)(ByVal list As List(Of T), ByVal index As Object, ByVal getName As Func(Of T, String)) As T
+            If TypeOf index Is String Then
+                Dim item As T = list.Find(Function(x) String.Compare(getName(x), CStr(index), True) = 0)
+                If item IsNot Nothing Then Return item
+            ElseIf CInt(index) >= 0 AndAlso CInt(index) < list.Count Then
+                Return list(CInt(index))
+            End If
+            Throw Fail("Item cannot be found in the collection corresponding to the requested name or ordinal.")
+        End Function
+
         Friend Function Fail(ByVal message As String, Optional ByVal inner As Exception = Nothing) As Exception
             ' SQLite's messages run over two lines; Jet's are one.
             Return New COMException(message.Replace(vbCr, "").Replace(vbLf, ": "), inner)
