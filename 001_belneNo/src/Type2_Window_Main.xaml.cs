@@ -1345,6 +1345,8 @@ namespace belneNo
                     // After a successful password change, the folder is taken again from
                     // MountDrive rather than the old path.
                     dataFolder = CCommon.g_CryptFile.MountDrive;
+                    _watcher.Path = CCommon.g_CryptFile.MountDrive.Substring(0,3);
+                    _watcher.EnableRaisingEvents = true;
                     m_bDataUsed = true;
                     List_Refresh();
                 }

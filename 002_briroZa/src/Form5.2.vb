@@ -9,6 +9,7 @@ Partial Public Class Form5
     Private m_strCondition2 As String = ""      '// 使用者
     Private m_strCondition3 As String = ""      '// コンピューター名
     Private m_strCondition4 As String = ""      '// 操作 (LogData.DataType の一覧 "1,2")
+    Private m_strCondition5 As String = ""      '// グループ (LogData.Location, "" は全て)
 #End Region
 
     ''' <summary>
@@ -22,6 +23,12 @@ Partial Public Class Form5
         f.m_strCondition2 = m_strCondition2
         f.m_strCondition3 = m_strCondition3
         f.m_strCondition4 = m_strCondition4
+        ' グループ: 全て, then the locations whose logs CollectLog reads; the previous choice selected.
+        f.CmbGroup.Items.Add("")
+        For Each loc As _Location In LogLocations()
+            f.CmbGroup.Items.Add(loc.m_strLocation)
+        Next
+        f.CmbGroup.SelectedIndex = Math.Max(0, f.CmbGroup.Items.IndexOf(m_strCondition5))
         If f.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
         m_strStart = f.m_strStart
         m_strEnd = f.m_strEnd
@@ -29,6 +36,7 @@ Partial Public Class Form5
         m_strCondition2 = f.m_strCondition2
         m_strCondition3 = f.m_strCondition3
         m_strCondition4 = f.m_strCondition4
+        m_strCondition5 = f.CmbGroup.Text
 
         Me.Cursor = Cursors.WaitCursor
         Call CollectLog()
@@ -57,6 +65,10 @@ Partial Public Class Form5
                 values.Add("%" & cond(i + 1) & "%")
             End If
         Next
+        If m_strCondition5 <> "" Then
+            strSQL &= " AND [Location] = ?"
+            values.Add(m_strCondition5)
+        End If
         strSQL &= " Order By [DateTime] DESC"
 
         Dim kinds() As String = {"USB認証", "USBメモリ使用", "ファイル操作", "システム通知"}

@@ -16,10 +16,8 @@ Module Module3
     Public Const LOG_FILE As Integer = 2        '// ファイル操作 (C)
     Public Const LOG_SYSTEM As Integer = 3      '// システム通知 (D)
 
-    '=== 使用記録の収集 ===================================================================================
-    Public Sub CollectLog()
-
-        '// 収集先: 自グループと、参照先のうち検索対象 (Select) にチェックのあるもの
+    '// 収集先: 自グループと、参照先のうち検索対象 (Select) にチェックのあるもの
+    Public Function LogLocations() As List(Of _Location)
         Dim locations As New List(Of _Location)
         Dim loc As _Location
         loc.m_strLocation = MY_GROUP
@@ -47,6 +45,11 @@ Module Module3
                 g_Log.Print(LL_ERR, " *CollectLog() LocationData {0}", ex.Message)
             End Try
         End If
+        Return locations
+    End Function
+
+    '=== 使用記録の収集 ===================================================================================
+    Public Sub CollectLog()
 
         Dim cn As New ADODB.Connection
         Try
@@ -57,7 +60,7 @@ Module Module3
             Exit Sub
         End Try
 
-        For Each loc In locations
+        For Each loc As _Location In LogLocations()
             Dim strLogDir As String = String.Format("\\{0}\{1}\Log", loc.m_strServerName, loc.m_strShareName)
             If loc.m_strServerName = "" OrElse Not Directory.Exists(strLogDir) Then Continue For
             For Each strHostDir As String In Directory.GetDirectories(strLogDir)

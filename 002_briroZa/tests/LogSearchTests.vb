@@ -35,7 +35,8 @@ Public Class LogSearchTests
 
     ''' <summary>Searches through the menu and Form6; returns "kind|op|pc|user|usb|file|group" rows.</summary>
     Private Shared Function Search(f As Form5, Optional strOps As String = "0123", Optional iFrom As Integer = 60, Optional iTo As Integer = 0,
-                                   Optional strFile As String = "", Optional strUser As String = "", Optional strPC As String = "") As List(Of String)
+                                   Optional strFile As String = "", Optional strUser As String = "", Optional strPC As String = "",
+                                   Optional strGroup As String = "") As List(Of String)
         Answer(Of Form6)(Sub(d)
                              Application.DoEvents()
                              d.DTStart.Value = Today.AddDays(-iFrom)
@@ -47,6 +48,7 @@ Public Class LogSearchTests
                              d.TxtFile.Text = strFile
                              d.TxtUser.Text = strUser
                              d.TxtPC.Text = strPC
+                             d.CmbGroup.SelectedItem = strGroup
                              d.ButtonOK.PerformClick()
                          End Sub)
         f.使用記録の検索SToolStripMenuItem.PerformClick()
@@ -135,6 +137,13 @@ Public Class LogSearchTests
         SameRows({"ファイル操作|作成|PC-A|taro|KEY-A|F:\old-report.txt|自グループ"}, Search(f, strFile:="REPORT"))
         Assert.Equal(2, Search(f, strUser:="hana").Count)
         Assert.Equal(3, Search(f, strPC:="pc-a").Count)
+        ' グループ: a checked reference location's log of the same PC is left out of 自グループ's rows.
+        Dim strOwn As String = Share
+        NewShare(False)
+        NewCommand(g_cnRef, "INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES ('営業部','tmp',?,True,0)", Share).Execute()
+        WriteLog(Share, "PC-A", "V202601011200", True, L(0, 3, "D", "ref"))
+        g_ShareName = strOwn
+        Assert.Equal(3, Search(f, strPC:="pc-a", strGroup:=MY_GROUP).Count)
 
         ' Form6 comes back with the previous conditions. An end before the start, and no operation
         ' box, keep it open; Cancel leaves the list.
@@ -142,7 +151,7 @@ Public Class LogSearchTests
         Dim strPrev As String = ""
         Answer(Of Form6)(Sub(d)
                              Application.DoEvents()
-                             strPrev = d.TxtPC.Text
+                             strPrev = d.TxtPC.Text & "|" & d.CmbGroup.Text & "|" & String.Join(",", d.CmbGroup.Items.Cast(Of String))
                              d.DTStart.Value = Today
                              d.DTEnd.Value = Today.AddDays(-1)
                              d.ButtonOK.PerformClick()
@@ -158,7 +167,7 @@ Public Class LogSearchTests
                          End Sub)
         f.使用記録の検索SToolStripMenuItem.PerformClick()
         Done()
-        Assert.Equal("pc-a", strPrev)
+        Assert.Equal("pc-a|自グループ|,自グループ,営業部", strPrev)
         Assert.True(bOpen)
         Assert.Equal("操作 が選択されていません。", Messages(0))
         Assert.Equal(3, f.ListViewLog.Items.Count)

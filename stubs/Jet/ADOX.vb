@@ -13,7 +13,6 @@ Namespace ADOX
     End Enum
 
     Public Enum ColumnAttributesEnum
-        adColFixed = 1
         adColNullable = 2
     End Enum
 

@@ -71,15 +71,14 @@ Public Class SWbemServices
                     For Each strDir As String In Directory.GetDirectories("/sys/class/net")
                         Dim strMAC As String = ReadSys(strDir & "/address").ToUpper
                         If strMAC = "" OrElse strMAC = "00:00:00:00:00:00" Then Continue For
-                        items.Add(New Win32_NetworkAdapterConfiguration With {.Description = Path.GetFileName(strDir), .MACAddress = strMAC, .IPEnabled = (ReadSys(strDir & "/operstate") <> "down")})
+                        items.Add(New Win32_NetworkAdapterConfiguration With {.MACAddress = strMAC, .IPEnabled = (ReadSys(strDir & "/operstate") <> "down")})
                     Next
                 End If
             Case "win32_useraccount"
                 For Each strLine As String In ReadLines("/etc/passwd")
                     Dim token() As String = strLine.Split(":"c)
-                    If token.Length > 1 Then items.Add(New Win32_UserAccount With {.Name = token(0), .Domain = Environment.MachineName, .SID = ""})
+                    If token.Length > 1 Then items.Add(New Win32_UserAccount With {.Name = token(0), .SID = ""})
                 Next
-            Case "win32_diskpartition", "win32_logicaldisk"
             Case Else
                 Throw New ArgumentException("WMI class not served: " & strClass)
         End Select
@@ -121,12 +120,6 @@ Public Class SWbemObjectSet
     Friend Sub New(ByVal items As List(Of Object))
         m_items = items
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return m_items.Count
-        End Get
-    End Property
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return m_items.GetEnumerator()
@@ -221,13 +214,11 @@ Public Class Win32_BIOS
 End Class
 
 Public Class Win32_NetworkAdapterConfiguration
-    Public Property Description As String
     Public Property MACAddress As String
     Public Property IPEnabled As Boolean
 End Class
 
 Public Class Win32_UserAccount
     Public Property Name As String
-    Public Property Domain As String
     Public Property SID As String
 End Class

@@ -230,13 +230,3 @@ int PostMessage(void *wnd, unsigned msg, void *wparam, void *lparam) {
     (void)wnd; (void)msg; (void)wparam; (void)lparam;
     return 0;
 }
-
-/* The names Windows exports for the ANSI forms. */
-unsigned GetPrivateProfileStringA(const char *s, const char *k, const char *d, char *b, unsigned n,
-                                  const char *f) { return GetPrivateProfileString(s, k, d, b, n, f); }
-int WritePrivateProfileStringA(const char *s, const char *k, const char *v, const char *f) {
-    return WritePrivateProfileString(s, k, v, f);
-}
-int GetVersionExA(OSVERSIONINFOEXA *info) { return GetVersionEx(info); }
-void *FindWindowA(const char *cls, const char *title) { return FindWindow(cls, title); }
-int PostMessageA(void *w, unsigned m, void *wp, void *lp) { return PostMessage(w, m, wp, lp); }
