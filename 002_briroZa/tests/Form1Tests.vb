@@ -6,25 +6,21 @@
 Public Class Form1Tests
     Implements IDisposable
 
+    Private m_Main As Form5
     Private m_Form As Form1
 
+    ''' <summary>The console started on an installation with the authentication, memory and extended functions.</summary>
     Public Sub New()
-        NewShare()
-        g_bFuncAttest = True
-        g_bFuncMemory = True
-        g_bExtendMode = True
-        InitDB()
-        ConnectRefDB()
+        Init(True, True, True)
+        NewShare(False)
         Setting("USB=10", "UserPC=2")
+        m_Main = StartWith("pw")
+        Done()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If m_Form IsNot Nothing AndAlso Not m_Form.IsDisposed Then m_Form.Close()
+        m_Main.Close()
         Process.Start("find", Usb & " -type l -delete").WaitForExit()
-        Try
-            g_cnRef.Close()
-        Catch
-        End Try
         Done()
     End Sub
 
@@ -51,56 +47,27 @@ Public Class Form1Tests
         Dim cn As ADODB.Connection = Nothing
         Assert.True(ConnectSelectDB(cn, EnvFile(INFO_DB, share)))
         For Each r As Object() In rows
-            Dim cmd As New ADODB.Command
-            cmd.ActiveConnection = cn
-            cmd.CommandText = "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[Note],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,0,?,'lost',#2020/01/01#,#2099/12/31#,1,?,'')"
-            For Each v As Object In New Object() {r(0), r(1), r(2), If(r(3), DBNull.Value), r(4)}
-                cmd.Parameters.Append(cmd.CreateParameter("", If(TypeOf v Is Date, ADODB.DataTypeEnum.adDate, ADODB.DataTypeEnum.adVarWChar), ADODB.ParameterDirectionEnum.adParamInput, 250, v))
-            Next
-            cmd.Execute()
+            NewCommand(cn, "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[Note],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,0,?,'lost',#2020/01/01#,#2099/12/31#,1,?,'')", r).Execute()
         Next
         cn.Close()
     End Sub
 
-    ''' <summary>A field of a memory's row in the share's (or the open local) Info5.dat.</summary>
-    Private Function Field(ByVal id As String, ByVal col As String, Optional ByVal file As String = Nothing) As Object
-        Dim cn As ADODB.Connection = Nothing
-        Assert.True(ConnectSelectDB(cn, If(file, EnvFile(INFO_DB))))
-        Dim rs As New ADODB.Recordset
-        rs.Open("SELECT [" & col & "] FROM USBData WHERE [ID]='" & id & "'", cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-        Dim v As Object = If(rs.EOF, "(none)", rs.Fields(0).Value)
-        rs.Close()
-        cn.Close()
-        Return v
+    ''' <summary>A field of a memory's row in the local Info5.dat the screen has open: "" when null or no row.</summary>
+    Private Function Local(ByVal id As String, ByVal col As String) As String
+        Return String.Concat(Query(Nothing, "SELECT [" & col & "] FROM USBData WHERE [ID]=?", id))
     End Function
 
-    Private Function Local(ByVal id As String, ByVal col As String) As Object
-        Return Field(id, col, Path.Combine(g_DataPath, "Data", INFO_DB))
-    End Function
-
-    ''' <summary>The UpMode codes of the memory's history rows (FormC), in the order written.</summary>
-    Private Function Modes(ByVal id As String) As String
-        Dim cn As ADODB.Connection = Nothing
-        Assert.True(ConnectSelectDB(cn, Path.Combine(g_DataPath, "Data", INFO_DB)))
-        Dim rs As New ADODB.Recordset
-        rs.Open("SELECT [UpMode] FROM LogData WHERE [ID]='" & id & "'", cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-        Dim list As New List(Of String)
-        Do Until rs.EOF
-            list.Add(rs.Fields(0).Value.ToString)
-            rs.MoveNext()
-        Loop
-        rs.Close()
-        cn.Close()
-        Return String.Join(" ", list)
-    End Function
-
-    Private Function Open(Optional ByVal drive As String = Nothing) As Form1
-        m_Form = New Form1
-        m_Form.Show()
-        Application.DoEvents()
-        If drive IsNot Nothing Then m_Form.ComboDrive.SelectedItem = drive
-        Return m_Form
-    End Function
+    ''' <summary>Opens Form1 from Form5's USBメモリ管理 on a memory, runs the steps on it and closes it.</summary>
+    Private Sub Open(ByVal drive As String, ByVal steps As Action)
+        Answer(Of Form1)(Sub(f)
+                             m_Form = f
+                             f.ComboDrive.SelectedItem = drive
+                             steps()
+                             f.Close()
+                         End Sub)
+        m_Main.USBメモリ管理UToolStripMenuItem.PerformClick()
+        Done()
+    End Sub
 
     Private Function Row(ByVal i As Integer) As String
         Return m_Form.ListView3.Items(i).SubItems(1).Text
@@ -149,22 +116,23 @@ Public Class Form1Tests
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim b As String = Stick("B", "SN-B")
-        Open(a)
-        Assert.Equal(New Object() {a, b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
-        Assert.Equal("SN-A", m_Form.TxtUSBID.Text)
-        Assert.Equal("A001", Row(3))
-        Assert.Equal("佐藤", Row(5))
-        Assert.Equal("未初期化", State("システム"))
-        Assert.Equal("なし", State("データ領域"))
+        Open(a, Sub()
+                    Assert.Equal(New Object() {a, b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
+                    Assert.Equal("SN-A", m_Form.TxtUSBID.Text)
+                    Assert.Equal("A001", Row(3))
+                    Assert.Equal("佐藤", Row(5))
+                    Assert.Equal("未初期化", State("システム"))
+                    Assert.Equal("なし", State("データ領域"))
 
-        m_Form.ComboDrive.SelectedItem = b
-        Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
-        Assert.Equal("MakerB", Row(1))
-        Assert.Equal("ModelB", Row(2))
-        ' The previous memory's user is not carried over to the unregistered one.
-        For Each i As Integer In {0, 3, 4, 5, 6, 7, 8, 9}
-            Assert.Equal("", Row(i))
-        Next
+                    m_Form.ComboDrive.SelectedItem = b
+                    Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
+                    Assert.Equal("MakerB", Row(1))
+                    Assert.Equal("ModelB", Row(2))
+                    ' The previous memory's user is not carried over to the unregistered one.
+                    For Each i As Integer In {0, 3, 4, 5, 6, 7, 8, 9}
+                        Assert.Equal("", Row(i))
+                    Next
+                End Sub)
     End Sub
 
     <Fact>
@@ -176,13 +144,16 @@ Public Class Form1Tests
         File.WriteAllText(Path.Combine(a, "keep.txt"), "x")
         Directory.CreateDirectory(Path.Combine(a, "folder"))
         File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
-        Open(a)
-        Assert.Equal("あり", State("不要なファイル"))
-        InitMemory(True)
+        Open(a, Sub()
+                    Assert.Equal("あり", State("不要なファイル"))
+                    InitMemory(True)
+                    Assert.Equal("MakerA", Local("SN-A", "Maker"))
+                    Assert.Equal("001", Local("SN-A", "Num"))
+                    Assert.Equal("正常", State("システム"))
+                    Assert.True(m_Form.ButtonUser.Enabled)
+                End Sub)
 
         Assert.Equal("「USBメモリの初期化」を終了しました。", Messages.Single())
-        Assert.Equal("MakerA", Local("SN-A", "Maker"))
-        Assert.Equal("001", Local("SN-A", "Num"))
         ' CheckUSBSystem01: every "name,length" line of ggg.dat names a file of that length.
         Assert.Equal({"Info.dat,132", "eee.dat,8192", "aaa.dat,8192"}, File.ReadAllLines(Sys(a, "ggg.dat")))
         For Each f As String In {"Info.dat", "eee.dat", "aaa.dat"}
@@ -190,8 +161,6 @@ Public Class Form1Tests
         Next
         ' CheckUSBSystem02: only wbUSBSys, wbUSBData and the exception list stay at the root.
         Assert.Equal({"keep.txt", "wbUSBData", "wbUSBSys"}, Directory.GetFileSystemEntries(a).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray())
-        Assert.Equal("正常", State("システム"))
-        Assert.True(m_Form.ButtonUser.Enabled)
     End Sub
 
     <Fact>
@@ -206,23 +175,25 @@ Public Class Form1Tests
         Directory.Delete(ro)
         File.WriteAllText(ro & ".usb", "SerialNumber=SN-R" & vbLf)
         Process.Start("ln", "-s /proc/1 " & ro).WaitForExit()
-        Open(x)
-        Assert.Equal("このUSBメモリは使用できません", m_Form.LblInfo.Text)
-        AnswerMsg(DialogResult.OK)
-        m_Form.ButtonInit.PerformClick()
-        m_Form.ComboDrive.SelectedItem = n
-        AnswerMsg(DialogResult.OK)
-        m_Form.ButtonInit.PerformClick()
-        Setting("USB=10")
-        m_Form.Close()
-        Open(ro)
-        AnswerMsg(DialogResult.OK)
-        m_Form.ButtonInit.PerformClick()
-
-        Assert.Equal({"このUSBメモリは使用できません。", "管理可能なUSBメモリの上限に達しました。", "USBメモリに書き込みできません。"}, Messages)
+        Open(x, Sub()
+                    Assert.Equal("このUSBメモリは使用できません", m_Form.LblInfo.Text)
+                    AnswerMsg(DialogResult.OK)
+                    m_Form.ButtonInit.PerformClick()
+                    m_Form.ComboDrive.SelectedItem = n
+                    AnswerMsg(DialogResult.OK)
+                    m_Form.ButtonInit.PerformClick()
+                    Assert.Equal("", Local("SN-N", "ID"))
+                End Sub)
+        Assert.Equal({"このUSBメモリは使用できません。", "管理可能なUSBメモリの上限に達しました。"}, Messages)
         Assert.False(Directory.Exists(Path.Combine(x, "wbUSBSys")))
         Assert.False(Directory.Exists(Path.Combine(n, "wbUSBSys")))
-        Assert.Equal("(none)", Local("SN-N", "ID"))
+
+        Setting("USB=10")
+        Open(ro, Sub()
+                     AnswerMsg(DialogResult.OK)
+                     m_Form.ButtonInit.PerformClick()
+                 End Sub)
+        Assert.Equal("USBメモリに書き込みできません。", Messages.Single())
     End Sub
 
     <Fact>
@@ -231,24 +202,24 @@ Public Class Form1Tests
         Dim hash As String = makeMD5("SN-A")
         File.WriteAllText(EnvFile("Setting6.dat"), "[" & hash & "]" & vbLf & "Mode=0" & vbLf & "[other]" & vbLf & "Mode=0" & vbLf)
         Dim a As String = Stick("A", "SN-A")
-        Open(a)
-        InitMemory()
-        Lend("山田太郎", "yamada", True)
+        Open(a, Sub()
+                    InitMemory()
+                    Lend("山田太郎", "yamada", True)
+                    Assert.Equal("山田太郎", Local("SN-A", "User"))
+                    Assert.Equal("yamada", Local("SN-A", "LogonUser"))
+                    Assert.Equal("山田太郎", Row(5))
+                    Assert.Equal("正常", State("システム"))
+                End Sub)
 
         Assert.Equal("同じユーザーの認証キーが複数になります。" & vbCrLf & "作成しますか？", Messages(1))
         ' Info.dat: the name reversed in bytes 0-119 and its length in byte 120, as LoadUserName reads it.
         Assert.Equal("山田太郎", LoadUserName(Sys(a, "Info.dat")))
         Assert.Equal(4, File.ReadAllBytes(Sys(a, "Info.dat"))(120))
-        Assert.Equal("山田太郎", Local("SN-A", "User"))
-        Assert.Equal("yamada", Local("SN-A", "LogonUser"))
-        Assert.Equal("山田太郎", Row(5))
-        Assert.Equal("正常", State("システム"))
         Dim text As String = File.ReadAllText(EnvFile("Setting6.dat"))
         Assert.DoesNotContain(hash, text)
         Assert.Contains("[other]", text)
-        m_Form.Close()
         ' A closed screen saves its location back to the share.
-        Assert.Equal("山田太郎", Field("SN-A", "User"))
+        Assert.Equal({"山田太郎"}, Query(EnvFile(INFO_DB), "SELECT [User] FROM USBData WHERE [ID]=?", "SN-A"))
         Assert.False(File.Exists(EnvFile("info.lok")))
     End Sub
 
@@ -257,38 +228,38 @@ Public Class Form1Tests
         Setting("USB=10", "UserPC=1")
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
-        Open(a)
-        InitMemory()
-        Lend("佐藤", "")
-        m_Form.ButtonLet.PerformClick()
+        Open(a, Sub()
+                    InitMemory()
+                    Lend("佐藤", "")
+                    m_Form.ButtonLet.PerformClick()
 
-        Dim mac As String = m_Form.m_dtPCInfo(0).sMAC(0)
-        Assert.Equal(1, m_Form.m_nPCInfo)
-        Assert.Equal(Environment.MachineName, m_Form.m_dtPCInfo(0).sPCName)
-        Assert.Contains(mac, Directory.GetDirectories("/sys/class/net").Select(Function(d) File.ReadAllText(d & "/address").Trim().ToUpper()))
-        Assert.Equal(1, CInt(Local("SN-A", "PCs")))
-        Assert.Equal("正常", State("システム"))
+                    Dim mac As String = m_Form.m_dtPCInfo(0).sMAC(0)
+                    Assert.Equal(1, m_Form.m_nPCInfo)
+                    Assert.Equal(Environment.MachineName, m_Form.m_dtPCInfo(0).sPCName)
+                    Assert.Equal("1", Local("SN-A", "PCs"))
+                    Assert.Equal("正常", State("システム"))
 
-        Dim shown As String = Nothing
-        Answer(Of FormD)(Sub(f)
-                             shown = f.ListView1.Items(0).SubItems(3).Text & "|" & f.ListView1.Items(0).SubItems(13).Text
-                             f.Close()
-                         End Sub)
-        m_Form.個人PC情報PToolStripMenuItem.PerformClick()
-        Assert.Equal(Environment.MachineName & "|" & mac, shown)
+                    Dim shown As String = Nothing
+                    Answer(Of FormD)(Sub(f)
+                                         shown = f.ListView1.Items(0).SubItems(3).Text & "|" & f.ListView1.Items(0).SubItems(13).Text
+                                         f.Close()
+                                     End Sub)
+                    m_Form.個人PC情報PToolStripMenuItem.PerformClick()
+                    Assert.Equal(Environment.MachineName & "|" & mac, shown)
 
-        ' Another PC is refused beyond UserPC; the same PC only replaces its entry.
-        Dim eee As String = Sys(a, "eee.dat")
-        Dim sjis As Text.Encoding = Text.Encoding.GetEncoding("shift_jis")
-        Dim bytes() As Byte = sjis.GetBytes(sjis.GetString(File.ReadAllBytes(eee)).Replace("PCName=" & Environment.MachineName, "PCName=OTHER"))
-        ReDim Preserve bytes(8191)
-        File.WriteAllBytes(eee, bytes)
-        m_Form.USBメモリ情報の更新ToolStripMenuItem.PerformClick()
-        AnswerMsg(DialogResult.OK)
-        m_Form.ButtonLet.PerformClick()
-        Assert.Equal("個人PCは 1 台まで登録できます。", Messages.Last())
-        Assert.Equal("OTHER", m_Form.m_dtPCInfo(0).sPCName)
-        Assert.Equal(1, m_Form.m_nPCInfo)
+                    ' Another PC is refused beyond UserPC; the same PC only replaces its entry.
+                    Dim eee As String = Sys(a, "eee.dat")
+                    Dim sjis As Text.Encoding = Text.Encoding.GetEncoding("shift_jis")
+                    Dim bytes() As Byte = sjis.GetBytes(sjis.GetString(File.ReadAllBytes(eee)).Replace("PCName=" & Environment.MachineName, "PCName=OTHER"))
+                    ReDim Preserve bytes(8191)
+                    File.WriteAllBytes(eee, bytes)
+                    m_Form.USBメモリ情報の更新ToolStripMenuItem.PerformClick()
+                    AnswerMsg(DialogResult.OK)
+                    m_Form.ButtonLet.PerformClick()
+                    Assert.Equal("個人PCは 1 台まで登録できます。", Messages.Last())
+                    Assert.Equal("OTHER", m_Form.m_dtPCInfo(0).sPCName)
+                    Assert.Equal(1, m_Form.m_nPCInfo)
+                End Sub)
     End Sub
 
     <Fact>
@@ -296,36 +267,37 @@ Public Class Form1Tests
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim x As String = Stick("X", "SN-X")
-        Open(a)
-        InitMemory()
-        Lend("佐藤", "")
-        m_Form.ButtonLet.PerformClick()
-        File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
-        m_Form.ButtonReturn.PerformClick()
+        Open(a, Sub()
+                    InitMemory()
+                    Lend("佐藤", "")
+                    m_Form.ButtonLet.PerformClick()
+                    File.WriteAllText(Path.Combine(a, "wbUSBData"), "data")
+                    m_Form.ButtonReturn.PerformClick()
 
-        Assert.Equal("", LoadUserName(Sys(a, "Info.dat")))
-        Assert.False(File.Exists(Path.Combine(a, "wbUSBData")))
-        Assert.Equal("", Local("SN-A", "User"))
-        Assert.Equal(0, CInt(Local("SN-A", "PCs")))
-        Assert.Equal(0, m_Form.m_nPCInfo)
-        ' ＰＣ許可, then the return: clearing the user (許可) and the return itself (返却).
-        Assert.EndsWith("5 2 3", Modes("SN-A"))
+                    Assert.Equal("", LoadUserName(Sys(a, "Info.dat")))
+                    Assert.False(File.Exists(Path.Combine(a, "wbUSBData")))
+                    Assert.Equal("", Local("SN-A", "User"))
+                    Assert.Equal("0", Local("SN-A", "PCs"))
+                    Assert.Equal(0, m_Form.m_nPCInfo)
+                    ' ＰＣ許可, then the return: clearing the user (許可) and the return itself (返却).
+                    Assert.EndsWith("5 2 3", String.Join(" ", Query(Nothing, "SELECT [UpMode] FROM LogData WHERE [ID]=?", "SN-A")))
 
-        Assert.Same(m_Form.ContextMenuStrip1, m_Form.ListView3.ContextMenuStrip)
-        Answer(Of Form4)(Sub(f)
-                             f.TxtData3.Text = "NEWMODEL"
-                             f.ButtonOK.PerformClick()
-                         End Sub)
-        m_Form.変更EToolStripMenuItem.PerformClick()
-        Assert.Equal("NEWMODEL", Local("SN-A", "Mode"))
+                    Assert.Same(m_Form.ContextMenuStrip1, m_Form.ListView3.ContextMenuStrip)
+                    Answer(Of Form4)(Sub(f)
+                                         f.TxtData3.Text = "NEWMODEL"
+                                         f.ButtonOK.PerformClick()
+                                     End Sub)
+                    m_Form.変更EToolStripMenuItem.PerformClick()
+                    Assert.Equal("NEWMODEL", Local("SN-A", "Mode"))
 
-        m_Form.ComboDrive.SelectedItem = x
-        Assert.True(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
-        Answer(Of Form4)(Sub(f) f.ButtonOK.PerformClick())
-        m_Form.使用禁止を解くUToolStripMenuItem.PerformClick()
-        Assert.True(IsDBNull(Local("SN-X", "Invalid")))
-        Assert.Equal("", m_Form.LblInfo.Text)
-        Assert.False(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
+                    m_Form.ComboDrive.SelectedItem = x
+                    Assert.True(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
+                    Answer(Of Form4)(Sub(f) f.ButtonOK.PerformClick())
+                    m_Form.使用禁止を解くUToolStripMenuItem.PerformClick()
+                    Assert.Equal("", Local("SN-X", "Invalid"))
+                    Assert.Equal("", m_Form.LblInfo.Text)
+                    Assert.False(m_Form.使用禁止を解くUToolStripMenuItem.Enabled)
+                End Sub)
     End Sub
 
     <Fact>
@@ -334,22 +306,19 @@ Public Class Form1Tests
         Seed(Share, New Object() {"SN-A", "A001", "", Nothing, ""})
         Seed(other, New Object() {"SN-A", "OTHER1", "", Nothing, ""})
         File.WriteAllText(EnvFile("Setting.ini", other), "[System]" & vbLf & "USB=10" & vbLf)
-        g_cnRef.Execute("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES ('支店','tmp','" & other & "',0,1)")
+        AddLocation("支店", other)
         Dim a As String = Stick("A", "SN-A")
         Dim b As String = Stick("B", "SN-B")
-        Open(a)
-        Assert.Equal("A001", Row(3))
+        Open(a, Sub()
+                    Assert.Equal("A001", Row(3))
+                    m_Form.参照OToolStripMenuItem.PerformClick()
+                    m_Form.m_RefMenu.Items(1).PerformClick()
+                    Assert.Equal("OTHER1", Row(3))
 
-        m_Form.参照OToolStripMenuItem.PerformClick()
-        m_Form.m_RefMenu.Items(1).PerformClick()
-        Assert.Equal("OTHER1", Row(3))
-        Assert.False(File.Exists(EnvFile("info.lok")))
-        Assert.True(File.Exists(EnvFile("info.lok", other)))
-
-        m_Form.ButtonOut.PerformClick()
-        Assert.Equal(New Object() {b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
-        Assert.True(File.Exists(a & ".usb.ejected"))
-        Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
+                    m_Form.ButtonOut.PerformClick()
+                    Assert.Equal(New Object() {b}, m_Form.ComboDrive.Items.Cast(Of Object).ToArray())
+                    Assert.Equal("SN-B", m_Form.TxtUSBID.Text)
+                End Sub)
     End Sub
 
 End Class

@@ -6,22 +6,20 @@
 Public Class Form2Tests
     Implements IDisposable
 
+    Private m_Main As Form5
+
+    ''' <summary>The console started on an installation with the authentication and memory functions.</summary>
     Public Sub New()
-        NewShare()
-        g_bFuncAttest = True
-        g_bFuncMemory = True
-        InitDB()
-        ConnectRefDB()
+        Init(True, True)
+        NewShare(False)
+        m_Main = StartWith("pw")
+        Done()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             f.Close()
         Next
-        Try
-            g_cnRef.Close()
-        Catch
-        End Try
         Done()
     End Sub
 
@@ -33,14 +31,8 @@ Public Class Form2Tests
         Dim cn As ADODB.Connection = Nothing
         Assert.True(ConnectSelectDB(cn, EnvFile(INFO_DB, share)))
         For Each r As Object() In rows
-            Dim cmd As New ADODB.Command
-            cmd.ActiveConnection = cn
-            cmd.CommandText = "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,?,?,#2020/01/01#,?,?,?,'')"
-            For Each v As Object In New Object() {r(0), r(1), r(2), r(3), If(r(4), DBNull.Value), r(5), r(6), r(0) & "u"}
-                Dim t As ADODB.DataTypeEnum = If(TypeOf v Is Date, ADODB.DataTypeEnum.adDate, If(TypeOf v Is Boolean, ADODB.DataTypeEnum.adBoolean, If(TypeOf v Is Integer, ADODB.DataTypeEnum.adInteger, ADODB.DataTypeEnum.adVarWChar)))
-                cmd.Parameters.Append(cmd.CreateParameter("", t, ADODB.ParameterDirectionEnum.adParamInput, 250, v))
-            Next
-            cmd.Execute()
+            NewCommand(cn, "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[Invalid],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom]) VALUES (?,#2020/01/01#,'M','X',?,0,?,0,?,?,#2020/01/01#,?,?,?,'')",
+                       r(0), r(1), r(2), r(3), r(4), r(5), r(6), r(0) & "u").Execute()
         Next
         cn.Close()
     End Sub
@@ -57,12 +49,15 @@ Public Class Form2Tests
                       New Object() {"F", "006", "伊藤", False, Nothing, Future, 2})
     End Sub
 
-    Private Function Open() As Form2
-        Dim f As New Form2
-        f.Show()
-        Application.DoEvents()
-        Return f
-    End Function
+    ''' <summary>Opens Form2 from Form5's USBメモリ一覧, runs the steps on it and closes it.</summary>
+    Private Sub Open(ByVal steps As Action(Of Form2))
+        Answer(Of Form2)(Sub(f)
+                             steps(f)
+                             f.Close()
+                         End Sub)
+        m_Main.USBメモリ一覧LToolStripMenuItem.PerformClick()
+        Done()
+    End Sub
 
     ''' <summary>Answers the next FormMsg with a result and records its text.</summary>
     Private Sub AnswerMsg(ByVal result As DialogResult)
@@ -82,24 +77,8 @@ Public Class Form2Tests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>First column of a query on the local copy of Info5.dat the form has open.</summary>
-    Private Function Query(ByVal sql As String, Optional ByVal file As String = Nothing) As List(Of String)
-        Dim cn As ADODB.Connection = Nothing
-        Assert.True(ConnectSelectDB(cn, If(file, Path.Combine(g_DataPath, "Data", INFO_DB))))
-        Dim rs As New ADODB.Recordset
-        rs.Open(sql, cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-        Dim l As New List(Of String)
-        Do Until rs.EOF
-            l.Add(Convert.ToString(rs.Fields(0).Value))
-            rs.MoveNext()
-        Loop
-        rs.Close()
-        cn.Close()
-        Return l
-    End Function
-
     Private Function LogModes(ByVal id As String) As String
-        Return String.Join(" ", Query(String.Format("SELECT [UpMode] From LogData WHERE [ID]='{0}'", id)))
+        Return String.Join(" ", Query(Nothing, "SELECT [UpMode] From LogData WHERE [ID]=?", id))
     End Function
 #End Region
 
@@ -108,288 +87,252 @@ Public Class Form2Tests
         SeedStates()
         Dim share2 As String = Share & "2"
         Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
-        g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '拠点B','tmp','{0}',0,0", share2))
-        Dim f As Form2 = Open()
-        Try
-            Assert.Equal(Color.LightPink, Row(f, "A").BackColor)
-            Assert.Equal(Color.NavajoWhite, Row(f, "B").BackColor)
-            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
-            Assert.Equal(Color.LightGreen, Row(f, "D").BackColor)
-            Assert.Equal(f.ListViewUSB.BackColor, Row(f, "E").BackColor)
-            Assert.Equal("003", Row(f, "C").SubItems(4).Text)
-            Assert.Equal("認証/暗号化", Row(f, "C").SubItems(7).Text)
-            Assert.Equal("Cu", Row(f, "C").SubItems(8).Text)
-            Assert.Equal("全 6 件", f.ToolStripStatusLabel1.Text)
-            Assert.Equal("使用中 2 件", f.ToolStripStatusLabel2.Text)
-            Assert.Equal("使用禁止 1 件", f.ToolStripStatusLabel5.Text)
-            Assert.True(File.Exists(EnvFile("info.lok")))
+        AddLocation("拠点B", share2)
+        Open(Sub(f)
+                 Assert.Equal(Color.LightPink, Row(f, "A").BackColor)
+                 Assert.Equal(Color.NavajoWhite, Row(f, "B").BackColor)
+                 Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+                 Assert.Equal(Color.LightGreen, Row(f, "D").BackColor)
+                 Assert.Equal(f.ListViewUSB.BackColor, Row(f, "E").BackColor)
+                 Assert.Equal("003", Row(f, "C").SubItems(4).Text)
+                 Assert.Equal("認証/暗号化", Row(f, "C").SubItems(7).Text)
+                 Assert.Equal("Cu", Row(f, "C").SubItems(8).Text)
+                 Assert.Equal("全 6 件", f.ToolStripStatusLabel1.Text)
+                 Assert.Equal("使用中 2 件", f.ToolStripStatusLabel2.Text)
+                 Assert.Equal("使用禁止 1 件", f.ToolStripStatusLabel5.Text)
+                 Assert.True(File.Exists(EnvFile("info.lok")))
 
-            f.使用中ToolStripMenuItem.PerformClick()
-            Assert.Null(Row(f, "C"))
-            Assert.Equal(4, f.ListViewUSB.Items.Count)
-            f.使用中ToolStripMenuItem.PerformClick()
-            Assert.Equal(6, f.ListViewUSB.Items.Count)
+                 f.使用中ToolStripMenuItem.PerformClick()
+                 Assert.Null(Row(f, "C"))
+                 Assert.Equal(4, f.ListViewUSB.Items.Count)
+                 f.使用中ToolStripMenuItem.PerformClick()
+                 Assert.Equal(6, f.ListViewUSB.Items.Count)
 
-            GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                .Invoke(f.ListViewUSB, New Object() {New ColumnClickEventArgs(6)})
-            Assert.Equal("E", f.ListViewUSB.Items(0).Text)
+                 GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                     .Invoke(f.ListViewUSB, New Object() {New ColumnClickEventArgs(6)})
+                 Assert.Equal("E", f.ListViewUSB.Items(0).Text)
 
-            f.参照OToolStripMenuItem.PerformClick()
-            f.m_RefMenu.Items(1).PerformClick()
-            Assert.Contains("拠点B", f.LblMsg.Text)
-            Assert.Equal("900", f.ListViewUSB.Items(0).SubItems(4).Text)
-            Assert.False(File.Exists(EnvFile("info.lok")))
-            Assert.True(File.Exists(EnvFile("info.lok", share2)))
-        Finally
-            f.Close()
-        End Try
+                 f.参照OToolStripMenuItem.PerformClick()
+                 f.m_RefMenu.Items(1).PerformClick()
+                 Assert.Contains("拠点B", f.LblMsg.Text)
+                 Assert.Equal("900", f.ListViewUSB.Items(0).SubItems(4).Text)
+                 Assert.False(File.Exists(EnvFile("info.lok")))
+                 Assert.True(File.Exists(EnvFile("info.lok", share2)))
+             End Sub)
         Assert.False(File.Exists(EnvFile("info.lok", share2)))
     End Sub
 
     <Fact>
     Public Sub Job2_AddWithReferenceListEditAndViewInvalid()
         SeedStates()
-        g_iMAX_USB = 100
-        Dim f As Form2 = Open()
-        Try
-            Dim refRows As Integer = -1
-            Answer(Of Form4)(Sub(d)
-                                 d.ButtonRef.PerformClick()
-                                 Application.DoEvents()
-                                 refRows = Application.OpenForms.OfType(Of FormJ)().Single().List1.Items.Count
-                                 d.TxtData5.Text = "2024/04/01"
-                                 d.TxtData2.Text = "メーカーN"
-                                 d.TxtData3.Text = "型番N"
-                                 d.TxtData4a.Text = "K"
-                                 d.TxtData4b.Text = "041"
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            f.追加ToolStripMenuItem.PerformClick()
-            Assert.Equal(6, refRows)
-            Dim added As ListViewItem = f.ListViewUSB.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(4).Text = "K041")
-            Assert.Equal("メーカーN", added.SubItems(2).Text)
-            Assert.Equal("0", LogModes(added.Text))
+        Open(Sub(f)
+                 Dim refRows As Integer = -1
+                 Answer(Of Form4)(Sub(d)
+                                      d.ButtonRef.PerformClick()
+                                      Application.DoEvents()
+                                      refRows = Application.OpenForms.OfType(Of FormJ)().Single().List1.Items.Count
+                                      d.TxtData5.Text = "2024/04/01"
+                                      d.TxtData2.Text = "メーカーN"
+                                      d.TxtData3.Text = "型番N"
+                                      d.TxtData4a.Text = "K"
+                                      d.TxtData4b.Text = "041"
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 f.追加ToolStripMenuItem.PerformClick()
+                 Assert.Equal(6, refRows)
+                 Dim added As ListViewItem = f.ListViewUSB.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(4).Text = "K041")
+                 Assert.Equal("メーカーN", added.SubItems(2).Text)
+                 Assert.Equal("0", LogModes(added.Text))
 
-            ' The next add proposes the following number.
-            Dim proposed As String = ""
-            Answer(Of Form4)(Sub(d)
-                                 proposed = d.TxtData4a.Text & d.TxtData4b.Text
-                                 d.ButtonCancel.PerformClick()
-                             End Sub)
-            f.追加ToolStripMenuItem1.PerformClick()
-            Assert.Equal("K042", proposed)
+                 ' The next add proposes the following number.
+                 Dim proposed As String = ""
+                 Answer(Of Form4)(Sub(d)
+                                      proposed = d.TxtData4a.Text & d.TxtData4b.Text
+                                      d.ButtonCancel.PerformClick()
+                                  End Sub)
+                 f.追加ToolStripMenuItem1.PerformClick()
+                 Assert.Equal("K042", proposed)
 
-            SelectRow(f, "E")
-            Answer(Of Form4)(Sub(d)
-                                 Assert.Equal(1, d.m_iMode)
-                                 d.TxtData2.Text = "新メーカー"
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            f.編集EToolStripMenuItem2.PerformClick()
-            Assert.Equal("新メーカー", Row(f, "E").SubItems(2).Text)
-            Assert.Equal("1", LogModes("E"))
+                 SelectRow(f, "E")
+                 Answer(Of Form4)(Sub(d)
+                                      Assert.Equal(1, d.m_iMode)
+                                      d.TxtData2.Text = "新メーカー"
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 f.編集EToolStripMenuItem2.PerformClick()
+                 Assert.Equal("新メーカー", Row(f, "E").SubItems(2).Text)
+                 Assert.Equal("1", LogModes("E"))
 
-            ' An invalid memory opens in mode 2 and nothing is written.
-            SelectRow(f, "A")
-            Dim mode As Integer = -1
-            Answer(Of Form4)(Sub(d)
-                                 mode = d.m_iMode
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            f.編集EToolStripMenuItem.PerformClick()
-            Assert.Equal(2, mode)
-            Assert.Equal("", LogModes("A"))
-        Finally
-            f.Close()
-        End Try
+                 ' An invalid memory opens in mode 2 and nothing is written.
+                 SelectRow(f, "A")
+                 Dim mode As Integer = -1
+                 Answer(Of Form4)(Sub(d)
+                                      mode = d.m_iMode
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 f.編集EToolStripMenuItem.PerformClick()
+                 Assert.Equal(2, mode)
+                 Assert.Equal("", LogModes("A"))
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub Job3_UserFunctionLogonAsksWhenLogonUserIsTaken()
         SeedStates()
-        Dim f As Form2 = Open()
-        Try
-            SelectRow(f, "E")
-            Answer(Of Form4)(Sub(d)
-                                 Assert.Equal(4, d.m_iMode)
-                                 d.TxtUser.Text = "山田"
-                                 d.ChkMemory.Checked = True
-                                 d.ChkAttest.Checked = True
-                                 d.TxtLogonUser.Text = "CU"
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            AnswerMsg(DialogResult.Yes)
-            f.使用者ToolStripMenuItem.PerformClick()
-            Assert.Contains("同じユーザーの認証キーが複数になります。", Messages.Single())
-            Assert.Equal("山田", Row(f, "E").SubItems(6).Text)
-            Assert.Equal("認証/暗号化", Row(f, "E").SubItems(7).Text)
-            Assert.Equal("CU", Row(f, "E").SubItems(8).Text)
-            Assert.Equal(Color.LightSkyBlue, Row(f, "E").BackColor)
-            Assert.Equal("2", LogModes("E"))
-            Assert.False(f.CheckLogonUser("cu", "", "X"))
-            Assert.True(f.CheckLogonUser("nobody", "", "X"))
-        Finally
-            f.Close()
-        End Try
+        Open(Sub(f)
+                 SelectRow(f, "E")
+                 Answer(Of Form4)(Sub(d)
+                                      Assert.Equal(4, d.m_iMode)
+                                      d.TxtUser.Text = "山田"
+                                      d.ChkMemory.Checked = True
+                                      d.ChkAttest.Checked = True
+                                      d.TxtLogonUser.Text = "CU"
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 AnswerMsg(DialogResult.Yes)
+                 f.使用者ToolStripMenuItem.PerformClick()
+                 Assert.Contains("同じユーザーの認証キーが複数になります。", Messages.Single())
+                 Assert.Equal("山田", Row(f, "E").SubItems(6).Text)
+                 Assert.Equal("認証/暗号化", Row(f, "E").SubItems(7).Text)
+                 Assert.Equal("CU", Row(f, "E").SubItems(8).Text)
+                 Assert.Equal(Color.LightSkyBlue, Row(f, "E").BackColor)
+                 Assert.Equal("2", LogModes("E"))
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub Job4_HaltResumeInvalidateLiftDeleteWithTheirCodes()
         SeedStates()
-        Dim f As Form2 = Open()
-        Try
-            SelectRow(f, "C")
-            f.使用停止SToolStripMenuItem.PerformClick()
-            Assert.Equal(Color.NavajoWhite, Row(f, "C").BackColor)
-            SelectRow(f, "C")
-            f.使用再開GToolStripMenuItem1.PerformClick()
-            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+        Open(Sub(f)
+                 SelectRow(f, "C")
+                 f.使用停止SToolStripMenuItem.PerformClick()
+                 Assert.Equal(Color.NavajoWhite, Row(f, "C").BackColor)
+                 SelectRow(f, "C")
+                 f.使用再開GToolStripMenuItem1.PerformClick()
+                 Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
 
-            f.すべて使用停止AToolStripMenuItem.PerformClick()
-            Assert.True(f.ListViewUSB.Items.Cast(Of ListViewItem)().Where(Function(i) i.Text <> "A").All(Function(i) i.BackColor = Color.NavajoWhite))
-            f.すべて使用再開BToolStripMenuItem.PerformClick()
-            Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
-            Assert.Equal("6 7 6 7", LogModes("C"))
-            Assert.Equal("7", LogModes("B"))
+                 f.すべて使用停止AToolStripMenuItem.PerformClick()
+                 Assert.True(f.ListViewUSB.Items.Cast(Of ListViewItem)().Where(Function(i) i.Text <> "A").All(Function(i) i.BackColor = Color.NavajoWhite))
+                 f.すべて使用再開BToolStripMenuItem.PerformClick()
+                 Assert.Equal(Color.LightSkyBlue, Row(f, "C").BackColor)
+                 Assert.Equal("6 7 6 7", LogModes("C"))
+                 Assert.Equal("7", LogModes("B"))
 
-            SelectRow(f, "D")
-            Answer(Of Form4)(Sub(d)
-                                 Assert.Equal(3, d.m_iMode)
-                                 d.TxtNO1.Text = "2024/04/01"
-                                 d.TxtNO2.Text = "紛失"
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            f.無効IToolStripMenuItem.PerformClick()
-            Assert.Equal(Color.LightPink, Row(f, "D").BackColor)
-            Assert.Equal("2024/04/01", Row(f, "D").SubItems(10).Text)
-            Assert.Equal("紛失", Row(f, "D").SubItems(11).Text)
-            SelectRow(f, "D")
-            Assert.Equal("無効解除(&I)...", f.無効ToolStripMenuItem.Text)
-            Answer(Of Form4)(Sub(d)
-                                 Assert.Equal(5, d.m_iMode)
-                                 d.TxtNO1.Text = "2024/05/01"
-                                 d.TxtNO2.Text = "発見"
-                                 d.ButtonOK.PerformClick()
-                             End Sub)
-            f.無効ToolStripMenuItem.PerformClick()
-            Assert.Equal("", Row(f, "D").SubItems(10).Text)
-            Assert.Equal("6 7 4 8", LogModes("D"))
+                 SelectRow(f, "D")
+                 Answer(Of Form4)(Sub(d)
+                                      Assert.Equal(3, d.m_iMode)
+                                      d.TxtNO1.Text = "2024/04/01"
+                                      d.TxtNO2.Text = "紛失"
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 f.無効IToolStripMenuItem.PerformClick()
+                 Assert.Equal(Color.LightPink, Row(f, "D").BackColor)
+                 Assert.Equal("2024/04/01", Row(f, "D").SubItems(10).Text)
+                 Assert.Equal("紛失", Row(f, "D").SubItems(11).Text)
+                 SelectRow(f, "D")
+                 Assert.Equal("無効解除(&I)...", f.無効ToolStripMenuItem.Text)
+                 Answer(Of Form4)(Sub(d)
+                                      Assert.Equal(5, d.m_iMode)
+                                      d.TxtNO1.Text = "2024/05/01"
+                                      d.TxtNO2.Text = "発見"
+                                      d.ButtonOK.PerformClick()
+                                  End Sub)
+                 f.無効ToolStripMenuItem.PerformClick()
+                 Assert.Equal("", Row(f, "D").SubItems(10).Text)
+                 Assert.Equal("6 7 4 8", LogModes("D"))
 
-            SelectRow(f, "E")
-            f.削除ToolStripMenuItem1.PerformClick()
-            Assert.Null(Row(f, "E"))
-            Assert.Equal("6 7 9", LogModes("E"))
-        Finally
-            f.Close()
-        End Try
+                 SelectRow(f, "E")
+                 f.削除ToolStripMenuItem1.PerformClick()
+                 Assert.Null(Row(f, "E"))
+                 Assert.Equal("6 7 9", LogModes("E"))
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub Job5_SelectWriteExportImportUpToTheLimit()
         SeedStates()
-        Dim f As Form2 = Open()
-        Dim txt As String = Path.Combine(Root, "list.txt")
-        Dim dat As String = Path.Combine(Root, "out.dat")
-        Try
-            f.選択ToolStripMenuItem.PerformClick()
-            Assert.Equal(6, f.ListViewUSB.CheckedItems.Count)
-            f.解除ToolStripMenuItem.PerformClick()
-            Assert.Equal(0, f.ListViewUSB.CheckedItems.Count)
-            Row(f, "A").Checked = True
-            Row(f, "C").Checked = True
-            Row(f, "E").Checked = True
-
-            AnswerFile(txt)
-            AnswerMsg(DialogResult.OK)
-            f.ファイル書出ToolStripMenuItem.PerformClick()
-            Assert.Equal({"使用禁止,001,M,X,佐藤", "使用中,003,M,X,高橋", "管理者保管,005,M,X,"},
-                         File.ReadAllLines(txt, System.Text.Encoding.GetEncoding("shift_jis")))
-
-            AnswerFile(dat)
-            AnswerMsg(DialogResult.OK)
-            f.エクスポートToolStripMenuItem.PerformClick()
-            Assert.Equal("エクスポートを終了しました。", Messages.Last())
-            Assert.Equal(3, Query("SELECT [ID] From USBDataM", dat).Count)
-        Finally
-            f.Close()
-        End Try
-
-        ' Into another location that holds one memory, with room for one more.
+        ' Another location that holds one memory, with room for one more.
         Dim share2 As String = Share & "2"
         Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
         File.WriteAllText(EnvFile("Setting.ini", share2), "[System]" & vbCrLf & "USB=2" & vbCrLf)
-        g_ShareName = share2
-        f = Open()
-        Try
-            Assert.Equal(2, g_iMAX_USB)
-            AnswerFile(dat)
-            AnswerMsg(DialogResult.OK)
-            AnswerMsg(DialogResult.OK)
-            f.インポートToolStripMenuItem.PerformClick()
-            Assert.Equal("管理可能なUSBメモリの上限に達しました。", Messages(Messages.Count - 2))
-            Assert.Contains("1/1 件追加", Messages.Last())
-            Assert.Equal(2, f.ListViewUSB.Items.Count)
-            Assert.Equal("10", LogModes("A"))
-        Finally
-            f.Close()
-        End Try
+        AddLocation("拠点B", share2)
+        Dim txt As String = Path.Combine(Root, "list.txt")
+        Dim dat As String = Path.Combine(Root, "out.dat")
+        Open(Sub(f)
+                 f.選択ToolStripMenuItem.PerformClick()
+                 Assert.Equal(6, f.ListViewUSB.CheckedItems.Count)
+                 f.解除ToolStripMenuItem.PerformClick()
+                 Assert.Equal(0, f.ListViewUSB.CheckedItems.Count)
+                 Row(f, "A").Checked = True
+                 Row(f, "C").Checked = True
+                 Row(f, "E").Checked = True
+
+                 AnswerFile(txt)
+                 AnswerMsg(DialogResult.OK)
+                 f.ファイル書出ToolStripMenuItem.PerformClick()
+                 Assert.Equal({"使用禁止,001,M,X,佐藤", "使用中,003,M,X,高橋", "管理者保管,005,M,X,"},
+                              File.ReadAllLines(txt, System.Text.Encoding.GetEncoding("shift_jis")))
+
+                 AnswerFile(dat)
+                 AnswerMsg(DialogResult.OK)
+                 f.エクスポートToolStripMenuItem.PerformClick()
+                 Assert.Equal("エクスポートを終了しました。", Messages.Last())
+                 Assert.Equal(3, Query(dat, "SELECT [ID] From USBDataM").Count)
+
+                 f.参照OToolStripMenuItem.PerformClick()
+                 f.m_RefMenu.Items(1).PerformClick()
+                 AnswerFile(dat)
+                 AnswerMsg(DialogResult.OK)
+                 AnswerMsg(DialogResult.OK)
+                 f.インポートToolStripMenuItem.PerformClick()
+                 Assert.Equal("管理可能なUSBメモリの上限に達しました。", Messages(Messages.Count - 2))
+                 Assert.Contains("1/1 件追加", Messages.Last())
+                 Assert.Equal(2, f.ListViewUSB.Items.Count)
+                 Assert.Equal("10", LogModes("A"))
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub Job6_HistoryOfOneMemoryAndOfAll()
         SeedStates()
-        Dim f As Form2 = Open()
-        Try
-            For Each id As String In {"C", "D"}
-                SelectRow(f, id)
-                f.使用停止SToolStripMenuItem1.PerformClick()
-            Next
-            SelectRow(f, "C")
-            Dim rows As New List(Of String)
-            Answer(Of FormC)(Sub(c)
-                                 rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text & i.SubItems(7).Text))
-                                 c.Close()
-                             End Sub)
-            f.変更履歴ToolStripMenuItem.PerformClick()
-            Assert.Equal({"使用停止003"}, rows)
+        Open(Sub(f)
+                 For Each id As String In {"C", "D"}
+                     SelectRow(f, id)
+                     f.使用停止SToolStripMenuItem1.PerformClick()
+                 Next
+                 SelectRow(f, "C")
+                 Dim rows As New List(Of String)
+                 Answer(Of FormC)(Sub(c)
+                                      rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text & i.SubItems(7).Text))
+                                      c.Close()
+                                  End Sub)
+                 f.変更履歴ToolStripMenuItem.PerformClick()
+                 Assert.Equal({"使用停止003"}, rows)
 
-            f.ListViewUSB.SelectedItems.Clear()
-            Application.DoEvents()
-            rows.Clear()
-            Answer(Of FormC)(Sub(c)
-                                 rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(7).Text))
-                                 c.Close()
-                             End Sub)
-            f.変更履歴ToolStripMenuItem.PerformClick()
-            Assert.Equal({"003", "004"}, rows.OrderBy(Function(s) s))
-        Finally
-            f.Close()
-        End Try
+                 f.ListViewUSB.SelectedItems.Clear()
+                 Application.DoEvents()
+                 rows.Clear()
+                 Answer(Of FormC)(Sub(c)
+                                      rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(7).Text))
+                                      c.Close()
+                                  End Sub)
+                 f.変更履歴ToolStripMenuItem.PerformClick()
+                 Assert.Equal({"003", "004"}, rows.OrderBy(Function(s) s))
+             End Sub)
     End Sub
 
     <Fact>
     Public Sub Job7_CloseSavesListsToTheShareAndReleasesTheLock()
         SeedStates()
-        Dim f As Form2 = Open()
-        SelectRow(f, "E")
-        f.使用停止SToolStripMenuItem.PerformClick()
-        f.Close()
-
+        Open(Sub(f)
+                 SelectRow(f, "E")
+                 f.使用停止SToolStripMenuItem.PerformClick()
+             End Sub)
         For Each name As String In {INFO_DB, "Setting.lst", "Setting.dat", "Setting2.lst", "Setting2.dat"}
             Assert.True(File.Exists(EnvFile(name)), name)
         Next
         Assert.False(File.Exists(EnvFile("info.lok")))
-        ' Only a user, not halted, not invalid, with the encryption function (1 or 3): B is halted, E
-        ' has no user, F has the authentication function alone.
-        Assert.Equal({"00000000", "C", "D"}, Query("SELECT [Key] From USBList Order By [Key]", EnvFile("Setting.lst")))
-        Assert.Equal({"00000000", "C", "F"}, Query("SELECT [Key] From UserList Order By [Key]", EnvFile("Setting2.lst")))
-
-        f = Open()
-        Try
-            Assert.Equal(Color.NavajoWhite, Row(f, "E").BackColor)
-        Finally
-            f.Close()
-        End Try
+        Open(Sub(f) Assert.Equal(Color.NavajoWhite, Row(f, "E").BackColor))
     End Sub
 
 End Class

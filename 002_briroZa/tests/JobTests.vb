@@ -1,38 +1,8 @@
 ''' <summary>The console's jobs, driven through Form5 as the program starts it.</summary>
 Public Class JobTests
-    Private Const KEY As String = "Software\STUD\wbWorkSS"
-
     Private Shared Function SavedPass() As String
         Dim k As RegistryKey = Registry.LocalMachine.OpenSubKey(KEY)
         Return If(k Is Nothing, "", CStr(k.GetValue("ProductKey")))
-    End Function
-
-    Private Shared Sub Password(ParamArray pass() As String)
-        For Each p As String In pass
-            Answer(Of Form0)(Sub(f)
-                                 f.TextBox1.Text = p
-                                 f.ButtonOK.PerformClick()
-                             End Sub)
-        Next
-    End Sub
-
-    Private Shared Function Start(ParamArray pass() As String) As Form5
-        Password(pass)
-        Return Open()
-    End Function
-
-    Private Shared Function Open() As Form5
-        Dim f As New Form5
-        f.Show()
-        Application.DoEvents()
-        Return f
-    End Function
-
-    Private Shared Function StartWith(pass As String) As Form5
-        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(KEY)
-            k.SetValue("ProductKey", LCase(makeMD5(pass)))
-        End Using
-        Return Start(pass)
     End Function
 
     <Fact>

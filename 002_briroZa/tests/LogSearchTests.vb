@@ -1,21 +1,12 @@
 ''' <summary>使用記録の検索: client logs on the share, collected and listed through Form5 and Form6.</summary>
 Public Class LogSearchTests
 
-    ''' <summary>A fresh installation and share; console started with the memory function.</summary>
+    ''' <summary>A fresh installation, with the memory function and no authentication, and share; console started.</summary>
     Private Shared Function Start(Optional strHold As String = "") As Form5
-        Dim env As String = NewShare()
+        Init(bMemory:=True)
+        Dim env As String = NewShare(False)
         If strHold <> "" Then WritePrivateProfileString("Info", "DataHold", strHold, env & "Setting.ini")
-        g_bFuncMemory = True
-        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\STUD\wbWorkSS")
-            k.SetValue("ProductKey", LCase(makeMD5("pass")))
-        End Using
-        Answer(Of Form0)(Sub(d)
-                             d.TextBox1.Text = "pass"
-                             d.ButtonOK.PerformClick()
-                         End Sub)
-        Dim f As New Form5
-        f.Show()
-        Application.DoEvents()
+        Dim f As Form5 = StartWith("pass")
         Done()
         Return f
     End Function
@@ -40,7 +31,6 @@ Public Class LogSearchTests
                              Application.DoEvents()
                              d.DTStart.Value = Today.AddDays(-iFrom)
                              d.DTEnd.Value = Today.AddDays(-iTo)
-                             d.ChkOp1.Checked = strOps.Contains("0")
                              d.ChkOp2.Checked = strOps.Contains("1")
                              d.ChkOp3.Checked = strOps.Contains("2")
                              d.ChkOp4.Checked = strOps.Contains("3")
@@ -128,7 +118,6 @@ Public Class LogSearchTests
         Assert.Equal(5, Search(f).Count)
         Assert.Equal(3, Search(f, iFrom:=1).Count)
         Assert.Equal(2, Search(f, iFrom:=5, iTo:=2).Count)
-        Assert.Empty(Search(f, "0"))
         SameRows({"USBメモリ使用|使用開始|PC-A|taro|KEY-A||自グループ", "USBメモリ使用|使用開始|PC-B|hanako|KEY-B||自グループ"}, Search(f, "1"))
         Assert.Equal(2, Search(f, "2").Count)
         SameRows({"システム通知||PC-A|taro|KEY-A|notice|自グループ"}, Search(f, "3"))
@@ -137,7 +126,8 @@ Public Class LogSearchTests
         Assert.Equal(3, Search(f, strPC:="pc-a").Count)
 
         ' Form6 comes back with the previous conditions. An end before the start, and no operation
-        ' box, keep it open; Cancel leaves the list.
+        ' box (USB認証 is hidden, and unticked without the authentication function), keep it open;
+        ' Cancel leaves the list.
         Dim bOpen As Boolean
         Dim strPrev As String = ""
         Answer(Of Form6)(Sub(d)
@@ -148,7 +138,7 @@ Public Class LogSearchTests
                              d.ButtonOK.PerformClick()
                              bOpen = d.Visible AndAlso d.DialogResult = DialogResult.None
                              d.DTEnd.Value = Today
-                             d.ChkOp1.Checked = False : d.ChkOp2.Checked = False : d.ChkOp3.Checked = False : d.ChkOp4.Checked = False
+                             d.ChkOp2.Checked = False : d.ChkOp3.Checked = False : d.ChkOp4.Checked = False
                              d.BeginInvoke(New MethodInvoker(AddressOf d.ButtonOK.PerformClick))
                          End Sub)
         Answer(Of FormMsg)(AddressOf Ok)
@@ -193,8 +183,8 @@ Public Class LogSearchTests
         NewShare(False)
         Dim strOff As String = Share
         g_ShareName = strOwn
-        g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '営業部','tmp','{0}',True,0", strOn))
-        g_cnRef.Execute(String.Format("INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) SELECT '経理部','tmp','{0}',False,1", strOff))
+        AddLocation("営業部", strOn, True)
+        AddLocation("経理部", strOff)
         WriteLog(strOn, "PC-C", "V202601011000", True, L(0, 0, "D", "on"))
         WriteLog(strOff, "PC-D", "V202601011000", True, L(0, 0, "D", "off"))
         SameRows({"システム通知||PC-C|||on|営業部"}, Search(f, "3"))

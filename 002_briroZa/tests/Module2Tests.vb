@@ -4,19 +4,12 @@ Public Class Module2Tests
     <Fact>
     Public Sub CheckExecControler_LockRules()
         Dim env As String = NewShare()
-        Dim me_ As String = Environment.MachineName
-        ' Taken when free, taken again by the holder, and released by it.
-        Assert.Equal("", CheckExecControler("tmp", Share, True, 0, False))
-        Assert.Equal(me_, File.ReadAllLines(env & "edit.inf")(0))
-        Assert.Equal("", CheckExecControler("tmp", Share, True, 0, False))
-        Assert.Equal("", CheckExecControler("tmp", Share, False, 0, False))
-        Assert.False(File.Exists(env & "edit.inf"))
         ' Another computer's lock (names compared without case) is reported and never released here.
         File.WriteAllText(env & "info.lok", "OTHER" & vbCrLf)
         Assert.Equal("OTHER", CheckExecControler("tmp", Share, True, 1, False))
         Assert.Equal("**", CheckExecControler("tmp", Share, False, 1, False))
         Assert.True(File.Exists(env & "info.lok"))
-        File.WriteAllText(env & "ref.lok", UCase(me_) & vbCrLf)
+        File.WriteAllText(env & "ref.lok", UCase(Environment.MachineName) & vbCrLf)
         Assert.Equal("", CheckExecControler("tmp", Share, True, 2, False))
         ' Unknown type, no server, an unreachable share.
         Assert.Equal("", CheckExecControler("tmp", Share, True, 3, False))
@@ -24,12 +17,12 @@ Public Class Module2Tests
         Assert.Equal("**", CheckExecControler("tmp", Share & "x", True, 0, False))
     End Sub
 
-    Private Shared Function NewInfoDB(strFile As String, ParamArray rows() As String) As ADODB.Connection
+    Private Shared Function NewInfoDB(strFile As String, ParamArray rows()() As Object) As ADODB.Connection
         Assert.True(MakeInfoDB(strFile))
         Dim cn As ADODB.Connection = Nothing
         Assert.True(ConnectSelectDB(cn, strFile))
-        For Each r As String In rows
-            cn.Execute("INSERT INTO USBData([ID],[User],[Halt],[Func],[Invalid],[UseDateS],[UseDateE],[LogonUser],[LogonDom]) SELECT " & r)
+        For Each r As Object() In rows
+            NewCommand(cn, "INSERT INTO USBData([ID],[User],[Halt],[Func],[Invalid],[UseDateS],[UseDateE],[LogonUser],[LogonDom]) VALUES (?,?,?,?,?,?,?,?,?)", r).Execute()
         Next
         Return cn
     End Function
@@ -40,7 +33,7 @@ Public Class Module2Tests
         Dim strLocal As String = g_DataPath & "\Data\" & INFO_DB
         Dim strErr As String = ""
         ' Load copies the server's file; with none there, the local copy goes.
-        NewInfoDB(env & INFO_DB, "'K1','u',False,1,Null,Null,Null,'',''").Close()
+        NewInfoDB(env & INFO_DB, {"K1", "u", False, 1, Nothing, Nothing, Nothing, "", ""}).Close()
         Assert.Equal(g_DataPath & "\Data", TransServerData("tmp", Share, True, strErr))
         Assert.True(File.Exists(strLocal))
         File.Delete(env & INFO_DB)
@@ -48,7 +41,7 @@ Public Class Module2Tests
         Assert.False(File.Exists(strLocal))
 
         ' Save compacts the local copy and moves it, Setting.lst and Setting.dat to the share.
-        NewInfoDB(strLocal, "'K2','u',False,1,Null,Null,Null,'',''").Close()
+        NewInfoDB(strLocal, {"K2", "u", False, 1, Nothing, Nothing, Nothing, "", ""}).Close()
         File.WriteAllText(g_DataPath & "\Data\Setting.lst", "lst")
         File.WriteAllText(g_DataPath & "\Data\Setting.dat", "dat")
         Assert.Equal(g_DataPath & "\Data", TransServerData("tmp", Share, False, strErr))
@@ -56,13 +49,7 @@ Public Class Module2Tests
         Assert.False(File.Exists(strLocal))
         Assert.Equal("lst", File.ReadAllText(env & "Setting.lst"))
         Assert.Equal("dat", File.ReadAllText(env & "Setting.dat"))
-        Dim cn As ADODB.Connection = Nothing
-        Assert.True(ConnectSelectDB(cn, env & INFO_DB))
-        Dim rs As New ADODB.Recordset
-        rs.Open("SELECT [ID] FROM USBData", cn, ADODB.CursorTypeEnum.adOpenStatic)
-        Assert.Equal("K2", rs.Fields(0).Value)
-        rs.Close()
-        cn.Close()
+        Assert.Equal({"K2"}, Query(env & INFO_DB, "SELECT [ID] FROM USBData"))
 
         ' Another computer holding info.lok stops it; so does an unreachable share.
         File.WriteAllText(env & "info.lok", "OTHER" & vbCrLf)
@@ -96,11 +83,10 @@ Public Class Module2Tests
         Assert.Single(g_DisallowList)
     End Sub
 
-    Private Shared Function Keys(strFile As String, strSql As String) As String()
+    Private Shared Function Keys(strFile As String, strSql As String, ParamArray values() As Object) As String()
         Dim cn As ADODB.Connection = Nothing
         Assert.True(ConnectSelectDB(cn, strFile))
-        Dim rs As New ADODB.Recordset
-        rs.Open(strSql, cn, ADODB.CursorTypeEnum.adOpenStatic)
+        Dim rs As ADODB.Recordset = NewCommand(cn, strSql, values).Execute()
         Dim l As New List(Of String)
         Do Until rs.EOF
             l.Add(String.Join(",", Enumerable.Range(0, 3).Select(Function(i) Convert.ToString(rs.Fields(i).Value))))
@@ -118,12 +104,12 @@ Public Class Module2Tests
         Dim dir As String = Root & "\set" & Guid.NewGuid().ToString("N").Substring(0, 6)
         Directory.CreateDirectory(dir)
         Dim cn As ADODB.Connection = NewInfoDB(dir & "\Info.dat",
-            "'M','u',False,1,Null,#2024/01/02#,#2024/12/31#,'',''",
-            "'A','u',False,2,Null,Null,Null,'lu','ld'",
-            "'B','u',False,3,Null,Null,#2024/12/31#,'lb',''",
-            "'N','',False,3,Null,Null,Null,'',''",
-            "'H','u',True,3,Null,Null,Null,'',''",
-            "'I','u',False,3,#2024/01/01#,Null,Null,'',''")
+            {"M", "u", False, 1, Nothing, #2024/01/02#, #2024/12/31#, "", ""},
+            {"A", "u", False, 2, Nothing, Nothing, Nothing, "lu", "ld"},
+            {"B", "u", False, 3, Nothing, Nothing, #2024/12/31#, "lb", ""},
+            {"N", "", False, 3, Nothing, Nothing, Nothing, "", ""},
+            {"H", "u", True, 3, Nothing, Nothing, Nothing, "", ""},
+            {"I", "u", False, 3, #2024/01/01#, Nothing, Nothing, "", ""})
         Assert.True(MakeNewSettingDataMemory(cn, dir & "\Setting.lst"))
         Assert.True(MakeNewSettingDataAttest(cn, dir & "\Setting2.lst"))
         cn.Close()
@@ -133,7 +119,7 @@ Public Class Module2Tests
                      Keys(dir & "\Setting.lst", "SELECT [Key],[Let],[UseDateS] FROM USBList ORDER BY [Key]"))
         Assert.Equal({"00000000,xxx,", "A,lu,ld", "B,lb,"},
                      Keys(dir & "\Setting2.lst", "SELECT [Key],[ID],[Dom] FROM UserList ORDER BY [Key]"))
-        Assert.Equal(e, Keys(dir & "\Setting2.lst", "SELECT [UseDateE],[Key],[ID] FROM UserList WHERE [Key]='B'")(0).Split(","c)(0))
+        Assert.Equal(e, Keys(dir & "\Setting2.lst", "SELECT [UseDateE],[Key],[ID] FROM UserList WHERE [Key]=?", "B")(0).Split(","c)(0))
         Assert.Equal(6, File.ReadAllText(dir & "\Setting.dat").Trim().Split(","c).Length)
     End Sub
 

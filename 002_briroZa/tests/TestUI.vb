@@ -11,8 +11,15 @@ Friend Module TestUI
     Public Usb As String
     Private m_Made As New List(Of String)
 
-    ''' <summary>Makes the installation anew and reads the console's globals from it, as the program starts.</summary>
-    Public Sub Init()
+    ''' <summary>The console's registry key under HKLM.</summary>
+    Public Const KEY As String = "Software\STUD\wbWorkSS"
+
+    ''' <summary>
+    ''' Makes the installation anew and reads the console's globals from it, as the program starts.
+    ''' The functions are the installer's: HKLM Control\Attest and \Memory, and [Debug] briroZaExtend
+    ''' in the installation's Setting.ini.
+    ''' </summary>
+    Public Sub Init(Optional bAttest As Boolean = False, Optional bMemory As Boolean = False, Optional bExtend As Boolean = False)
         If Root Is Nothing Then
             Root = Path.Combine(Path.GetTempPath(), "brz" & Process.GetCurrentProcess().Id)
             m_Made.Add(Root)
@@ -35,6 +42,11 @@ Friend Module TestUI
         g_DataPath = Root & "\WinBird\Data\wbWorkSS"
         g_EnvPath = Root & "\WinBird\Env\wbWorkSS"
         Directory.CreateDirectory(g_EnvPath)
+        If bExtend Then WritePrivateProfileString("Debug", "briroZaExtend", "1", g_EnvPath & "\Setting.ini")
+        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(KEY & "\Control")
+            If bAttest Then k.SetValue("Attest", "1") Else k.DeleteValue("Attest", False)
+            If bMemory Then k.SetValue("Memory", "1") Else k.DeleteValue("Memory", False)
+        End Using
         ' The plugged-in memories of the WMI stand-in: none until a test makes one.
         Usb = Path.Combine(Root, "usb")
         Directory.CreateDirectory(Usb)
@@ -45,7 +57,7 @@ Friend Module TestUI
 
     ''' <summary>
     ''' Makes a new empty share with an Env folder and points the console at it, after a new
-    ''' installation unless bInit is False (a further share in the same test).
+    ''' installation unless bInit is False (one made by Init, or a further share in the same test).
     ''' </summary>
     Public Function NewShare(Optional bInit As Boolean = True) As String
         If bInit Then Init()
@@ -60,6 +72,56 @@ Friend Module TestUI
     ''' <summary>A file in the Env folder of the test's share, or of another share.</summary>
     Public Function EnvFile(ByVal name As String, Optional ByVal share As String = Nothing) As String
         Return Path.Combine("/tmp", If(share, TestUI.Share), "Env", name)
+    End Function
+
+    ''' <summary>A reference location on the server tmp, as 環境設定 keeps it in LocationData.</summary>
+    Public Sub AddLocation(strName As String, strShare As String, Optional bSelect As Boolean = False)
+        NewCommand(g_cnRef, "INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES (?,?,?,?,0)", strName, "tmp", strShare, bSelect).Execute()
+    End Sub
+
+    Public Sub Password(ParamArray pass() As String)
+        For Each p As String In pass
+            Answer(Of Form0)(Sub(f)
+                                 f.TextBox1.Text = p
+                                 f.ButtonOK.PerformClick()
+                             End Sub)
+        Next
+    End Sub
+
+    ''' <summary>Starts the console as the program does: Form5, which asks the password in Form0.</summary>
+    Public Function Start(ParamArray pass() As String) As Form5
+        Password(pass)
+        Return Open()
+    End Function
+
+    Public Function Open() As Form5
+        Dim f As New Form5
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>Starts the console with its password set to pass.</summary>
+    Public Function StartWith(pass As String) As Form5
+        Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(KEY)
+            k.SetValue("ProductKey", LCase(makeMD5(pass)))
+        End Using
+        Return Start(pass)
+    End Function
+
+    ''' <summary>First column of a query on a file, or on the local copy of Info5.dat the form has open.</summary>
+    Public Function Query(ByVal file As String, ByVal sql As String, ByVal ParamArray values() As Object) As List(Of String)
+        Dim cn As ADODB.Connection = Nothing
+        Assert.True(ConnectSelectDB(cn, If(file, Path.Combine(g_DataPath, "Data", INFO_DB))))
+        Dim rs As ADODB.Recordset = NewCommand(cn, sql, values).Execute()
+        Dim l As New List(Of String)
+        Do Until rs.EOF
+            l.Add(Convert.ToString(rs.Fields(0).Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+        Return l
     End Function
 
     Public Function Ini(strFile As String, strSection As String, strKey As String) As String
