@@ -129,7 +129,7 @@ Public Class LogSearchTests
         ' グループ: a checked reference location's log of the same PC is left out of 自グループ's rows.
         Dim strOwn As String = Share
         NewShare(False)
-        NewCommand(g_cnRef, "INSERT INTO LocationData([Name],[Server],[Share],[Select],[Num]) VALUES ('営業部','tmp',?,True,0)", Share).Execute()
+        AddLocation("営業部", Share, True)
         WriteLog(Share, "PC-A", "V202601011200", True, L(0, 3, "D", "ref"))
         g_ShareName = strOwn
         Assert.Equal(3, Search(f, strPC:="pc-a", strGroup:=MY_GROUP).Count)
