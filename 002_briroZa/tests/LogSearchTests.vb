@@ -25,7 +25,7 @@ Public Class LogSearchTests
     End Function
 
     ''' <summary>Searches through the menu and Form6; returns "kind|op|pc|user|usb|file|group" rows.</summary>
-    Private Shared Function Search(f As Form5, Optional strOps As String = "0123", Optional iFrom As Integer = 60, Optional iTo As Integer = 0,
+    Private Shared Function Search(f As Form5, Optional strOps As String = "123", Optional iFrom As Integer = 60, Optional iTo As Integer = 0,
                                    Optional strFile As String = "", Optional strUser As String = "", Optional strPC As String = "",
                                    Optional strGroup As String = "") As List(Of String)
         Answer(Of Form6)(Sub(d)
