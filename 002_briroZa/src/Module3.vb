@@ -42,7 +42,7 @@ Module Module3
                 Loop
                 rs.Close()
             Catch ex As Exception
-                g_Log.Print(LL_ERR, " *CollectLog() LocationData {0}", ex.Message)
+                g_Log.Print(LL_ERR, " *LogLocations() LocationData {0}", ex.Message)
             End Try
         End If
         Return locations
