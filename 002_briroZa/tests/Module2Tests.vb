@@ -83,10 +83,10 @@ Public Class Module2Tests
         Assert.Single(g_DisallowList)
     End Sub
 
-    Private Shared Function Keys(strFile As String, strSql As String, ParamArray values() As Object) As String()
+    Private Shared Function Keys(strFile As String, strSql As String) As String()
         Dim cn As ADODB.Connection = Nothing
         Assert.True(ConnectSelectDB(cn, strFile))
-        Dim rs As ADODB.Recordset = NewCommand(cn, strSql, values).Execute()
+        Dim rs As ADODB.Recordset = NewCommand(cn, strSql).Execute()
         Dim l As New List(Of String)
         Do Until rs.EOF
             l.Add(String.Join(",", Enumerable.Range(0, 3).Select(Function(i) Convert.ToString(rs.Fields(i).Value))))
@@ -119,7 +119,7 @@ Public Class Module2Tests
                      Keys(dir & "\Setting.lst", "SELECT [Key],[Let],[UseDateS] FROM USBList ORDER BY [Key]"))
         Assert.Equal({"00000000,xxx,", "A,lu,ld", "B,lb,"},
                      Keys(dir & "\Setting2.lst", "SELECT [Key],[ID],[Dom] FROM UserList ORDER BY [Key]"))
-        Assert.Equal(e, Keys(dir & "\Setting2.lst", "SELECT [UseDateE],[Key],[ID] FROM UserList WHERE [Key]=?", "B")(0).Split(","c)(0))
+        Assert.Equal({e}, Query(dir & "\Setting2.lst", "SELECT [UseDateE] FROM UserList WHERE [Key]=?", "B"))
         Assert.Equal(6, File.ReadAllText(dir & "\Setting.dat").Trim().Split(","c).Length)
     End Sub
 
