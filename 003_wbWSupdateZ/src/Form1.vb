@@ -98,7 +98,7 @@ Public Class Form1
         Catch ex As Exception
             Return False
         End Try
-        strVerM = strVerM.Trim()
+        strVerM = Trim(strVerM)
         If strVerM = "" Then
             Return False
         End If
