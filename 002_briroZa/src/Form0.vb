@@ -42,17 +42,35 @@ EndPath1:
         Dim bStart As Boolean = False
 
         Dim strEnc As String
+        Dim strOld As String = ""
         Try
-            Dim src As Byte() = System.Text.Encoding.ASCII.GetBytes(strPass)
-            Dim C As New System.Security.Cryptography.MD5CryptoServiceProvider()
-            Dim dest As Byte() = C.ComputeHash(src)
-            Dim sb As New System.Text.StringBuilder()
-            Dim b As Byte
-            For Each b In dest
-                sb.Append(b.ToString("x2"))
-            Next b
-            strEnc = sb.ToString()
+            ' Stored as "salt:hash" (Base64), PBKDF2 over the UTF-8 bytes; a start checks with the
+            ' stored salt, and a new password gets a new one.
+            Dim saved As String() = Split(m_strSavePass, ":")
+            Dim salt(15) As Byte
+            If m_bStart AndAlso saved.Length = 2 Then
+                salt = Convert.FromBase64String(saved(0))
+            Else
+                RandomNumberGenerator.Create().GetBytes(salt)
+            End If
+            Dim kdf As New Rfc2898DeriveBytes(System.Text.Encoding.UTF8.GetBytes(strPass), salt, 100000, HashAlgorithmName.SHA256)
+            strEnc = Convert.ToBase64String(salt) & ":" & Convert.ToBase64String(kdf.GetBytes(32))
+
+            ' An earlier password is stored as the MD5 of its ASCII bytes; it is checked that way
+            ' and then stored anew.
+            If saved.Length = 1 Then
+                Dim src As Byte() = System.Text.Encoding.ASCII.GetBytes(strPass)
+                Dim C As New System.Security.Cryptography.MD5CryptoServiceProvider()
+                Dim dest As Byte() = C.ComputeHash(src)
+                Dim sb As New System.Text.StringBuilder()
+                Dim b As Byte
+                For Each b In dest
+                    sb.Append(b.ToString("x2"))
+                Next b
+                strOld = sb.ToString()
+            End If
         Catch ex As Exception
+            wbMessageBox("パスワードを確認できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End Try
 
@@ -61,6 +79,9 @@ EndPath1:
                 bStart = True
                 m_bOK = True
             ElseIf m_strSavePass = strEnc Then
+                m_bOK = True
+            ElseIf m_strSavePass = strOld Then
+                bStart = True
                 m_bOK = True
             Else
                 m_iCount += 1

@@ -56,6 +56,7 @@ Partial Public Class Form1
 
         Catch ex As Exception
             g_Log.Print(0, " *Form1::DB_SetUserName2() {0} {1}", strSQL, ex.Message)
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
 
@@ -150,6 +151,7 @@ Partial Public Class Form1
 
         Catch ex As Exception
             g_Log.Print(0, " *Form1::DB_SetUserName3() {0} {1}", strSQL, ex.Message)
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
 
@@ -243,6 +245,8 @@ Partial Public Class Form1
         m_bFindUSBKey = False
         ListView3.Tag = ""
         LblInfo.Text = ""
+        使用禁止を解くUToolStripMenuItem.Enabled = False
+        If ListView3.Items.Count = 11 Then ListView3.Items(10).Remove()
         'Get USB data
         work &= "SELECT [ID],[Purchase],[Maker],[Mode],[Num],[Type],[Invalid],[User],[Halt],[Note],[UseDateS],[UseDateE],[Func],[LogonUser],[LogonDom] "
         work &= "From USBData "

@@ -144,6 +144,7 @@ Partial Public Class Form2
             If CInt(NowNum) = nNum Then Return True
         Catch ex As Exception
             g_Log.Print(0, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
         strWhere = String.Format("[PCs]={0},[LastDate]=#{1}#", nNum, Now)
@@ -407,7 +408,7 @@ Partial Public Class Form2
                     rs_import.MoveNext()
                 End While
             Catch ex As Exception
-
+                Throw
             Finally
                 Try
                     rs_import.Close()
@@ -418,8 +419,8 @@ Partial Public Class Form2
 
             End Try
 
-            ' Only a failure to open the file reaches the outer catch. Errors while reading rows
-            ' are swallowed by the inner catch and fall through to the summary.
+            ' A failure to open the file or to read its rows reaches the outer catch, which tells
+            ' that the file is not in the exported form.
             cn.Close()
         Catch ex As Exception
             strMsg = String.Format("ファイルの形式が異なっています。" & vbCrLf &

@@ -135,11 +135,12 @@ Public Class Form3
             ' On failure the error is logged and the rows read so far stay in the list.
             g_Log.Print(0, " *Form3::LoadInfo() [{0}] {1}", sSQL, ex.Message)
         End Try
-        cn.Close()
+        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         cn = Nothing
         Return iResult
     End Function
-    Private Sub SaveInfo()
+    ''' <summary>Returns False, with the form left open, when the list could not be saved.</summary>
+    Private Function SaveInfo() As Boolean
         Dim i As Integer
         Dim strSet As String
         Dim sSQL As String
@@ -148,14 +149,16 @@ Public Class Form3
         If Not m_bEdit Then
             g_Log.Print(9, " *Form3::SaveInfo() 変更なし")
             Me.Close()
-            Exit Sub
+            Return True
         End If
         Try
             ' The table is emptied and every row rewritten, with Num set to the row index. A
-            ' failed delete or insert is logged and the loop goes on.
+            ' failed delete or insert is logged and told, and the list stays open to be saved again.
             g_cnRef.Execute(sSQL)
         Catch ex As Exception
             g_Log.Print(9, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
+            wbMessageBox("参照サーバーを保存できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return False
         End Try
 
         For i = 0 To ListView1.Items.Count - 1
@@ -173,11 +176,14 @@ Public Class Form3
                 g_cnRef.Execute(sSQL)
             Catch ex As Exception
                 g_Log.Print(9, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
+                wbMessageBox("参照サーバーを保存できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Return False
             End Try
         Next
         g_bChangeRefDB = True
         Me.Close()
-    End Sub
+        Return True
+    End Function
     Private Sub SaveSetting()
         Dim strFileName As String
         Dim sb As StringBuilder
@@ -258,9 +264,9 @@ Public Class Form3
         m_strShareName = TxtShare.Text
         m_strServerName = TxtHost.Text
         m_iHold = iDay
-        ' SaveSetting runs first because SaveInfo calls Me.Close on both of its paths.
+        ' SaveSetting runs first because SaveInfo calls Me.Close when it saved.
         SaveSetting()
-        SaveInfo()
+        If Not SaveInfo() Then Exit Sub
         Me.DialogResult = DialogResult.OK
     End Sub
 

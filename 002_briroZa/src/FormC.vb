@@ -152,7 +152,7 @@ Public Class FormC
             g_Log.Print(0, " *FormC::Load() [{0}] {1}", strSQL, ex.Message)
         End Try
 
-        rs.Close()
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         rs = Nothing
     End Sub
 

@@ -15,7 +15,8 @@ Public Class FormE
         g_strUser = Me.TextBox1.Text
         g_strPass = Me.TextBox2.Text
         My.Settings.Setting1 = g_strUser
-        My.Settings.Setting2 = g_strPass
+        ' The password is kept protected for this Windows user (DPAPI), as Base64.
+        My.Settings.Setting2 = Convert.ToBase64String(Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(g_strPass), Nothing, Cryptography.DataProtectionScope.CurrentUser))
         Me.Close()
     End Sub
 

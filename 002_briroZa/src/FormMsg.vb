@@ -194,16 +194,16 @@ Public Class FormMsg
             lng_H += 10
         Loop While lng_H <= 570
         ' 横幅
-        Dim scr_W As Integer = Screen.GetBounds(Me).Width
-        ' Shift left by the overflow so the right edge meets the screen edge; e.g. width 600 at X
-        ' 1500 on a 1920-wide screen moves to X 1320.
+        Dim scr_W As Integer = Screen.GetBounds(Me).Right
+        ' Shift left by the overflow so the right edge meets the screen's right edge; e.g. width
+        ' 600 at X 1500 on a 1920-wide screen at X 0 moves to X 1320.
         If (Me.Size.Width + Me.Location.X > scr_W) Then
             Dim over As Integer = Me.Size.Width + Me.Location.X - scr_W
             Me.Location = New Point(Me.Location.X - over, Me.Location.Y)
         End If
 
         ' 縦幅
-        Dim scr_H As Integer = Screen.GetBounds(Me).Height
+        Dim scr_H As Integer = Screen.GetBounds(Me).Bottom
         ' Same shift upward for the bottom edge.
         If (Me.Size.Height + Me.Location.Y > scr_H) Then
             Dim over As Integer = Me.Size.Height + Me.Location.Y - scr_H

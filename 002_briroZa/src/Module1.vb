@@ -21,6 +21,7 @@ Module Module1
         ' Blocks until the form closes; the result is the DialogResult set by a button or by
         ' FormClosing.
         result = fms.ShowDialog()
+        fms.Dispose()
 
         Return result
     End Function

@@ -318,6 +318,20 @@ Public Class Form2Tests
                                   End Sub)
                  f.変更履歴ToolStripMenuItem.PerformClick()
                  Assert.Equal({"003", "004"}, rows.OrderBy(Function(s) s))
+
+                 ' A history that cannot be read opens empty.
+                 Dim cn As ADODB.Connection = Nothing
+                 Assert.True(ConnectSelectDB(cn, Path.Combine(g_DataPath, "Data", INFO_DB)))
+                 cn.Execute("ALTER TABLE LogData RENAME TO Moved")
+                 rows.Clear()
+                 Answer(Of FormC)(Sub(c)
+                                      rows.AddRange(c.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(7).Text))
+                                      c.Close()
+                                  End Sub)
+                 f.変更履歴ToolStripMenuItem.PerformClick()
+                 Assert.Empty(rows)
+                 cn.Execute("ALTER TABLE Moved RENAME TO LogData")
+                 cn.Close()
              End Sub)
     End Sub
 

@@ -12,9 +12,9 @@ Public Class JobTests
             k.DeleteValue("ProductKey", False)
         End Using
 
-        ' First start: the new password is stored as its MD5.
+        ' First start: the new password is stored salted, "salt:hash", not as its MD5.
         Dim f As Form5 = Start("first")
-        Assert.Equal(LCase(makeMD5("first")), SavedPass())
+        Assert.Equal(2, SavedPass().Split(":"c).Length)
         Assert.False(f.IsDisposed)
         Assert.Equal(Environment.MachineName, File.ReadAllLines(env & "edit.inf")(0))
         f.Close()
@@ -42,7 +42,10 @@ Public Class JobTests
     <Fact>
     Public Sub Job2_ChangePassword()
         NewShare()
+        ' The MD5 that was stored before is taken once and stored anew.
         Dim f As Form5 = StartWith("old")
+        Dim strSaved As String = SavedPass()
+        Assert.Equal(2, strSaved.Split(":"c).Length)
         Dim strLabel As String = ""
         Answer(Of Form0)(Sub(d)
                              strLabel = d.Label1.Text
@@ -53,7 +56,61 @@ Public Class JobTests
         Done()
         f.Close()
         Assert.Equal("新しいパスワード：", strLabel)
-        Assert.Equal(LCase(makeMD5("new")), SavedPass())
+        Assert.NotEqual(strSaved, SavedPass())
+        f = Start("new")
+        Assert.False(f.IsDisposed)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Job3_Settings_ReferenceServersNotRead_OrNotSaved_AreToldAndKeptOpen()
+        NewShare()
+        Dim f As Form5 = StartWith("pw")
+        AddLocation("R", "s1")
+        Dim ref As Func(Of String, ADODB.Recordset) = Function(sql) NewCommand(g_cnRef, sql).Execute()
+        ' The table cannot be read: the dialog still opens, with no rows.
+        ref("ALTER TABLE LocationData RENAME TO Moved")
+        Dim iRows As Integer = -1
+        Answer(Of Form3)(Sub(d)
+                             iRows = d.ListView1.Items.Count
+                             d.ButtonCancel.PerformClick()
+                         End Sub)
+        f.環境設定EToolStripMenuItem.PerformClick()
+        Done()
+        Assert.Equal(0, iRows)
+
+        ' Replacing s1 by s2: the delete, then the insert, fails; each is told, and the dialog stays
+        ' open to save again.
+        ref("ALTER TABLE Moved RENAME TO LocationData")
+        ref("CREATE TRIGGER Locked BEFORE DELETE ON LocationData BEGIN SELECT RAISE(ABORT, 'locked'); END")
+        Dim saved As New List(Of String)
+        Dim Save As Action(Of Form3) = Sub(d)
+                                           d.ButtonOK.PerformClick()
+                                           saved.Add(d.DialogResult.ToString() & " " & String.Join(",", Query(g_RefDBFile, "SELECT [Server] From LocationData Order By [Num]")))
+                                       End Sub
+        Answer(Of Form3)(Sub(d)
+                             d.追加AToolStripMenuItem1.PerformClick()
+                             d.ListView1.Items(0).Selected = True
+                             d.削除DToolStripMenuItem1.PerformClick()
+                             Save(d)
+                             ref("DROP TRIGGER Locked")
+                             ref("CREATE TRIGGER Locked BEFORE INSERT ON LocationData WHEN NEW.[Server] = 's2' BEGIN SELECT RAISE(ABORT, 'locked'); END")
+                             Save(d)
+                             ref("DROP TRIGGER Locked")
+                             Save(d)
+                         End Sub)
+        Answer(Of Form9)(Sub(d)
+                             d.TxtLocation.Text = "R"
+                             d.TxtHost.Text = "s2"
+                             d.ButtonOK.PerformClick()
+                         End Sub)
+        Answer(Of FormMsg)(AddressOf Ok)
+        Answer(Of FormMsg)(AddressOf Ok)
+        f.環境設定EToolStripMenuItem.PerformClick()
+        Done()
+        f.Close()
+        Assert.Equal({"None tmp", "None ", "OK s2"}, saved.ToArray())
+        Assert.Equal({"参照サーバーを保存できません。", "参照サーバーを保存できません。"}, Messages.ToArray())
     End Sub
 
     <Fact>
@@ -151,11 +208,13 @@ Public Class JobTests
         st.Save()
         st.Reload()
         Assert.Equal("admin", st.Setting1)
-        Assert.Equal("secret", st.Setting2)
+        ' The password is kept protected for this user, not as plain text.
+        Assert.NotEqual("secret", st.Setting2)
+        Assert.Equal("secret", Text.Encoding.UTF8.GetString(Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(st.Setting2), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser)))
 
         ' The next start reads them into g_strUser and g_strPass, which FormE shows.
         g_strUser = st.Setting1
-        g_strPass = st.Setting2
+        g_strPass = "secret"
         Dim strUser As String = ""
         f = StartWith("pw")
         Answer(Of FormE)(Sub(d)

@@ -36,6 +36,11 @@ Namespace ADODB
         adParamInput = 1
     End Enum
 
+    Public Enum ObjectStateEnum
+        adStateClosed = 0
+        adStateOpen = 1
+    End Enum
+
     Public Class Connection
 
         Friend Db As SqliteConnection
@@ -163,6 +168,12 @@ Namespace ADODB
         Public ReadOnly Property Fields As Fields
             Get
                 Return New Fields(Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                Return If(m_Rows Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
             End Get
         End Property
 

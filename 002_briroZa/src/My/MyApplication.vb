@@ -79,7 +79,12 @@ Namespace My
             End If
 
             g_strUser = My.Settings.Setting1
-            g_strPass = My.Settings.Setting2
+            ' Setting2 is protected as FormE saves it; a value saved before that is plain text.
+            Try
+                g_strPass = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(My.Settings.Setting2), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+            Catch ex As Exception
+                g_strPass = My.Settings.Setting2
+            End Try
 
             ' InitParam runs last, after the paths, app name and saved user are set.
             Call InitParam()
