@@ -264,7 +264,7 @@ namespace belneNo
 
 			// ログレベル
 			CCommon.GetPrivateProfileString("Debug", "belneNo", "0", strTemp, strTemp.Capacity, strIni);
-			sLogLevel = System.Int32.Parse(strTemp.ToString());
+			System.Int32.TryParse(strTemp.ToString(), out sLogLevel);
 
 			/* ログ記録準備 */
 			CCommon.g_log = new CLog(strDllLogFile, false);
@@ -339,6 +339,7 @@ namespace belneNo
 		private bool decryptProduct(System.String strPasswd, System.String inputFileName, out System.String strName)
 		{
 			strName = "";
+			System.IO.FileStream fsi = null;
 
 			try
 			{
@@ -353,7 +354,7 @@ namespace belneNo
 				byte[] key = pdb.CryptDeriveKey("RC2", "MD5", 0, salt);
 
 				// 暗号解除
-				System.IO.FileStream fsi = new System.IO.FileStream(inputFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read);
+				fsi = new System.IO.FileStream(inputFileName, System.IO.FileMode.Open, System.IO.FileAccess.Read);
 				System.Security.Cryptography.RC2CryptoServiceProvider r = new System.Security.Cryptography.RC2CryptoServiceProvider();
 				r.Key = key;
 				r.IV = salt;
@@ -388,6 +389,10 @@ namespace belneNo
 			}
 			catch
 			{
+				if (fsi != null)
+				{
+					fsi.Close();
+				}
 				// 異常時は戻りで見るし、プロダクト未設定での続行はインストーラーのみなのでエラー
 				// フローティングで利用できないと仮定しているのでエラーにしておく
 

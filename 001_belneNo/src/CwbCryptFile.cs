@@ -114,7 +114,7 @@ namespace belneNo
             string strCryptPW = _deviceID + strPW;
 
             string strParam =
-                string.Format("/v {0} /l{1} /a /p \"{2}\" /s /q",
+                string.Format("/v \"{0}\" /l{1} /a /p \"{2}\" /s /q",
                 _codeFile, strMountDrive, EscapeArg(strCryptPW));
 
             if (!execCrypt(strParam)) return false;
@@ -164,7 +164,7 @@ namespace belneNo
             string strOldCryptPW = _deviceID + _OpenPassword;
 
             string strParam =
-                string.Format("/v {0} /p \"{1}\" /n \"{2}\"",
+                string.Format("/v \"{0}\" /p \"{1}\" /n \"{2}\"",
                 _codeFile, EscapeArg(strOldCryptPW), EscapeArg(strNewCryptPW));
 
             bool a = execCrypt(strParam);
@@ -222,7 +222,7 @@ namespace belneNo
             CCommon.m_bFormatting = true;
             string strCryptPW = _deviceID + strPW;
             string strParam =
-                string.Format("/v {0} /s {1} /p \"{2}\"",
+                string.Format("/v \"{0}\" /s {1} /p \"{2}\"",
                 _codeFile, sz, EscapeArg(strCryptPW));
 
             bool b = execFormat(strParam);
@@ -336,7 +336,7 @@ namespace belneNo
             string strCryptPW = _deviceID + strPW;
 
             string strParam =
-                string.Format("/v {0} /l{1} /a /p \"{2}\" /s /q",
+                string.Format("/v \"{0}\" /l{1} /a /p \"{2}\" /s /q",
                 _codeFile, strMountDrive, EscapeArg(strCryptPW));
 
             if (!execCryptX(strParam)) return false;
@@ -387,6 +387,7 @@ namespace belneNo
             {
                 Process p1 = Process.Start(strPath, strParam);
                 p1.WaitForExit();
+                p1.Dispose();
                 bRC = true;
             }
             catch (Exception e)

@@ -34,11 +34,14 @@ namespace belneNo
             uint cbSizeFileInfo,
             uint uFlags);
 
+        [DllImport("user32.dll")]
+        private static extern bool DestroyIcon(IntPtr hIcon);
+
         //SHGetFileInfo関数で使われる構造体
         private struct SHFILEINFO
         {
             public IntPtr hIcon;          //アイコンへのハンドル
-            public IntPtr iIcon;          //アイコンリスト内のインデックス
+            public int iIcon;             //アイコンリスト内のインデックス
             public uint dwAttributes;     //ファイルの属性 
             [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
             public string szDisplayName;  //ファイルの表示名
@@ -105,7 +108,9 @@ namespace belneNo
                     SHFILEINFO shinfo = new SHFILEINFO();
                     IntPtr hSuccess = SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                     System.Drawing.Icon icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
-                    return CreateBitmapSourceFromBitmap(icon.ToBitmap());
+                    Bitmap bitmap = icon.ToBitmap();
+                    DestroyIcon(shinfo.hIcon);
+                    return CreateBitmapSourceFromBitmap(bitmap);
                 }
                 else if (!File.Exists(_path))//ファイルが存在しない場合は代替えアイコン
                 {
@@ -132,7 +137,9 @@ namespace belneNo
                                 shinfo = new SHFILEINFO();
                                 IntPtr hSuccess = SHGetFileInfo(arg0, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                                 icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
-                                return CreateBitmapSourceFromBitmap(icon.ToBitmap());
+                                Bitmap bitmap = icon.ToBitmap();
+                                DestroyIcon(shinfo.hIcon);
+                                return CreateBitmapSourceFromBitmap(bitmap);
                             }
                             else
                             {
@@ -144,7 +151,9 @@ namespace belneNo
                             shinfo = new SHFILEINFO();
                             IntPtr hSuccess = SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                             icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
-                            return CreateBitmapSourceFromBitmap(icon.ToBitmap());
+                            Bitmap bitmap = icon.ToBitmap();
+                            DestroyIcon(shinfo.hIcon);
+                            return CreateBitmapSourceFromBitmap(bitmap);
                         }
                     }
                     catch
@@ -198,6 +207,7 @@ namespace belneNo
             if (bitmap == null)
                 return null;
 
+            using (bitmap)
             using (System.IO.MemoryStream stream = new System.IO.MemoryStream())
             {
                 try

@@ -43,7 +43,7 @@ namespace belneNo {
 		void OnType2() {
 			if (CCommon.g_execMode != 0) {
 				string strRegKey = string.Format(@"HKEY_CURRENT_USER\{0}", @"SOFTWARE\ZalveBex\wbWorkSS\wbUSBSys");
-				int iRetVal = (int)Microsoft.Win32.Registry.GetValue(strRegKey, "NoShowMemo", 0);
+				int iRetVal = (int)(Microsoft.Win32.Registry.GetValue(strRegKey, "NoShowMemo", 0) ?? 0);
 				if (iRetVal == 0) {
 					var dialog = new Type2_Window_Notes() { Owner = this };
 					dialog.ShowDialog();

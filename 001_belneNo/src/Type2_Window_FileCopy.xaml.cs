@@ -79,8 +79,12 @@ namespace belneNo {
 				return;
 			}
 			List<string> ilist = new List<string>();
-			foreach (string strItem in System.IO.Directory.GetFiles(ti.di.FullName)) {
-				ilist.Add(System.IO.Path.GetFileName(strItem));
+			try {
+				foreach (string strItem in System.IO.Directory.GetFiles(ti.di.FullName)) {
+					ilist.Add(System.IO.Path.GetFileName(strItem));
+				}
+			} catch (Exception ex) {
+				MessageBox.Show(ex.Message, "GetFiles");
 			}
 			this.lb.ItemsSource = ilist;
 			// The copy source follows the tree selection; the destination stays fixed.

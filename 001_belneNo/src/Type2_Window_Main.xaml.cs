@@ -930,11 +930,12 @@ namespace belneNo
                         Directory.CreateDirectory(l_strFolder);
                         List_Refresh(false, Path.GetFileName(l_strFolder));
                     }
-                    catch
+                    catch (Exception ex)
                     {
+                        MessageBox.Show(ex.Message, "CreateDirectory");
+                        return false;
                     }
-                    // Returns true once a free name was found, even if CreateDirectory threw and
-                    // the exception was swallowed.
+                    // Returns true once a free name was found and the folder was created.
                     return true;
                 }
                 return false;

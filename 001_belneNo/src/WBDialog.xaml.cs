@@ -216,6 +216,7 @@ namespace belneNo
                         // mount succeeded.
                         CCommon.wbMessageBox(this, "パスワードを変更できませんでした。", CCommon.g_AppName, MessageBoxButton.OK);
                         LblCount.Content = "";
+                        m_Count = 0;
                         _Timer1.Start();
                         flg = await Task.Run(() => MountProc2());
                         _Timer1.Stop();

@@ -72,6 +72,7 @@ namespace belneNo
             if (imgFile != null)
             {
                 img.Source = CreateBitmapSourceFromBitmap(imgFile);
+                imgFile.Dispose();
             }
 
             // Button1 is the rightmost button and always holds the negative or only choice;

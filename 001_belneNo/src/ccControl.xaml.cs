@@ -158,6 +158,7 @@ namespace belneNo
 
         private const uint DBT_DEVICEREMOVECOMPLETE = 0x8004;
         private const uint DBT_DEVICEARRIVAL = 0x8000;
+        private const uint DBT_DEVTYP_VOLUME = 2;
         private const uint PBT_APMQUERYSUSPEND = 0;
         private const uint PBT_APMRESUMESUSPEND = 7;
         private const int WM_SYSKEYDOWN = 0x0104;
@@ -382,9 +383,9 @@ namespace belneNo
 
                 // 制限
                 case (int)CCommon.WM.WM_DEVICECHANGE:
-                    // With g_execMode 1, only removals act, through OnDeviceChange1; arrivals are
-                    // just logged. The other mode passes both to OnDeviceChange0 with 0 for
-                    // arrival and 1 for removal.
+                    // With g_execMode 1, only volume removals act, through OnDeviceChange1;
+                    // arrivals are just logged. The other mode passes both, for volumes only, to
+                    // OnDeviceChange0 with 0 for arrival and 1 for removal.
                     if (CCommon.g_execMode == 1)
                     {
                         uint eventType = (uint)wParam;
@@ -401,7 +402,8 @@ namespace belneNo
                                 {
                                     DEV_BROADCAST_VOLUME obj = (DEV_BROADCAST_VOLUME)Marshal.PtrToStructure(lParam, typeof(DEV_BROADCAST_VOLUME));
                                     CCommon.g_log.Print(0, "> WM_DEVICECHANGE DBT_DEVICEREMOVECOMPLETE {0}", obj.dbcv_unitmask.ToString());
-                                    OnDeviceChange1(obj.dbcv_unitmask);
+                                    if (obj.dbcv_devicetype == DBT_DEVTYP_VOLUME)
+                                        OnDeviceChange1(obj.dbcv_unitmask);
                                 }
                                 break;
                         }
@@ -416,14 +418,16 @@ namespace belneNo
                             case DBT_DEVICEARRIVAL:
                                 {
                                     DEV_BROADCAST_VOLUME   obj = (DEV_BROADCAST_VOLUME)Marshal.PtrToStructure(lParam, typeof(DEV_BROADCAST_VOLUME));
-                                    OnDeviceChange0(0,obj.dbcv_unitmask);
+                                    if (obj.dbcv_devicetype == DBT_DEVTYP_VOLUME)
+                                        OnDeviceChange0(0,obj.dbcv_unitmask);
                                 }
                                 break;
                             // 除去
                             case DBT_DEVICEREMOVECOMPLETE:
                                 {
                                     DEV_BROADCAST_VOLUME   obj = (DEV_BROADCAST_VOLUME)Marshal.PtrToStructure(lParam, typeof(DEV_BROADCAST_VOLUME));
-                                    OnDeviceChange0(1,obj.dbcv_unitmask);
+                                    if (obj.dbcv_devicetype == DBT_DEVTYP_VOLUME)
+                                        OnDeviceChange0(1,obj.dbcv_unitmask);
                                 }
                                 break;
                         }
@@ -1439,7 +1443,7 @@ namespace belneNo
             // Each line of ggg.dat is "name,length", and every listed file under wbUSBSys must
             // have exactly that size in bytes. Lines without exactly one comma are skipped, and
             // all lines are checked even after a mismatch. A non-numeric length or a listed file
-            // that does not exist throws out of this method instead of returning false.
+            // that does not exist counts as a mismatch.
             strFile = string.Format(@"{0}\wbUSBSys\ggg.dat" , CCommon.g_codeFile.Substring(0,3));
             if (!System.IO.File.Exists(strFile))
             {
@@ -1461,12 +1465,10 @@ namespace belneNo
                     string[] token = strData.Split(',');
                     if (token.Length==2)
                     {
-                        // Int64.Parse throws on a non-numeric length instead of marking the file
-                        // as a mismatch.
-                        long    len = Int64.Parse(token[1]);
+                        long    len;
                         string strFName = string.Format(@"{0}\{1}\{2}" , CCommon.g_codeFile.Substring(0,3) , "wbUSBSys" , token[0]);
                         FileInfo info   = new System.IO.FileInfo(strFName);
-                        if (info.Length!=len)
+                        if (!Int64.TryParse(token[1], out len) || !info.Exists || info.Length!=len)
                         {
                             sta = false;
                         }
@@ -1848,8 +1850,7 @@ namespace belneNo
                     // Copies from the local log path set in initParam0.
                     File.Copy(strSource, strTarget);
                     strTarget = strTarget.Replace(".dat", ".inf");
-                    // File.Create returns an open stream that is not closed here.
-                    File.Create(strTarget);
+                    File.Create(strTarget).Close();
                     File.Delete(strSource);
                 }
                 catch (Exception e)
@@ -2253,7 +2254,7 @@ namespace belneNo
             // m_strRestrict is a row of '0'/'1' flags. Index 0 turns on network limiting here,
             // index 2 the window, gadget and start-menu rules, and index 4 the run-dialog and
             // console rules in CheckWindowTitle.
-            if (CCommon.m_strRestrict[0] == '1')
+            if (CCommon.m_strRestrict.Length >= 1 && CCommon.m_strRestrict[0] == '1')
             {
                 CCommon.g_log.Print(0, "  StartProc12 [ネットワーク] する");
                 Network(true);
@@ -2505,7 +2506,7 @@ namespace belneNo
 
             string Command;
 
-            Command = string.Format(@"{0}\wbUSBSys.exe" , CCommon.m_strTmpPath);
+            Command = string.Format(@"{0}\..\wbUSBSys.exe" , CCommon.g_AppPath);
             try
             {
                 Process proc = Process.Start(Command, strArg);

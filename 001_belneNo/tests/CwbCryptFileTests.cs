@@ -55,8 +55,15 @@ namespace belneNo.Tests
         {
             CwbCryptFile crypt = new CwbCryptFile(0, @"E:\wbUSBData");
             string request = Serve(() => crypt.PWChange("a\"b\\"));
-            Assert.Equal("exec:E:\\wbUSBSys\\wbCrypt.exe,/v E:\\wbUSBData /p \"DEV1\" /n \"DEV1a\\\"b\\\\\"", request);
+            Assert.Equal("exec:E:\\wbUSBSys\\wbCrypt.exe,/v \"E:\\wbUSBData\" /p \"DEV1\" /n \"DEV1a\\\"b\\\\\"", request);
             Assert.False(CCommon.m_bFormatting);
+        }
+
+        [Fact]
+        public void PasswordChangeQuotesContainerPathWithSpace()
+        {
+            CwbCryptFile crypt = new CwbCryptFile(0, @"E:\wb Data\wbUSBData");
+            Assert.StartsWith("exec:E:\\wbUSBSys\\wbCrypt.exe,/v \"E:\\wb Data\\wbUSBData\" /p ", Serve(() => crypt.PWChange("pw")));
         }
 
         [Fact]
