@@ -240,8 +240,8 @@ Partial Public Class Form1
         Dim rs As ADODB.Recordset
 
 #Region "USBデータの設定 --------------------------------------------------------"
-        ' These are reset first, so a failed lookup never leaves the previous stick's found state
-        ' or blocked marking.
+        ' These are reset first, so a failed lookup or another stick never keeps the previous
+        ' stick's found state or blocked marking (reason row 10 and 使用禁止を解く).
         m_bFindUSBKey = False
         ListView3.Tag = ""
         LblInfo.Text = ""
@@ -306,12 +306,6 @@ Partial Public Class Form1
                     ListView3.Items(10).SubItems(1).Text = IIf(IsDBNull(rs.Fields(9).Value), "", rs.Fields(9).Value)
                     '解除可能
                     使用禁止を解くUToolStripMenuItem.Enabled = True
-                Else
-                    If ListView3.Items.Count = 11 Then
-                        ListView3.Items(10).Remove()
-                    End If
-                    '解除
-                    使用禁止を解くUToolStripMenuItem.Enabled = False
                 End If
                 ret_val = True
                 m_bFindUSBKey = True
