@@ -190,18 +190,16 @@ Public Class Form1
     Private Sub checkdownloadinfo()
         Dim info_file As String = m_strWorkPath + "\info2.dat"
 
-        Dim bok As Boolean = False
         Dim sz As String = ""
         If System.IO.File.Exists(info_file) = True Then
 
-            Dim wcSections As String = g_myVer
             ' Values longer than 1023 characters are truncated by GetPrivateProfileString.
             Dim wcRet As New System.Text.StringBuilder(1024)
             Dim section As String
             Try
                 ' The "info" key of this version's section names a second section that holds the
                 ' message lines, file name and hash.
-                GetPrivateProfileString(wcSections, "info", "", wcRet, wcRet.Capacity, info_file)
+                GetPrivateProfileString(g_myVer, "info", "", wcRet, wcRet.Capacity, info_file)
                 section = wcRet.ToString()
             Catch ex As Exception
                 section = ""                ''安全側
