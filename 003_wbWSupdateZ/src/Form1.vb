@@ -10,7 +10,7 @@ Public Class Form1
     Private m_dtStart As Date
     Private m_err As String
 
-    Private g_myVer As String
+    Private m_myVer As String
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ''初期化
@@ -56,7 +56,7 @@ Public Class Form1
     End Sub
 
     Private Function Init() As Boolean
-        g_myVer = ""
+        m_myVer = ""
 
         ''myの設定の取得
         m_strAppPath = My.Application.Info.DirectoryPath
@@ -110,9 +110,9 @@ Public Class Form1
         Try
             ver1 = strVerS.Split(" "c)
             ver2 = strVerM.Split(" "c)
-            g_myVer = ver1(ver1.Length - 1) + "-" + ver2(ver2.Length - 1)
+            m_myVer = ver1(ver1.Length - 1) + "-" + ver2(ver2.Length - 1)
         Catch ex As Exception
-            g_myVer = ""
+            m_myVer = ""
             Return False
         End Try
 
@@ -199,7 +199,7 @@ Public Class Form1
             Try
                 ' The "info" key of this version's section names a second section that holds the
                 ' message lines, file name and hash.
-                GetPrivateProfileString(g_myVer, "info", "", wcRet, wcRet.Capacity, info_file)
+                GetPrivateProfileString(m_myVer, "info", "", wcRet, wcRet.Capacity, info_file)
                 section = wcRet.ToString()
             Catch ex As Exception
                 section = ""                ''安全側
@@ -207,14 +207,14 @@ Public Class Form1
 
             Try
                 If section <> "" Then
-                    Dim mymag As Integer
+                    Dim msgCount As Integer
 
                     ' Msg0 holds the number of lines. A missing key yields "0" and no lines. A
                     ' non-number makes Parse throw, and the status text is shown instead.
                     GetPrivateProfileString(section, "Msg0", "0", wcRet, wcRet.Capacity, info_file)
-                    mymag = Integer.Parse(wcRet.ToString())
+                    msgCount = Integer.Parse(wcRet.ToString())
 
-                    For ix As Integer = 1 To mymag
+                    For ix As Integer = 1 To msgCount
                         Dim key As String = String.Format("Msg{0}", ix)
                         GetPrivateProfileString(section, key, "", wcRet, wcRet.Capacity, info_file)
                         sz += wcRet.ToString() + vbNewLine
@@ -222,7 +222,7 @@ Public Class Form1
                 End If
 
                 If sz = "" Then
-                    sz = "Ver " + g_myVer + " の情報はありません。"
+                    sz = "Ver " + m_myVer + " の情報はありません。"
                     ' Skipping ahead leaves m_file and m_MD5 unread, so the download button is
                     ' enabled only if an earlier read set them.
                     GoTo OUT_LINE
