@@ -1306,7 +1306,7 @@ namespace belneNo
             {
                 Owner = this
             };
-            bool? dlgresult = dlg.ShowDialog();
+            dlg.ShowDialog();
         }
 
         private async void runCangePassword()

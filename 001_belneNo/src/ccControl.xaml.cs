@@ -709,7 +709,7 @@ namespace belneNo
                 {
                     continue;
                 }
-                Int32 nSize = CCommon.GetFileSize(hWorkFile, IntPtr.Zero);
+                CCommon.GetFileSize(hWorkFile, IntPtr.Zero);
                 CCommon.CloseHandle(hWorkFile);
             }
         }
@@ -1203,7 +1203,6 @@ namespace belneNo
                 共通設定取得
             -----------------------------------------*/
             StringBuilder strWork = new StringBuilder(1024);
-            String strHost;
 
             String strENV;
             strENV= CCommon.g_EnvPath + @"\Setting.ini";
@@ -1821,8 +1820,7 @@ namespace belneNo
                 CCommon.g_log.Print(0, "  ExitProc0 [USB書き込み制限]");
                 procMsg = "制限の変更";
                 OnPropertyChanged("procMsg");
-                string str = "USBv2:NG;";
-                CCommon.SendPipe(str);
+                CCommon.SendPipe("USBv2:NG;");
             }
 
             CCommon.debugMsg("ExitProc0 -10");
