@@ -158,23 +158,23 @@ namespace belneNo
             {
                 // These cases only break and leave handled false, so the messages are processed as
                 // usual.
-                case 0x0011:
-                case 0x0016:
+                case (int)CCommon.WM.WM_QUERYENDSESSION:
+                case (int)CCommon.WM.WM_ENDSESSION:
                     break;
 
-                case 0x0218:
-                case 0x0219:
+                case (int)CCommon.WM.WM_POWERBROADCAST:
+                case (int)CCommon.WM.WM_DEVICECHANGE:
                     break;
 
                 case 0x0104:
-                    if (wParam.ToInt32() == 115)
+                    if (wParam.ToInt32() == (int)CCommon.VK.F4)
                     {
                         handled = true;
                     }
 
                     break;
 
-                case 0x0112:
+                case (int)CCommon.WM.WM_SYSCOMMAND:
                     if (wParam.ToInt32() == 0xF060)
                     {
                         handled = true;

@@ -44,9 +44,9 @@ namespace belneNo
 				// Only these wParam values are marked handled. All other messages pass on to WPF
 				// unchanged.
 				case 0x0104: // WM_SYSKEYDOWN
-					if (wParam.ToInt32() == 0x73) handled = true;
+					if (wParam.ToInt32() == (int)CCommon.VK.F4) handled = true;
 					break;
-				case 0x0112: // WM_SYSCOMMAND
+				case (int)CCommon.WM.WM_SYSCOMMAND:
 					if (wParam.ToInt32() == 0xF060) handled =  true;
 					break;
 				default:
