@@ -60,7 +60,7 @@ namespace belneNo
                 }
                 // Preparation runs on the thread pool so the window keeps rendering. On false, an
                 // empty m_errMsg means the window closes without a message.
-                blnRet = await Task.Run(u);
+                blnRet = await Task.Run(CallStartProc11);
                 if (!blnRet)
                 {
                     if (m_errMsg != "")
@@ -84,7 +84,7 @@ namespace belneNo
                     this.Close();
                     return;
                 }
-                blnRet = await Task.Run(v);
+                blnRet = await Task.Run(CallStartProc12);
                 if (!blnRet)
                 {
                     if (m_errMsg != "")
@@ -98,7 +98,7 @@ namespace belneNo
             else
             {
                 System.Threading.Thread.Sleep(200);
-                blnRet = await Task.Run(w);
+                blnRet = await Task.Run(CallStartProc01);
                 if (!blnRet)
                 {
                     if (m_errMsg != "")
@@ -119,7 +119,7 @@ namespace belneNo
                     this.Close();
                     return;
                 }
-                blnRet = await Task.Run(z);
+                blnRet = await Task.Run(CallStartProc02);
                 if (!blnRet)
                 {
                     if (m_errMsg != "")
@@ -142,19 +142,19 @@ namespace belneNo
         /// <summary>
         /// These wrappers give Task.Run a Func&lt;bool&gt; for each StartProc step.
         /// </summary>
-        private bool u()
+        private bool CallStartProc11()
         {
             return StartProc11();
         }
-        private bool v()
+        private bool CallStartProc12()
         {
             return StartProc12();
         }
-        private bool w()
+        private bool CallStartProc01()
         {
             return StartProc01();
         }
-        private bool z()
+        private bool CallStartProc02()
         {
             return StartProc02();
         }
