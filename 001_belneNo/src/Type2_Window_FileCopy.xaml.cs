@@ -25,11 +25,11 @@ namespace belneNo {
 
 		private string rootPath { get; set;}
 
-		List<string> xx = new List<String>();
+		List<string> m_rootPaths = new List<String>();
 
 		public IEnumerable<TreeNode> TreeContent {
 			get {
-				return this.xx.Select(d => new TreeNode(d));
+				return this.m_rootPaths.Select(d => new TreeNode(d));
 			}
 		}
 
@@ -53,7 +53,7 @@ namespace belneNo {
 				this.tbTo.Text = strUsbPath;
 			}
 			this.rootPath = this.tbFrom.Text;
-			this.xx.Add(this.rootPath);
+			this.m_rootPaths.Add(this.rootPath);
 			// Set after the root is added, so the TreeView binding reads a list that already holds
 			// it.
 			this.DataContext = this;

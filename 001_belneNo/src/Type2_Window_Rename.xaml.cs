@@ -28,10 +28,10 @@ namespace belneNo
         private void OnOK(object sender, System.Windows.RoutedEventArgs e)
         {
             string old = $"{_path}\\{Name1.Text}";
-            string cur = $"{_path}\\{Name2.Text}";
+            string newPath = $"{_path}\\{Name2.Text}";
 
-            string vb6=Name2.Text;
-            if( vb6=="" )
+            string newName=Name2.Text;
+            if( newName=="" )
             {
                 Name2.Focus();
                 return;
@@ -39,7 +39,7 @@ namespace belneNo
 
             // The comparison ignores case, so a new name that differs from the current one only in
             // letter case is treated as a clash and nothing is renamed.
-            if( string.Compare( old, cur, true )==0 )
+            if( string.Compare( old, newPath, true )==0 )
             {
 
                 if( _bDirectory)
@@ -57,7 +57,7 @@ namespace belneNo
             }
             if( _bDirectory )
             {
-                if( Directory.Exists( cur ) )
+                if( Directory.Exists( newPath ) )
                 {
                     CCommon.wbMessageBox(this, "同じフォルダーがあります。", CCommon.g_AppName, System.Windows.MessageBoxButton.OK);
                     Name2.Focus();
@@ -68,8 +68,8 @@ namespace belneNo
                 {
                     // RenameDirectory takes the full old path but only the bare new name; a name
                     // containing a path separator throws and lands in the catch below.
-                    FileSystem.RenameDirectory( old, vb6 );
-                    _newName = vb6;
+                    FileSystem.RenameDirectory( old, newName );
+                    _newName = newName;
                 }
                 catch
                 {
@@ -86,17 +86,17 @@ namespace belneNo
 
             // With no extension typed, the old one is appended to both the full path and the bare
             // name, e.g. renaming "a.txt" to "b" gives "b.txt".
-            string wk = Path.GetExtension(cur);
+            string wk = Path.GetExtension(newPath);
             if( wk=="" )
             {
                 //拡張子を追加
-                cur = Path.ChangeExtension(cur, Path.GetExtension(old) );
-                vb6 = Path.ChangeExtension( vb6, Path.GetExtension(old) );
+                newPath = Path.ChangeExtension(newPath, Path.GetExtension(old) );
+                newName = Path.ChangeExtension( newName, Path.GetExtension(old) );
             }
 
             // Extensions compare without case, so ".TXT" to ".txt" does not prompt; the default
             // answer is No.
-            if(  string.Compare( Path.GetExtension( old), Path.GetExtension(cur ), true )!=0 )
+            if(  string.Compare( Path.GetExtension( old), Path.GetExtension(newPath ), true )!=0 )
             {
                 string msg = "拡張子を変更すると、ファイルが使えなくなる可能性があります。\r\n\r\n変更しますか？";
                 if( CCommon.wbMessageBox(this, msg, CCommon.g_AppName, System.Windows.MessageBoxButton.YesNo, 
@@ -109,7 +109,7 @@ namespace belneNo
 
 
             // Checked after the extension is settled so the clash test sees the final name.
-            if( File.Exists( cur ) )
+            if( File.Exists( newPath ) )
             {
                 CCommon.wbMessageBox(this, "同じファイルがあります。", CCommon.g_AppName, System.Windows.MessageBoxButton.OK);
                 Name2.Focus();
@@ -118,10 +118,10 @@ namespace belneNo
 
             try
             {
-                FileSystem.RenameFile( old, vb6 );
+                FileSystem.RenameFile( old, newName );
                 // _newName changes only after a successful rename; callers read it once
                 // DialogResult is true.
-                _newName = vb6;
+                _newName = newName;
             }
             catch
             {
