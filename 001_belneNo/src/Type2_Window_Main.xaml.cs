@@ -309,27 +309,27 @@ namespace belneNo
                 msg0.Visibility = System.Windows.Visibility.Hidden;
                 msg1.Visibility = System.Windows.Visibility.Visible;
 
-                Boolean bEnable9 = false;
-                Boolean bEnable10 = false;
-                // Index 7 sets bEnable9 (import item enabled) and index 8 sets bEnable10 (export
-                // item visible). A string shorter than 9 characters leaves both false. The export
-                // item is Hidden rather than Collapsed, so it keeps its space in the menu.
+                Boolean bEnableImport = false;
+                Boolean bShowExport = false;
+                // Index 7 sets bEnableImport (import item enabled) and index 8 sets bShowExport
+                // (export item visible). A string shorter than 9 characters leaves both false. The
+                // export item is Hidden rather than Collapsed, so it keeps its space in the menu.
                 if (CCommon.m_strRestrict.Length >= 9)
                 {
                     if (CCommon.m_strRestrict[7] == '1')
                     {
-                        bEnable9 = true;
+                        bEnableImport = true;
                     }
                     if (CCommon.m_strRestrict[8] == '1')
                     {
-                        bEnable10 = true;
+                        bShowExport = true;
                     }
                 }
-                if (bEnable9 == false)
+                if (bEnableImport == false)
                 {
                     Menu1_FileOptionA.IsEnabled = false;
                 }
-                if (bEnable10 == false)
+                if (bShowExport == false)
                 {
                     Menu1_FileOptionB.Visibility = System.Windows.Visibility.Hidden;
                 }
@@ -516,7 +516,7 @@ namespace belneNo
         {
             Menu1_FileNew.Items.Add(new Separator());
 
-            MenuItem l_iteam = null;
+            MenuItem l_newMenu = null;
             ContextMenu contextMenu = lv1.ContextMenu;
             foreach (UIElement element in contextMenu.Items)
             {
@@ -525,43 +525,43 @@ namespace belneNo
                     MenuItem menuItem = ((MenuItem)element);
                     if (menuItem.Name == "Menu2_New")
                     {
-                        l_iteam = menuItem;
+                        l_newMenu = menuItem;
                         break;
                     }
                 }
             }
-            if (l_iteam != null)
+            if (l_newMenu != null)
             {
-                l_iteam.Items.Add(new Separator());
+                l_newMenu.Items.Add(new Separator());
                 // Items[0] is Menu2_NewFolder, the first child declared in XAML. Its margin is
                 // matched to the template entries added below.
-                MenuItem l_iteam3 = (MenuItem)l_iteam.Items[0];
-                l_iteam3.Margin = new Thickness(0, -2, 0, -2);
+                MenuItem l_newFolderItem = (MenuItem)l_newMenu.Items[0];
+                l_newFolderItem.Margin = new Thickness(0, -2, 0, -2);
             }
             // Each template needs two MenuItem instances, because a WPF element can have only one
             // parent. Both carry the same FileNewItem in Tag for mi_Click. This must run only
             // once, or the entries are duplicated.
-            foreach (FileNewItem remodel in m_FileItems.m_Items)
+            foreach (FileNewItem newItem in m_FileItems.m_Items)
             {
                 MenuItem item = new MenuItem();
 
-                item.Header = remodel._Name;
+                item.Header = newItem._Name;
                 item.Margin = new Thickness(0, -2, 0, -2);
                 item.Padding = new Thickness(5, 10, 5, 10);
                 item.Background = new System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromArgb(255, 191, 200, 227));
-                item.Tag = remodel;
+                item.Tag = newItem;
                 item.Click += mi_Click;
                 Menu1_FileNew.Items.Add(item);
-                if (l_iteam != null)
+                if (l_newMenu != null)
                 {
                     MenuItem item2 = new MenuItem();
-                    item2.Header = remodel._Name;
+                    item2.Header = newItem._Name;
                     item2.Margin = new Thickness(0, -2, 0, -2);
                     item2.Padding = new Thickness(5, 10, 5, 10);
                     item2.Background = new System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromArgb(255, 191, 200, 227));
-                    item2.Tag = remodel;
+                    item2.Tag = newItem;
                     item2.Click += mi_Click;
-                    l_iteam.Items.Add(item2);
+                    l_newMenu.Items.Add(item2);
                 }
             }
         }
@@ -1206,21 +1206,21 @@ namespace belneNo
         {
             if (bExec)
             {
-                var selectedCities = new List<FileData>();
-                foreach (FileData name in lv1.SelectedItems)
+                var selected = new List<FileData>();
+                foreach (FileData data in lv1.SelectedItems)
                 {
-                    selectedCities.Add(name);
+                    selected.Add(data);
                 }
                 // SelectedItems is copied first because it is a live collection that Clear
                 // empties. The inversion then selects every item not in the copy, using FileData
                 // equality.
                 lv1.SelectedItems.Clear();
 
-                foreach (FileData name in lv1.Items)
+                foreach (FileData data in lv1.Items)
                 {
-                    if (selectedCities.Contains(name) == false)
+                    if (selected.Contains(data) == false)
                     {
-                        lv1.SelectedItems.Add(name);
+                        lv1.SelectedItems.Add(data);
                     }
                 }
             }
