@@ -167,9 +167,9 @@ namespace belneNo
                 string.Format("/v \"{0}\" /p \"{1}\" /n \"{2}\"",
                 _codeFile, EscapeArg(strOldCryptPW), EscapeArg(strNewCryptPW));
 
-            bool a = execCrypt(strParam);
+            bool bRC = execCrypt(strParam);
             CCommon.m_bFormatting = false;
-            return a;
+            return bRC;
         }
 
         /// <summary>
@@ -225,10 +225,10 @@ namespace belneNo
                 string.Format("/v \"{0}\" /s {1} /p \"{2}\"",
                 _codeFile, sz, EscapeArg(strCryptPW));
 
-            bool b = execFormat(strParam);
+            bool bRC = execFormat(strParam);
             CCommon.m_bFormatting = false;
 
-            return b;
+            return bRC;
         }
 
         //コマンドライン引数の引用符内で使えるようにエスケープする

@@ -182,14 +182,14 @@ namespace belneNo
 			if ( Directory.Exists(path) == false)
 				Directory.CreateDirectory(path);
 
-			string str7 = string.Format("{0}\\makeCrypt.log", path);
+			string strLogFile = string.Format("{0}\\makeCrypt.log", path);
 			// The line is the timestamp, two spaces, then "type:count".
-			string str8 = string.Format("{0}  {1}:{2}", DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss"), type, m_Count.ToString());
+			string strLine = string.Format("{0}  {1}:{2}", DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss"), type, m_Count.ToString());
 			System.IO.StreamWriter writer;
 			try
 			{
-				writer = new System.IO.StreamWriter(str7, true);
-				writer.WriteLine(str8);
+				writer = new System.IO.StreamWriter(strLogFile, true);
+				writer.WriteLine(strLine);
 				writer.Flush();
 				writer.Close();
 			}
