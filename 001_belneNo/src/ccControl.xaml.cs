@@ -995,12 +995,12 @@ namespace belneNo
             // 使用可能までの待ち時間がかかる
             procMsg = "デバイスの接続待ちです";
             OnPropertyChanged("procMsg");
-            string str1 = string.Format("{0}\\wbUSBSys", CCommon.g_codeFile.Substring(0, 2));
+            string strSysFolder = string.Format("{0}\\wbUSBSys", CCommon.g_codeFile.Substring(0, 2));
             // Up to 20 tries, 1 s apart (about 20 s), for the stick's wbUSBSys folder to become
             // reachable again after the ejection above.
             for (nCount = 0; nCount < 20; nCount++)
             {
-                if (Directory.Exists(str1))
+                if (Directory.Exists(strSysFolder))
                 {
                     break;
                 }
@@ -1012,9 +1012,9 @@ namespace belneNo
             // it runs) then sends "USBv2:NG;" and waits for exec.dat, which reverses the
             // "USBv2:OK" request made above.
             m_bUSBLimit = true;
-            if (!Directory.Exists(str1))
+            if (!Directory.Exists(strSysFolder))
             {
-                m_errMsg = string.Format("ドライブ( {0} )が認識できないため、使用できません。", str1.Substring(0, 3));
+                m_errMsg = string.Format("ドライブ( {0} )が認識できないため、使用できません。", strSysFolder.Substring(0, 3));
                 return false;
             }
 
@@ -2284,18 +2284,18 @@ namespace belneNo
                 m_timer15 = new Timer(callback15, null, 0, 500);
                 // クリップボードの機能を無効にする
                 // クラウドクリップボード
-                string str = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
-                string str1;
-                str1 = "CloudClipboardAutomaticUpload";
+                string strKey = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
+                string strValueName;
+                strValueName = "CloudClipboardAutomaticUpload";
                 try
                 {
                     // Registry.GetValue returns the default 0 when the value is absent, but null
                     // when the key is absent. The cast then throws and is caught, as is a value
                     // that is not a DWORD. Only a value of exactly 1 is rewritten to 0.
-                    int a = (int)Registry.GetValue(str, str1, 0);
-                    if (a == 1)
+                    int iValue = (int)Registry.GetValue(strKey, strValueName, 0);
+                    if (iValue == 1)
                     {
-                        Registry.SetValue(str, str1, 0, RegistryValueKind.DWord);
+                        Registry.SetValue(strKey, strValueName, 0, RegistryValueKind.DWord);
                     }
                 }
                 catch (Exception)
@@ -2360,15 +2360,15 @@ namespace belneNo
             // if it was turned back on.
             CloseUniversalWindow();
 
-            string str = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
-            string str1;
-            str1 = "EnableClipboardHistory";
+            string strKey = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
+            string strValueName;
+            strValueName = "EnableClipboardHistory";
             try
             {
-                int a = (int)Registry.GetValue(str, str1, 0);
-                if (a == 1)
+                int iValue = (int)Registry.GetValue(strKey, strValueName, 0);
+                if (iValue == 1)
                 {
-                    Registry.SetValue(str, str1, 0, RegistryValueKind.DWord);
+                    Registry.SetValue(strKey, strValueName, 0, RegistryValueKind.DWord);
                 }
             }
             catch (Exception)
