@@ -111,13 +111,13 @@ namespace belneNo
 			{
 				// FileName is searched in user Templates, common Templates, Windows\ShellNew, then
 				// as given. Example: "x.docx" found in user Templates becomes that full path.
-				// _NoTempFile is false only when FileName is set and no file is found.
+				// _TemplateReady is false only when FileName is set and no file is found.
 				if (item._param != "")
 				{
 					string tmp = string.Format("{0}\\{1}", userTemp, item._param);
 					if (File.Exists(tmp))
 					{
-						item._NoTempFile = true;
+						item._TemplateReady = true;
 						item._param = tmp;
 					}
 					else
@@ -125,7 +125,7 @@ namespace belneNo
 						tmp = string.Format("{0}\\{1}", commonTemp, item._param);
 						if (File.Exists(tmp))
 						{
-							item._NoTempFile = true;
+							item._TemplateReady = true;
 							item._param = tmp;
 						}
 						else
@@ -133,7 +133,7 @@ namespace belneNo
 							tmp = string.Format("{0}\\ShellNew\\{1}", winPath, item._param);
 							if (File.Exists(tmp))
 							{
-								item._NoTempFile = true;
+								item._TemplateReady = true;
 								item._param = tmp;
 							}
 							else
@@ -141,11 +141,11 @@ namespace belneNo
 								tmp = item._param;
 								if (File.Exists(tmp))
 								{
-									item._NoTempFile = true;
+									item._TemplateReady = true;
 								}
 								else
 								{
-									item._NoTempFile = false;
+									item._TemplateReady = false;
 								}
 							}
 						}
@@ -154,7 +154,7 @@ namespace belneNo
 				else
 				{
 					// No FileName means a NullFile entry, which needs no template file.
-					item._NoTempFile = true;
+					item._TemplateReady = true;
 				}
 
 				string ext = item._ext;
@@ -190,7 +190,7 @@ namespace belneNo
 		public string _key;
 		public string _param;
 		public string _Name = "";
-		public bool _NoTempFile;
+		public bool _TemplateReady;
 
 		public FileNewItem(string ext, string key, string param)
 		{
