@@ -106,7 +106,7 @@ namespace belneNo
                 if (_IsDirectory) //ディレクトリの時はフォルダのアイコン表示
                 {
                     SHFILEINFO shinfo = new SHFILEINFO();
-                    IntPtr hSuccess = SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
+                    SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                     System.Drawing.Icon icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
                     Bitmap bitmap = icon.ToBitmap();
                     DestroyIcon(shinfo.hIcon);
@@ -135,7 +135,7 @@ namespace belneNo
                             {
                                 //exeファイルのアイコン取得
                                 shinfo = new SHFILEINFO();
-                                IntPtr hSuccess = SHGetFileInfo(arg0, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
+                                SHGetFileInfo(arg0, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                                 icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
                                 Bitmap bitmap = icon.ToBitmap();
                                 DestroyIcon(shinfo.hIcon);
@@ -149,7 +149,7 @@ namespace belneNo
                         else
                         {
                             shinfo = new SHFILEINFO();
-                            IntPtr hSuccess = SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
+                            SHGetFileInfo(_path, 0, ref shinfo, (uint)Marshal.SizeOf(shinfo), SHGFI_ICON);
                             icon = System.Drawing.Icon.FromHandle(shinfo.hIcon);
                             Bitmap bitmap = icon.ToBitmap();
                             DestroyIcon(shinfo.hIcon);
@@ -197,7 +197,7 @@ namespace belneNo
             // characters).
             info.szDisplayName = new string(Convert.ToChar(0), 260);
             info.szTypeName = new string(Convert.ToChar(0), 80);
-            IntPtr hSuccess = SHGetFileInfo(_path, 0, ref info, (uint)Marshal.SizeOf(info), SHGFI_TYPENAME);
+            SHGetFileInfo(_path, 0, ref info, (uint)Marshal.SizeOf(info), SHGFI_TYPENAME);
             _Kind = info.szTypeName;
         }
         //Bitmapの変換用
