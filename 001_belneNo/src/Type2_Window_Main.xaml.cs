@@ -849,7 +849,7 @@ namespace belneNo
                                 {
                                     string strMsg = string.Format("管理者によりアプリケーション( {0} )の起動が制限されています。", System.IO.Path.GetFileNameWithoutExtension(ExeFile));
                                     MessageBox.Show(strMsg, CCommon.g_AppName, MessageBoxButton.OK, MessageBoxImage.Hand);
-                                    return false; ;
+                                    return false;
                                 }
                             }
                             else if (CCommon.m_strRestrict.Length >= 11 && CCommon.m_strRestrict[9] == '1' && CCommon.m_strDisallowRun.Count > 0)
@@ -867,7 +867,7 @@ namespace belneNo
                                 {
                                     string strMsg = string.Format("管理者によりアプリケーション( {0} )の起動が制限されています。", System.IO.Path.GetFileNameWithoutExtension(ExeFile));
                                     MessageBox.Show(strMsg, CCommon.g_AppName, MessageBoxButton.OK, MessageBoxImage.Hand);
-                                    return false; ;
+                                    return false;
                                 }
                             }
                         }
@@ -957,7 +957,7 @@ namespace belneNo
                         string l_strFile_Name = Path.GetFileNameWithoutExtension(data.Path);
                         string l_strFile_ex = Path.GetExtension(data.Path);
 
-                        l_strFile_New = string.Format("{0}\\{1} - コピー{2}", dataFolder, l_strFile_Name, l_strFile_ex); ;
+                        l_strFile_New = string.Format("{0}\\{1} - コピー{2}", dataFolder, l_strFile_Name, l_strFile_ex);
                         if (File.Exists(l_strFile_New))
                         {
                             int l_nLoop;
@@ -1109,7 +1109,7 @@ namespace belneNo
                 return true;
             }
 
-            return lv1.SelectedItems.Count > 0; ;
+            return lv1.SelectedItems.Count > 0;
         }
 
         private bool List_SelectItemPaste(bool bExec = false)
