@@ -1099,8 +1099,8 @@ namespace belneNo
             CCommon.g_log.Print(0, "  StartProc02 [ドライブを非表示] [{0}],[{1}]" , CCommon.g_codeFile[0].ToString() , CCommon.g_CryptFile.MountDrive[0].ToString());
             DispChangeExplorer(true);
             int i;
-            uint flag = 0;
-            uint flag1 = 0;
+            uint flagStick = 0;
+            uint flagMount = 0;
             // Each drive letter becomes its bit in a drive mask, where bit 0 is A. For example, a
             // stick on 'E' gives 1<<4 = 16 and a mount drive 'F' gives 32, so "DRIVE:48" is sent.
             // Only an uppercase letter matches; any other character leaves that part of the mask
@@ -1111,7 +1111,7 @@ namespace belneNo
                 // matters.
                 if (('A' + i) == CCommon.g_codeFile[0])
                 {
-                    flag = (((UInt32)1) << i);
+                    flagStick = (((UInt32)1) << i);
                     break;
                 }
             }
@@ -1119,11 +1119,11 @@ namespace belneNo
             {
                 if (('A' + i) == CCommon.g_CryptFile.MountDrive[0])
                 {
-                    flag1 = (((UInt32)1) << i);
+                    flagMount = (((UInt32)1) << i);
                     break;
                 }
             }
-            string strDrives = string.Format("DRIVE:{0}", flag | flag1);
+            string strDrives = string.Format("DRIVE:{0}", flagStick | flagMount);
             if (!CCommon.SendPipe(strDrives))
             {
                 m_errMsg = "システム異常です。\r\nアプリを終了し、パソコンを再起動してください。";
@@ -1248,12 +1248,12 @@ namespace belneNo
             {
                 String strKey = string.Format("file-{0}", i);
                 CCommon.GetPrivateProfileString("exception", strKey, "", strWork, strWork.Capacity, strENV);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strExpList.Add(str1);
+                CCommon.m_strExpList.Add(strValue);
             }
 
             /*-----------------------------------------
@@ -1638,8 +1638,8 @@ namespace belneNo
         private void OperationLog(string Msg)
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             // Session log lines are tab-separated and written in Shift_JIS: "D" for operation
             // messages, "C" for file events, and "B1"/"B2" for start and end. While m_strLogFile
@@ -1649,32 +1649,32 @@ namespace belneNo
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
-            str1 = str + "\t" + "D" + "\t" + Msg;
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strLine = strTime + "\t" + "D" + "\t" + Msg;
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true, Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         private void FileLog(int mode, string data)
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             if (CCommon.m_strLogFile == "")
             {
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
             // A line looks like: time, C, 1, F:\a.txt, separated by tabs.
-            str1 = string.Format("{0}\tC\t{1}\t{2}", str, mode.ToString(), data);
+            strLine = string.Format("{0}\tC\t{1}\t{2}", strTime, mode.ToString(), data);
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true , Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         /*----------------------------------------------------
@@ -1687,29 +1687,29 @@ namespace belneNo
         private void ProcLog(int mode, string Msg = "")
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             if (CCommon.m_strLogFile == "")
             {
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
             // Mode 0 writes the B1 start line with host and user. Any other mode writes a bare B2
             // end line and ignores Msg.
             if (mode == 0)
             {
-                str1 = str + "\t" + "B1" + "\t" + CCommon.g_strHost + "\t" + CCommon.g_strUser + "\t" + Msg;
+                strLine = strTime + "\t" + "B1" + "\t" + CCommon.g_strHost + "\t" + CCommon.g_strUser + "\t" + Msg;
             }
             else
             {
-                str1 = str + "\t" + "B2";
+                strLine = strTime + "\t" + "B2";
             }
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true , Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         #endregion
@@ -2028,24 +2028,24 @@ namespace belneNo
                 // appended to the existing lists.
                 string strKey = string.Format("Disallow{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strDisallowRun.Add(str1);
+                CCommon.m_strDisallowRun.Add(strValue);
             }
             // 実行を制限するプロセス
             for (int i = 0; i < 1000; i++)
             {
                 string strKey = string.Format("Restrict{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strRestrictRun.Add(str1);
+                CCommon.m_strRestrictRun.Add(strValue);
             }
 
             // 実行を許可するURL
@@ -2053,12 +2053,12 @@ namespace belneNo
             {
                 string strKey = string.Format("AllowURL{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strAllowURL.Add(str1);
+                CCommon.m_strAllowURL.Add(strValue);
             }
             if (CCommon.m_strAllowURL.Count > 0)
             {
