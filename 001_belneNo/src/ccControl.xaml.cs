@@ -709,7 +709,7 @@ namespace belneNo
                 {
                     continue;
                 }
-                Int32 nSize = CCommon.GetFileSize(hWorkFile, IntPtr.Zero);
+                CCommon.GetFileSize(hWorkFile, IntPtr.Zero);
                 CCommon.CloseHandle(hWorkFile);
             }
         }
@@ -995,12 +995,12 @@ namespace belneNo
             // 使用可能までの待ち時間がかかる
             procMsg = "デバイスの接続待ちです";
             OnPropertyChanged("procMsg");
-            string str1 = string.Format("{0}\\wbUSBSys", CCommon.g_codeFile.Substring(0, 2));
+            string strSysFolder = string.Format("{0}\\wbUSBSys", CCommon.g_codeFile.Substring(0, 2));
             // Up to 20 tries, 1 s apart (about 20 s), for the stick's wbUSBSys folder to become
             // reachable again after the ejection above.
             for (nCount = 0; nCount < 20; nCount++)
             {
-                if (Directory.Exists(str1))
+                if (Directory.Exists(strSysFolder))
                 {
                     break;
                 }
@@ -1012,9 +1012,9 @@ namespace belneNo
             // it runs) then sends "USBv2:NG;" and waits for exec.dat, which reverses the
             // "USBv2:OK" request made above.
             m_bUSBLimit = true;
-            if (!Directory.Exists(str1))
+            if (!Directory.Exists(strSysFolder))
             {
-                m_errMsg = string.Format("ドライブ( {0} )が認識できないため、使用できません。", str1.Substring(0, 3));
+                m_errMsg = string.Format("ドライブ( {0} )が認識できないため、使用できません。", strSysFolder.Substring(0, 3));
                 return false;
             }
 
@@ -1099,8 +1099,8 @@ namespace belneNo
             CCommon.g_log.Print(0, "  StartProc02 [ドライブを非表示] [{0}],[{1}]" , CCommon.g_codeFile[0].ToString() , CCommon.g_CryptFile.MountDrive[0].ToString());
             DispChangeExplorer(true);
             int i;
-            uint flag = 0;
-            uint flag1 = 0;
+            uint flagStick = 0;
+            uint flagMount = 0;
             // Each drive letter becomes its bit in a drive mask, where bit 0 is A. For example, a
             // stick on 'E' gives 1<<4 = 16 and a mount drive 'F' gives 32, so "DRIVE:48" is sent.
             // Only an uppercase letter matches; any other character leaves that part of the mask
@@ -1111,7 +1111,7 @@ namespace belneNo
                 // matters.
                 if (('A' + i) == CCommon.g_codeFile[0])
                 {
-                    flag = (((UInt32)1) << i);
+                    flagStick = (((UInt32)1) << i);
                     break;
                 }
             }
@@ -1119,11 +1119,11 @@ namespace belneNo
             {
                 if (('A' + i) == CCommon.g_CryptFile.MountDrive[0])
                 {
-                    flag1 = (((UInt32)1) << i);
+                    flagMount = (((UInt32)1) << i);
                     break;
                 }
             }
-            string strDrives = string.Format("DRIVE:{0}", flag | flag1);
+            string strDrives = string.Format("DRIVE:{0}", flagStick | flagMount);
             if (!CCommon.SendPipe(strDrives))
             {
                 m_errMsg = "システム異常です。\r\nアプリを終了し、パソコンを再起動してください。";
@@ -1203,7 +1203,6 @@ namespace belneNo
                 共通設定取得
             -----------------------------------------*/
             StringBuilder strWork = new StringBuilder(1024);
-            String strHost;
 
             String strENV;
             strENV= CCommon.g_EnvPath + @"\Setting.ini";
@@ -1249,12 +1248,12 @@ namespace belneNo
             {
                 String strKey = string.Format("file-{0}", i);
                 CCommon.GetPrivateProfileString("exception", strKey, "", strWork, strWork.Capacity, strENV);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strExpList.Add(str1);
+                CCommon.m_strExpList.Add(strValue);
             }
 
             /*-----------------------------------------
@@ -1639,8 +1638,8 @@ namespace belneNo
         private void OperationLog(string Msg)
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             // Session log lines are tab-separated and written in Shift_JIS: "D" for operation
             // messages, "C" for file events, and "B1"/"B2" for start and end. While m_strLogFile
@@ -1650,32 +1649,32 @@ namespace belneNo
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
-            str1 = str + "\t" + "D" + "\t" + Msg;
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strLine = strTime + "\t" + "D" + "\t" + Msg;
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true, Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         private void FileLog(int mode, string data)
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             if (CCommon.m_strLogFile == "")
             {
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
             // A line looks like: time, C, 1, F:\a.txt, separated by tabs.
-            str1 = string.Format("{0}\tC\t{1}\t{2}", str, mode.ToString(), data);
+            strLine = string.Format("{0}\tC\t{1}\t{2}", strTime, mode.ToString(), data);
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true , Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         /*----------------------------------------------------
@@ -1688,29 +1687,29 @@ namespace belneNo
         private void ProcLog(int mode, string Msg = "")
         {
             DateTime datetime = DateTime.Now;
-            string str;
-            string str1;
+            string strTime;
+            string strLine;
 
             if (CCommon.m_strLogFile == "")
             {
                 return;
             }
 
-            str = datetime.ToString("yyyy/MM/dd HH:mm:ss");
+            strTime = datetime.ToString("yyyy/MM/dd HH:mm:ss");
             // Mode 0 writes the B1 start line with host and user. Any other mode writes a bare B2
             // end line and ignores Msg.
             if (mode == 0)
             {
-                str1 = str + "\t" + "B1" + "\t" + CCommon.g_strHost + "\t" + CCommon.g_strUser + "\t" + Msg;
+                strLine = strTime + "\t" + "B1" + "\t" + CCommon.g_strHost + "\t" + CCommon.g_strUser + "\t" + Msg;
             }
             else
             {
-                str1 = str + "\t" + "B2";
+                strLine = strTime + "\t" + "B2";
             }
 
             using (StreamWriter writer = new StreamWriter(CCommon.m_strLogFile, true , Encoding.GetEncoding("Shift_JIS")))
             {
-                writer.WriteLine(str1);
+                writer.WriteLine(strLine);
             }
         }
         #endregion
@@ -1821,8 +1820,7 @@ namespace belneNo
                 CCommon.g_log.Print(0, "  ExitProc0 [USB書き込み制限]");
                 procMsg = "制限の変更";
                 OnPropertyChanged("procMsg");
-                string str = "USBv2:NG;";
-                CCommon.SendPipe(str);
+                CCommon.SendPipe("USBv2:NG;");
             }
 
             CCommon.debugMsg("ExitProc0 -10");
@@ -2030,24 +2028,24 @@ namespace belneNo
                 // appended to the existing lists.
                 string strKey = string.Format("Disallow{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strDisallowRun.Add(str1);
+                CCommon.m_strDisallowRun.Add(strValue);
             }
             // 実行を制限するプロセス
             for (int i = 0; i < 1000; i++)
             {
                 string strKey = string.Format("Restrict{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strRestrictRun.Add(str1);
+                CCommon.m_strRestrictRun.Add(strValue);
             }
 
             // 実行を許可するURL
@@ -2055,12 +2053,12 @@ namespace belneNo
             {
                 string strKey = string.Format("AllowURL{0:000}", i);
                 CCommon.GetPrivateProfileString("Info", strKey, "", strWork, strWork.Capacity, CCommon.g_paramFile);
-                string str1 = strWork.ToString();
-                if (str1 == "")
+                string strValue = strWork.ToString();
+                if (strValue == "")
                 {
                     break;
                 }
-                CCommon.m_strAllowURL.Add(str1);
+                CCommon.m_strAllowURL.Add(strValue);
             }
             if (CCommon.m_strAllowURL.Count > 0)
             {
@@ -2286,18 +2284,18 @@ namespace belneNo
                 m_timer15 = new Timer(callback15, null, 0, 500);
                 // クリップボードの機能を無効にする
                 // クラウドクリップボード
-                string str = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
-                string str1;
-                str1 = "CloudClipboardAutomaticUpload";
+                string strKey = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
+                string strValueName;
+                strValueName = "CloudClipboardAutomaticUpload";
                 try
                 {
                     // Registry.GetValue returns the default 0 when the value is absent, but null
                     // when the key is absent. The cast then throws and is caught, as is a value
                     // that is not a DWORD. Only a value of exactly 1 is rewritten to 0.
-                    int a = (int)Registry.GetValue(str, str1, 0);
-                    if (a == 1)
+                    int iValue = (int)Registry.GetValue(strKey, strValueName, 0);
+                    if (iValue == 1)
                     {
-                        Registry.SetValue(str, str1, 0, RegistryValueKind.DWord);
+                        Registry.SetValue(strKey, strValueName, 0, RegistryValueKind.DWord);
                     }
                 }
                 catch (Exception)
@@ -2362,15 +2360,15 @@ namespace belneNo
             // if it was turned back on.
             CloseUniversalWindow();
 
-            string str = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
-            string str1;
-            str1 = "EnableClipboardHistory";
+            string strKey = @"HKEY_CURRENT_USER\SOFTWARE\Microsoft\Clipboard";
+            string strValueName;
+            strValueName = "EnableClipboardHistory";
             try
             {
-                int a = (int)Registry.GetValue(str, str1, 0);
-                if (a == 1)
+                int iValue = (int)Registry.GetValue(strKey, strValueName, 0);
+                if (iValue == 1)
                 {
-                    Registry.SetValue(str, str1, 0, RegistryValueKind.DWord);
+                    Registry.SetValue(strKey, strValueName, 0, RegistryValueKind.DWord);
                 }
             }
             catch (Exception)
