@@ -102,7 +102,7 @@ EndPath1:
                 Dim Key As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\STUD\wbWorkSS")
                 Key.SetValue("ProductKey", strEnc)
                 Key.Close()
-                g_Log.Print(0, "  パスワード変更")
+                g_Log.Print(LL_ERR, "  パスワード変更")
             Catch ex As Exception
                 m_iCount = 0
                 Dim strMsg = "パスワードを変更できません。"

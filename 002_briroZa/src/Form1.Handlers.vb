@@ -43,7 +43,7 @@ Partial Public Class Form1
                         cLetter(0).ToString.ToUpper)
 
                     ListBox1.Items.Insert(0, strMessage)
-                    g_Log.Print(9, " >Form1::デバイスの挿入({0})", iDriveLetter.ToString)
+                    g_Log.Print(LL_INFO, " >Form1::デバイスの挿入({0})", iDriveLetter.ToString)
 
 
                     ' Each arrival ORs its unit mask bit into m_iDeviceAdd, so plugs that land
@@ -112,7 +112,7 @@ Partial Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim I As Integer
 
-        g_Log.Print(9, "Form1_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "Form1_Load -------------------------------------------")
 
         Label2.Text = g_OSVersion
         m_strUSBInfoFile = String.Format("{0}\aaa.txt", g_DataPath)
@@ -150,7 +150,7 @@ Partial Public Class Form1
         ' g_ShareName values used at load.
         Call SaveInfoDB(m_SelectDB.m_strServer, m_SelectDB.m_strShare)
 
-        g_Log.Print(9, "------------------------------------------- Form1_Closed")
+        g_Log.Print(LL_INFO, "------------------------------------------- Form1_Closed")
     End Sub
 
     Private Sub 最新の情報に更新RToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles USBメモリ情報の更新ToolStripMenuItem.Click

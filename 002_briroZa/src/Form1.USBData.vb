@@ -55,7 +55,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName2() {0} {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName2() {0} {1}", strSQL, ex.Message)
             If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
@@ -76,7 +76,7 @@ Partial Public Class Form1
             ' rebuilt.
             m_bChangeLetUSB = True
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName2() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName2() [{0}] {1}", strSQL, ex.Message)
             Return False
         End Try
 
@@ -94,7 +94,7 @@ Partial Public Class Form1
         Try
             m_cn.Execute(strInsert, , -1)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName2() [{0}] {1}", strInsert, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName2() [{0}] {1}", strInsert, ex.Message)
             Return False
         End Try
 
@@ -150,7 +150,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName3() {0} {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName3() {0} {1}", strSQL, ex.Message)
             If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
@@ -178,7 +178,7 @@ Partial Public Class Form1
             m_bChangeDB = True
             m_bChangeLetUSB = True
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName3() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName3() [{0}] {1}", strSQL, ex.Message)
             Return False
         End Try
 
@@ -195,7 +195,7 @@ Partial Public Class Form1
         Try
             m_cn.Execute(strInsert, , -1)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_SetUserName3() [{0}] {1}", strInsert, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_SetUserName3() [{0}] {1}", strInsert, ex.Message)
             Return False
         End Try
 
@@ -224,7 +224,7 @@ Partial Public Class Form1
             GetUSBDataCount = IIf(IsDBNull(rs.Fields(0).Value), 0, rs.Fields(0).Value)
             rs.Close()
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::GetUSBDataCount() [{0}] {1}", work, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::GetUSBDataCount() [{0}] {1}", work, ex.Message)
             Return -1
         End Try
 
@@ -324,7 +324,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DispUSBInfo() [{0}] {1}", work, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DispUSBInfo() [{0}] {1}", work, ex.Message)
 
         Finally
             ' Close can fail when Open did not succeed. That error is ignored so that it does not
@@ -415,7 +415,7 @@ Partial Public Class Form1
             m_bFindUSBKey = True
         Catch ex As Exception
             ret_val = False
-            g_Log.Print(0, " *Form1::DB_USBData() [{0}] {1}", work, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_USBData() [{0}] {1}", work, ex.Message)
             Return False
         End Try
 
@@ -443,7 +443,7 @@ Partial Public Class Form1
         Try
             m_cn.Execute(work, , -1)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_USBData() [{0}] {1}", work, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_USBData() [{0}] {1}", work, ex.Message)
         End Try
 
         Return ret_val  '成功してればTrueを返す

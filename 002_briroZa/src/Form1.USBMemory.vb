@@ -160,7 +160,7 @@ Partial Public Class Form1
                 Next
             Next
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::GetDriveInfo() {0}", ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::GetDriveInfo() {0}", ex.Message)
         End Try
 
         If ComboDrive.Items.Contains(strSelect) Then
@@ -199,7 +199,7 @@ Partial Public Class Form1
                 iResult = vol.Dismount(False, True)
             Next
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::RemoveDrive() {0} {1}", strDrive, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::RemoveDrive() {0} {1}", strDrive, ex.Message)
         End Try
         If iResult = 0 Then
             ListBox1.Items.Insert(0, String.Format("取り出し -- {0}", strDrive))
@@ -359,7 +359,7 @@ Partial Public Class Form1
             Dim strText As String = System.Text.Encoding.GetEncoding("shift_jis").GetString(File.ReadAllBytes(strFile))
             Return strText.Split(ChrW(0))(0).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::ReadSystemFile() {0} {1}", strFile, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::ReadSystemFile() {0} {1}", strFile, ex.Message)
             Return New String() {}
         End Try
     End Function
@@ -411,7 +411,7 @@ Partial Public Class Form1
             byAry(120) = CByte(strName.Length)
             File.WriteAllBytes(String.Format("{0}\{1}", strDrive, USERNAME_FILE), byAry)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::SaveSystemInfo() {0} {1}", filename, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::SaveSystemInfo() {0} {1}", filename, ex.Message)
             Return False
         End Try
         Return True
@@ -420,7 +420,7 @@ Partial Public Class Form1
     Private Function WriteSystemFile(ByVal strFile As String, ByVal strText As String) As Boolean
         Dim byText() As Byte = System.Text.Encoding.GetEncoding("shift_jis").GetBytes(strText)
         If byText.Length > m_iFileSize Then
-            g_Log.Print(0, " *Form1::WriteSystemFile() {0} {1} > {2}", strFile, byText.Length, m_iFileSize)
+            g_Log.Print(LL_ERR, " *Form1::WriteSystemFile() {0} {1} > {2}", strFile, byText.Length, m_iFileSize)
             wbMessageBox("USBメモリに情報を書き込めません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
@@ -449,7 +449,7 @@ Partial Public Class Form1
             File.WriteAllText(strFile, "")
             File.Delete(strFile)
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::CheckUSB() {0} {1}", strFile, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::CheckUSB() {0} {1}", strFile, ex.Message)
             bWrite = False
         End Try
         LblMsg3.Visible = False
@@ -499,7 +499,7 @@ Partial Public Class Form1
             Dim dirInfo As DirectoryInfo = Directory.CreateDirectory(String.Format("{0}\wbUSBSys", strDrive))
             dirInfo.Attributes = dirInfo.Attributes Or FileAttributes.Hidden Or FileAttributes.System
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::InitUSB() {0} {1}", strDrive, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::InitUSB() {0} {1}", strDrive, ex.Message)
             wbMessageBox("USBメモリを初期化できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End Try
@@ -557,7 +557,7 @@ Partial Public Class Form1
                 pc.sAntiVirus &= IIf(pc.sAntiVirus = "", "", vbTab) & o.displayName
             Next
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::LetThisMAC() {0}", ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::LetThisMAC() {0}", ex.Message)
             wbMessageBox("このPCの情報を取得できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End Try
@@ -596,7 +596,7 @@ Partial Public Class Form1
         Try
             If File.Exists(String.Format("{0}\wbUSBData", strDrive)) Then File.Delete(String.Format("{0}\wbUSBData", strDrive))
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::ReturnUSB() {0} {1}", strDrive, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::ReturnUSB() {0} {1}", strDrive, ex.Message)
         End Try
         If DB_SetUserName2(m_SelectUSBID, "", g_strUSBStart, g_strUSBEnd) Then
             If DB_Execute("UPDATE USBData SET [PCs]=0,[LastDate]=? WHERE [ID]=?", Now, m_SelectUSBID) Then DB_Log(3)
@@ -629,7 +629,7 @@ Partial Public Class Form1
             Directory.CreateDirectory(String.Format("{0}\wbUSBSys", ComboDrive.Text))
             File.WriteAllText(String.Format("{0}\wbUSBSys\Key.dat", ComboDrive.Text), makeMD5(m_SelectUSBID.ToUpper))
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::MakeCancelkey() {0}", ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::MakeCancelkey() {0}", ex.Message)
         End Try
     End Sub
 #End Region
@@ -651,7 +651,7 @@ Partial Public Class Form1
             m_bChangeLetUSB = True
             Return True
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_Execute() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_Execute() [{0}] {1}", strSQL, ex.Message)
             Return False
         End Try
     End Function

@@ -34,7 +34,7 @@ Partial Public Class Form2
         For ix As Integer = 0 To ListViewUSB.Items.Count - 1
             Dim strSNo As String
             ' SerialNo
-            strSNo = ListViewUSB.Items(ix).SubItems(0).Text.ToUpper
+            strSNo = ListViewUSB.Items(ix).SubItems(Ix_ID).Text.ToUpper
             Dim md5 As String
             md5 = makeMD5(strSNo)
 
@@ -49,7 +49,7 @@ Partial Public Class Form2
 
             ' An empty result means there is no Home key, and the existing cell text is kept.
             If (strRet <> "") Then
-                ListViewUSB.Items(ix).SubItems(16).Text = strRet
+                ListViewUSB.Items(ix).SubItems(Ix_Home).Text = strRet
             End If
         Next
 
@@ -62,8 +62,8 @@ Partial Public Class Form2
     End Sub
 
     ''' <summary>
-    ''' Writes the checked rows to a Shift_JIS text file, one line per row: status, subitem 4,
-    ''' subitem 2, subitem 3 and subitem 6.
+    ''' Writes the checked rows to a Shift_JIS text file, one line per row: status, Ix_SN,
+    ''' Ix_Maker, Ix_Mode and Ix_User.
     ''' </summary>
     Private Sub FileSave()
 
@@ -109,10 +109,10 @@ Partial Public Class Form2
                     ' extra field to the line.
                     str = String.Join(",",
                                       strText,
-                                      ListViewUSB.Items(ix).SubItems(4).Text,
-                                      ListViewUSB.Items(ix).SubItems(2).Text,
-                                      ListViewUSB.Items(ix).SubItems(3).Text,
-                                      ListViewUSB.Items(ix).SubItems(6).Text)
+                                      ListViewUSB.Items(ix).SubItems(Ix_SN).Text,
+                                      ListViewUSB.Items(ix).SubItems(Ix_Maker).Text,
+                                      ListViewUSB.Items(ix).SubItems(Ix_Mode).Text,
+                                      ListViewUSB.Items(ix).SubItems(Ix_User).Text)
 
                     sw.WriteLine(str)
                 End If
@@ -143,7 +143,7 @@ Partial Public Class Form2
             rs.Close()
             If CInt(NowNum) = nNum Then Return True
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
             If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             Return False
         End Try
@@ -161,12 +161,12 @@ Partial Public Class Form2
             Try
                 m_cn.Execute(str)
             Catch ex As Exception
-                g_Log.Print(0, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
+                g_Log.Print(LL_ERR, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
                 Return False
             End Try
 
         Catch ex As Exception
-            g_Log.Print(0, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
+            g_Log.Print(LL_ERR, " *Form1::DB_LetMACNum() {0} {1}", str, ex.Message)
             Return False
         End Try
         Return True
@@ -229,18 +229,18 @@ Partial Public Class Form2
                 If ListViewUSB.Items(i).Checked Then
                     Dim strWhere As String
                     str = "INSERT INTO USBDataM([Location],[ID],[Purchase],[Maker],[Mode],[Num],[User],[Type]) "
-                    ' Subitem 0 goes to ID, 1 to Purchase, 2 to Maker, 3 to Mode, 4 to Num and 6
-                    ' to User. Subitem 5 goes to Type through TypeToInt. ImportData reads these
+                    ' Ix_SN goes to Num and Ix_Type to Type through TypeToInt; the other columns
+                    ' go to those of their own names. ImportData reads these
                     ' same USBDataM columns back.
                     strWhere = String.Format("SELECT '{0}','{1}',#{2}#,'{3}','{4}','{5}','{6}',{7}",
                                              SqlStr(m_NowGroup),
-                                             SqlStr(ListViewUSB.Items(i).SubItems(0).Text),
-                                             SqlDate(ListViewUSB.Items(i).SubItems(1).Text),
-                                             SqlStr(ListViewUSB.Items(i).SubItems(2).Text),
-                                             SqlStr(ListViewUSB.Items(i).SubItems(3).Text),
-                                             SqlStr(ListViewUSB.Items(i).SubItems(4).Text),
-                                             SqlStr(ListViewUSB.Items(i).SubItems(6).Text),
-                                             TypeToInt(ListViewUSB.Items(i).SubItems(5).Text)
+                                             SqlStr(ListViewUSB.Items(i).SubItems(Ix_ID).Text),
+                                             SqlDate(ListViewUSB.Items(i).SubItems(Ix_Purchase).Text),
+                                             SqlStr(ListViewUSB.Items(i).SubItems(Ix_Maker).Text),
+                                             SqlStr(ListViewUSB.Items(i).SubItems(Ix_Mode).Text),
+                                             SqlStr(ListViewUSB.Items(i).SubItems(Ix_SN).Text),
+                                             SqlStr(ListViewUSB.Items(i).SubItems(Ix_User).Text),
+                                             TypeToInt(ListViewUSB.Items(i).SubItems(Ix_Type).Text)
                                              )
 
                     str = str + strWhere
@@ -248,7 +248,7 @@ Partial Public Class Form2
                         cn.Execute(str)
                         nSuccessCnt = nSuccessCnt + 1
                     Catch ex As Exception
-                        g_Log.Print(0, " *Form2::ExportData() [{0}] {1}", str, ex.Message)
+                        g_Log.Print(LL_ERR, " *Form2::ExportData() [{0}] {1}", str, ex.Message)
                     End Try
                 End If
             Next i
@@ -256,7 +256,7 @@ Partial Public Class Form2
             ' some rows failed. Those failures are only in the log.
             bError = False
         Catch ex As Exception
-            g_Log.Print(0, " *Form2::ExportData() {0}", ex.Message)
+            g_Log.Print(LL_ERR, " *Form2::ExportData() {0}", ex.Message)
 
         Finally
             ' Errors from Close are ignored, so a connection that never opened does not raise a
@@ -285,7 +285,7 @@ Partial Public Class Form2
     ''' <summary>
     ''' Copies the USBDataM rows from the chosen file into USBData on the main connection. Each row
     ''' gets PCs 0, Func 1, LastDate set to now and the default use period, plus a log row with
-    ''' UpMode Ix_Invalid. The summary shows the rows added out of the rows read.
+    ''' UpMode 10 (追加). The summary shows the rows added out of the rows read.
     ''' </summary>
     Private Sub ImportData()
         Dim ofd As New OpenFileDialog
@@ -383,7 +383,7 @@ Partial Public Class Form2
                                                     Now,
                                                     SqlStr(My.Computer.Name),
                                                     SqlStr(My.User.Name),
-                                                    Ix_Invalid,
+                                                    10,
                                                     SqlStr(USBID),
                                                     SqlDate(Purchase),
                                                     SqlStr(Maker),
@@ -397,11 +397,11 @@ Partial Public Class Form2
                             ' still counts in add.
                             m_cn.Execute(str)
                         Catch ex As Exception
-                            g_Log.Print(0, " *Form2::ImportData() [{0}] {1}", str, ex.Message)
+                            g_Log.Print(LL_ERR, " *Form2::ImportData() [{0}] {1}", str, ex.Message)
                         End Try
 
                     Catch ex As Exception
-                        g_Log.Print(0, " -Form2::ImportData() 重複 [{0}]", Num)
+                        g_Log.Print(LL_ERR, " -Form2::ImportData() 重複 [{0}]", Num)
                     End Try
                     ' The loop advances after both success and failure, so one bad row does not
                     ' stop it.
@@ -465,7 +465,7 @@ Partial Public Class Form2
             rs.Close()
 
         Catch ex As Exception
-            g_Log.Print(0, " *Form2::GetUSBDataCount() [{0}] {1}", str, ex.Message)
+            g_Log.Print(LL_ERR, " *Form2::GetUSBDataCount() [{0}] {1}", str, ex.Message)
             nCount = -1
         End Try
 

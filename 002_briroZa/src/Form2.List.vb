@@ -9,7 +9,7 @@ Partial Public Class Form2
 
 #Region "場所の読込・保存"
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        g_Log.Print(9, "Form2_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "Form2_Load -------------------------------------------")
         If GetLocationCount() = 0 Then
             参照OToolStripMenuItem.Enabled = False
         End If
@@ -20,7 +20,7 @@ Partial Public Class Form2
 
     Private Sub Form2_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         CloseLocation()
-        g_Log.Print(9, "------------------------------------------- Form2_FormClosed")
+        g_Log.Print(LL_INFO, "------------------------------------------- Form2_FormClosed")
     End Sub
 
     ''' <summary>
@@ -126,7 +126,7 @@ Partial Public Class Form2
             Loop
             rs.Close()
         Catch ex As Exception
-            g_Log.Print(0, " *Form2::DispUSBData() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form2::DispUSBData() [{0}] {1}", strSQL, ex.Message)
         End Try
         updateHomeVer()
         ListViewUSB.EndUpdate()
@@ -335,7 +335,7 @@ Partial Public Class Form2
             Loop
             rs.Close()
         Catch ex As Exception
-            g_Log.Print(0, " *Form2::すべて() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form2::すべて() [{0}] {1}", strSQL, ex.Message)
         End Try
         For Each strID As String In ids
             SetHalt(strID, bHalt)
@@ -403,7 +403,7 @@ Partial Public Class Form2
             NewCommand(m_cn, strSQL, values).Execute()
             Return True
         Catch ex As Exception
-            g_Log.Print(0, " *Form2::DB_Execute() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form2::DB_Execute() [{0}] {1}", strSQL, ex.Message)
             Return False
         End Try
     End Function

@@ -54,10 +54,10 @@ Public Class Form3
     End Sub
 
     Private Sub Form3_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        g_Log.Print(9, "------------------------------------------- Form3_FormClosed")
+        g_Log.Print(LL_INFO, "------------------------------------------- Form3_FormClosed")
     End Sub
     Private Sub Form3_Load(sender As Object, e As EventArgs) Handles Me.Load
-        g_Log.Print(9, "Form3_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "Form3_Load -------------------------------------------")
         Dim bFlag As Boolean = False
         m_iSelectItem = -1
         m_bLoaded = False
@@ -133,7 +133,7 @@ Public Class Form3
             Loop
         Catch ex As Exception
             ' On failure the error is logged and the rows read so far stay in the list.
-            g_Log.Print(0, " *Form3::LoadInfo() [{0}] {1}", sSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *Form3::LoadInfo() [{0}] {1}", sSQL, ex.Message)
         End Try
         If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
         cn = Nothing
@@ -147,7 +147,7 @@ Public Class Form3
         sSQL = "DELETE * FROM LocationData"
         ' With no edits the database is left untouched and the form still closes.
         If Not m_bEdit Then
-            g_Log.Print(9, " *Form3::SaveInfo() 変更なし")
+            g_Log.Print(LL_INFO, " *Form3::SaveInfo() 変更なし")
             Me.Close()
             Return True
         End If
@@ -156,7 +156,7 @@ Public Class Form3
             ' failed delete or insert is logged and told, and the list stays open to be saved again.
             g_cnRef.Execute(sSQL)
         Catch ex As Exception
-            g_Log.Print(9, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
+            g_Log.Print(LL_INFO, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
             wbMessageBox("参照サーバーを保存できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End Try
@@ -175,7 +175,7 @@ Public Class Form3
             Try
                 g_cnRef.Execute(sSQL)
             Catch ex As Exception
-                g_Log.Print(9, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
+                g_Log.Print(LL_INFO, " *Form3::SaveInfo() [{0}] {1}", sSQL, ex.Message)
                 wbMessageBox("参照サーバーを保存できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End Try

@@ -31,7 +31,7 @@ Public Class Form4
     Public m_Opt2 As Integer
 
     Private Sub Form4_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        g_Log.Print(9, "------------------------------------------- Form4_FormClosed")
+        g_Log.Print(LL_INFO, "------------------------------------------- Form4_FormClosed")
         Try
             ' The reference window is closed together with this dialog.
             If IsNothing(m_frmJ) = False Then
@@ -44,7 +44,7 @@ Public Class Form4
     Private Sub Form4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 
-        g_Log.Print(9, "Form4_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "Form4_Load -------------------------------------------")
 
         If m_strData0 = "" Then
             TxtData5.Text = Now()

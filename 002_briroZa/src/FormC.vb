@@ -10,11 +10,11 @@ Public Class FormC
     Public m_cn As ADODB.Connection = Nothing
 
     Private Sub FormC_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        g_Log.Print(9, "------------------------------------------- FormC_FormClosed")
+        g_Log.Print(LL_INFO, "------------------------------------------- FormC_FormClosed")
     End Sub
 
     Private Sub FormC_Load(sender As Object, e As EventArgs) Handles Me.Load
-        g_Log.Print(9, "FormC_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "FormC_Load -------------------------------------------")
 
         Dim strSQL As String
         Dim strWhere As String = ""
@@ -149,7 +149,7 @@ Public Class FormC
             End With
         Catch ex As Exception
             ' The failing SQL is logged, and the dialog stays open with whatever rows were loaded.
-            g_Log.Print(0, " *FormC::Load() [{0}] {1}", strSQL, ex.Message)
+            g_Log.Print(LL_ERR, " *FormC::Load() [{0}] {1}", strSQL, ex.Message)
         End Try
 
         If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()

@@ -40,7 +40,7 @@ Public Class FormJ
         Catch ex As Exception
             ' Failures are logged with the query and swallowed; rows read before the error stay
             ' listed.
-            g_Log.Print(0, " *FormJ::LoadData() [{0}] {1}", sql, ex.Message)
+            g_Log.Print(LL_ERR, " *FormJ::LoadData() [{0}] {1}", sql, ex.Message)
         Finally
             Try
                 ' Close fails if Open failed; ignoring it keeps EndUpdate reachable.

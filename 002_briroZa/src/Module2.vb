@@ -1236,7 +1236,7 @@ Module Module2
             Else
                 strTemp = String.Format("管理機能は {0} で使用中です。" & vbCrLf & "終了するまでお待ちください。", strExec)
             End If
-            g_Log.Print(0, " -TransServerData() {0}", strTemp)
+            g_Log.Print(LL_ERR, " -TransServerData() {0}", strTemp)
             strErrMsg = strTemp
             Return ""
         End If
