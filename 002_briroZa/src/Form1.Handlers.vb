@@ -184,15 +184,15 @@ Partial Public Class Form1
 
         FORM4 = New Form4()
         FORM4.m_iMode = 1
-        FORM4.m_strData1 = m_SelectUSBID
-        ' ListView3 rows are read by fixed index: 0 data0, 1 to 3 data2 to data4, 4 type, 5 user,
-        ' 6 function, 7 logon user and domain in one string, 8 start date and 9 end date.
+        FORM4.m_strID = m_SelectUSBID
+        ' ListView3 rows are read by fixed index: 0 purchase, 1 to 3 maker, model and number, 4 type,
+        ' 5 user, 6 function, 7 logon user and domain in one string, 8 start date and 9 end date.
         ' Reordering the rows breaks this handler and ButtonUser_Click.
-        FORM4.m_strData2 = ListView3.Items(1).SubItems(1).Text
-        FORM4.m_strData3 = ListView3.Items(2).SubItems(1).Text
-        FORM4.m_strData4 = ListView3.Items(3).SubItems(1).Text
-        FORM4.m_iType1 = TypeToInt(ListView3.Items(4).SubItems(1).Text)
-        FORM4.m_strData0 = ListView3.Items(0).SubItems(1).Text
+        FORM4.m_strMaker = ListView3.Items(1).SubItems(1).Text
+        FORM4.m_strModel = ListView3.Items(2).SubItems(1).Text
+        FORM4.m_strNum = ListView3.Items(3).SubItems(1).Text
+        FORM4.m_iType = TypeToInt(ListView3.Items(4).SubItems(1).Text)
+        FORM4.m_strPurchase = ListView3.Items(0).SubItems(1).Text
         FORM4.m_strUser = ListView3.Items(5).SubItems(1).Text
 
         strLogonUser = ""
@@ -200,18 +200,18 @@ Partial Public Class Form1
         ' Row 7 holds user and domain together and is split here; MakeLogonUser joins them again
         ' when the dialog returns.
         Call SplitLogonData(ListView3.Items(7).SubItems(1).Text, strLogonUser, strLogonDom)
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
         FORM4.m_strLogonUser = strLogonUser
         FORM4.m_strLogonDom = strLogonDom
 
         If FORM4.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' Row 5 (user) and rows 8 and 9 (dates) are not written back in this mode.
-            ListView3.Items(1).SubItems(1).Text = FORM4.m_strData2
-            ListView3.Items(2).SubItems(1).Text = FORM4.m_strData3
-            ListView3.Items(3).SubItems(1).Text = FORM4.m_strData4
-            ListView3.Items(4).SubItems(1).Text = TypeToString(FORM4.m_iType1)
-            ListView3.Items(0).SubItems(1).Text = FORM4.m_strData0
-            ListView3.Items(6).SubItems(1).Text = FunctionToString(FORM4.m_intFunctin)
+            ListView3.Items(1).SubItems(1).Text = FORM4.m_strMaker
+            ListView3.Items(2).SubItems(1).Text = FORM4.m_strModel
+            ListView3.Items(3).SubItems(1).Text = FORM4.m_strNum
+            ListView3.Items(4).SubItems(1).Text = TypeToString(FORM4.m_iType)
+            ListView3.Items(0).SubItems(1).Text = FORM4.m_strPurchase
+            ListView3.Items(6).SubItems(1).Text = FunctionToString(FORM4.m_iFunction)
             ListView3.Items(7).SubItems(1).Text = MakeLogonUser(FORM4.m_strLogonUser, FORM4.m_strLogonDom)
 
             Call DB_USBData()
@@ -274,7 +274,7 @@ Partial Public Class Form1
 
     Private Sub ButtonUser_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUser.Click
         Dim FORM4 As Form4
-        Dim intFunctin As Integer
+        Dim iFunction As Integer
         Dim filename As String
         Dim strDrive As String
         Dim strName As String
@@ -292,22 +292,22 @@ Partial Public Class Form1
         FORM4.m_OyaForm1 = Me
 
         FORM4.m_iMode = 4
-        FORM4.m_strData0 = ListView3.Items(0).SubItems(1).Text
-        FORM4.m_strData1 = m_SelectUSBID
+        FORM4.m_strPurchase = ListView3.Items(0).SubItems(1).Text
+        FORM4.m_strID = m_SelectUSBID
 
-        FORM4.m_strData2 = ListView3.Items(1).SubItems(1).Text
-        FORM4.m_strData3 = ListView3.Items(2).SubItems(1).Text
-        FORM4.m_strData4 = ListView3.Items(3).SubItems(1).Text
-        FORM4.m_iType1 = TypeToInt(ListView3.Items(4).SubItems(1).Text)
+        FORM4.m_strMaker = ListView3.Items(1).SubItems(1).Text
+        FORM4.m_strModel = ListView3.Items(2).SubItems(1).Text
+        FORM4.m_strNum = ListView3.Items(3).SubItems(1).Text
+        FORM4.m_iType = TypeToInt(ListView3.Items(4).SubItems(1).Text)
 
         FORM4.m_strUser = ListView3.Items(5).SubItems(1).Text
 
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
 
         strLogonUser = ""
         strLogonDom = ""
         Call SplitLogonData(ListView3.Items(7).SubItems(1).Text, strLogonUser, strLogonDom)
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
         FORM4.m_strLogonUser = strLogonUser
         FORM4.m_strLogonDom = strLogonDom
 
@@ -323,7 +323,7 @@ Partial Public Class Form1
         strName = FORM4.m_strUser
         strDateS = FORM4.m_strUseDateS
         strDateE = FORM4.m_strUseDateE
-        intFunctin = FORM4.m_intFunctin
+        iFunction = FORM4.m_iFunction
         strLogonUser = FORM4.m_strLogonUser
         strLogonDom = FORM4.m_strLogonDom
         FORM4 = Nothing
@@ -355,7 +355,7 @@ Partial Public Class Form1
         ' record does not name a user the stick does not carry.
         If SaveSystemInfo(filename) = True Then
 
-            DB_SetUserName3(m_SelectUSBID, strName, strDateS, strDateE, intFunctin, strLogonUser, strLogonDom)
+            DB_SetUserName3(m_SelectUSBID, strName, strDateS, strDateE, iFunction, strLogonUser, strLogonDom)
         End If
 
         Call GetSystemInfo()

@@ -467,19 +467,19 @@ Partial Public Class Form1
             Dim f As New Form4
             f.m_iMode = 0
             f.m_cn = m_cn
-            f.m_strData1 = m_SelectUSBID
-            f.m_strData2 = m_SelectUSBInfo1
-            f.m_strData3 = m_SelectUSBInfo2
-            f.m_intFunctin = 1
-            f.m_Opt2 = m_iLastNum
+            f.m_strID = m_SelectUSBID
+            f.m_strMaker = m_SelectUSBInfo1
+            f.m_strModel = m_SelectUSBInfo2
+            f.m_iFunction = 1
+            f.m_iLastNum = m_iLastNum
             If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Return False
-            m_iLastNum = f.m_Opt2
-            ListView3.Items(0).SubItems(1).Text = f.m_strData0
-            ListView3.Items(1).SubItems(1).Text = f.m_strData2
-            ListView3.Items(2).SubItems(1).Text = f.m_strData3
-            ListView3.Items(3).SubItems(1).Text = f.m_strData4
-            ListView3.Items(4).SubItems(1).Text = TypeToString(f.m_iType1)
-            ListView3.Items(6).SubItems(1).Text = FunctionToString(f.m_intFunctin)
+            m_iLastNum = f.m_iLastNum
+            ListView3.Items(0).SubItems(1).Text = f.m_strPurchase
+            ListView3.Items(1).SubItems(1).Text = f.m_strMaker
+            ListView3.Items(2).SubItems(1).Text = f.m_strModel
+            ListView3.Items(3).SubItems(1).Text = f.m_strNum
+            ListView3.Items(4).SubItems(1).Text = TypeToString(f.m_iType)
+            ListView3.Items(6).SubItems(1).Text = FunctionToString(f.m_iFunction)
             If Not DB_USBData() Then
                 wbMessageBox("USBメモリを登録できません。", g_APPName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
@@ -609,16 +609,16 @@ Partial Public Class Form1
         Dim f As New Form4
         f.m_iMode = 5
         f.m_OyaForm1 = Me
-        f.m_strData0 = ListView3.Items(0).SubItems(1).Text
-        f.m_strData1 = m_SelectUSBID
-        f.m_strData2 = ListView3.Items(1).SubItems(1).Text
-        f.m_strData3 = ListView3.Items(2).SubItems(1).Text
-        f.m_strData4 = ListView3.Items(3).SubItems(1).Text
-        f.m_iType1 = TypeToInt(ListView3.Items(4).SubItems(1).Text)
+        f.m_strPurchase = ListView3.Items(0).SubItems(1).Text
+        f.m_strID = m_SelectUSBID
+        f.m_strMaker = ListView3.Items(1).SubItems(1).Text
+        f.m_strModel = ListView3.Items(2).SubItems(1).Text
+        f.m_strNum = ListView3.Items(3).SubItems(1).Text
+        f.m_iType = TypeToInt(ListView3.Items(4).SubItems(1).Text)
         f.m_strUser = ListView3.Items(5).SubItems(1).Text
-        f.m_strNO2 = ListView3.Items(10).SubItems(1).Text
+        f.m_strNote = ListView3.Items(10).SubItems(1).Text
         If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
-        If DB_Execute("UPDATE USBData SET [Invalid]=Null,[Note]=?,[LastDate]=? WHERE [ID]=?", f.m_strNO2, Now, m_SelectUSBID) Then DB_Log(8)
+        If DB_Execute("UPDATE USBData SET [Invalid]=Null,[Note]=?,[LastDate]=? WHERE [ID]=?", f.m_strNote, Now, m_SelectUSBID) Then DB_Log(8)
         Call GetSystemInfo()
     End Sub
 

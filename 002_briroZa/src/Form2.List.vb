@@ -1,9 +1,9 @@
 Partial Public Class Form2
     Inherits System.Windows.Forms.Form
 
-    ' 追加時の管理番号（Form4 の m_Opt1 + m_Opt2）
-    Private m_strOpt1 As String = ""
-    Private m_iOpt2 As Integer = 0
+    ' 追加時の管理番号（Form4 の m_strNumPrefix + m_iLastNum）
+    Private m_strNumPrefix As String = ""
+    Private m_iLastNum As Integer = 0
     ' 参照: 切替先の場所
     Friend m_RefMenu As ContextMenuStrip = Nothing
 
@@ -250,18 +250,18 @@ Partial Public Class Form2
         f.m_iMode = 0
         f.m_OyaForm2 = Me
         f.m_cn = m_cn
-        f.m_strData1 = Guid.NewGuid().ToString("N").ToUpper
-        f.m_intFunctin = 1
-        f.m_Opt1 = m_strOpt1
-        f.m_Opt2 = m_iOpt2
+        f.m_strID = Guid.NewGuid().ToString("N").ToUpper
+        f.m_iFunction = 1
+        f.m_strNumPrefix = m_strNumPrefix
+        f.m_iLastNum = m_iLastNum
         If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
-        m_iOpt2 = f.m_Opt2
-        m_strOpt1 = f.m_strData4.TrimEnd("0123456789".ToCharArray)
+        m_iLastNum = f.m_iLastNum
+        m_strNumPrefix = f.m_strNum.TrimEnd("0123456789".ToCharArray)
 
         If DB_Execute("INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[Halt],[LastDate],[Func],[UseDateS],[UseDateE]) VALUES (?,?,?,?,?,?,'',0,?,?,?,?,?)",
-                      f.m_strData1, CDate(f.m_strData0), f.m_strData2, f.m_strData3, f.m_strData4, f.m_iType1, False, Now,
-                      f.m_intFunctin, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE)) Then
-            DB_Log(0, f.m_strData1)
+                      f.m_strID, CDate(f.m_strPurchase), f.m_strMaker, f.m_strModel, f.m_strNum, f.m_iType, False, Now,
+                      f.m_iFunction, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE)) Then
+            DB_Log(0, f.m_strID)
         End If
         DispUSBData()
     End Sub
@@ -272,9 +272,9 @@ Partial Public Class Form2
         Dim f As Form4 = NewForm4(IIf(SelText(Ix_Invalid) = "", 1, 2))
         If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK OrElse f.m_iMode <> 1 Then Exit Sub
         If DB_Execute("UPDATE USBData SET [Purchase]=?,[Maker]=?,[Mode]=?,[Num]=?,[Type]=?,[UseDateS]=?,[UseDateE]=?,[Func]=?,[LogonUser]=?,[LogonDom]=?,[LastDate]=? WHERE [ID]=?",
-                      CDate(f.m_strData0), f.m_strData2, f.m_strData3, f.m_strData4, f.m_iType1, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE),
-                      f.m_intFunctin, f.m_strLogonUser, f.m_strLogonDom, Now, f.m_strData1) Then
-            DB_Log(1, f.m_strData1)
+                      CDate(f.m_strPurchase), f.m_strMaker, f.m_strModel, f.m_strNum, f.m_iType, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE),
+                      f.m_iFunction, f.m_strLogonUser, f.m_strLogonDom, Now, f.m_strID) Then
+            DB_Log(1, f.m_strID)
         End If
         DispUSBData()
     End Sub
@@ -284,9 +284,9 @@ Partial Public Class Form2
         Dim f As Form4 = NewForm4(4)
         If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
         If DB_Execute("UPDATE USBData SET [User]=?,[UseDateS]=?,[UseDateE]=?,[Func]=?,[LogonUser]=?,[LogonDom]=?,[LastDate]=? WHERE [ID]=?",
-                      f.m_strUser, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE), f.m_intFunctin, f.m_strLogonUser, f.m_strLogonDom, Now, f.m_strData1) Then
-            DB_Log(2, f.m_strData1)
-            UpdateChangeUserData(f.m_strData1, f.m_strUseDateS, f.m_strUseDateE)
+                      f.m_strUser, CDate(f.m_strUseDateS), CDate(f.m_strUseDateE), f.m_iFunction, f.m_strLogonUser, f.m_strLogonDom, Now, f.m_strID) Then
+            DB_Log(2, f.m_strID)
+            UpdateChangeUserData(f.m_strID, f.m_strUseDateS, f.m_strUseDateE)
         End If
         DispUSBData()
     End Sub
@@ -296,15 +296,15 @@ Partial Public Class Form2
         ' A valid memory is invalidated (mode 3), an invalid one is lifted again (mode 5).
         Dim bInvalid As Boolean = (SelText(Ix_Invalid) <> "")
         Dim f As Form4 = NewForm4(IIf(bInvalid, 5, 3))
-        If bInvalid Then f.m_strNO1 = ""
+        If bInvalid Then f.m_strInvalid = ""
         If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
         If bInvalid Then
-            If DB_Execute("UPDATE USBData SET [Invalid]=Null,[Note]=?,[LastDate]=? WHERE [ID]=?", f.m_strNO2, Now, f.m_strData1) Then
-                DB_Log(8, f.m_strData1)
+            If DB_Execute("UPDATE USBData SET [Invalid]=Null,[Note]=?,[LastDate]=? WHERE [ID]=?", f.m_strNote, Now, f.m_strID) Then
+                DB_Log(8, f.m_strID)
             End If
         Else
-            If DB_Execute("UPDATE USBData SET [Invalid]=?,[Note]=?,[LastDate]=? WHERE [ID]=?", CDate(f.m_strNO1), f.m_strNO2, Now, f.m_strData1) Then
-                DB_Log(4, f.m_strData1)
+            If DB_Execute("UPDATE USBData SET [Invalid]=?,[Note]=?,[LastDate]=? WHERE [ID]=?", CDate(f.m_strInvalid), f.m_strNote, Now, f.m_strID) Then
+                DB_Log(4, f.m_strID)
             End If
         End If
         DispUSBData()
@@ -359,18 +359,18 @@ Partial Public Class Form2
         Dim f As New Form4
         f.m_iMode = iMode
         f.m_OyaForm2 = Me
-        f.m_strData0 = SelText(Ix_Purchase)
-        f.m_strData1 = SelText(Ix_ID)
-        f.m_strData2 = SelText(Ix_Maker)
-        f.m_strData3 = SelText(Ix_Mode)
-        f.m_strData4 = SelText(Ix_SN)
-        f.m_iType1 = TypeToInt(SelText(Ix_Type))
+        f.m_strPurchase = SelText(Ix_Purchase)
+        f.m_strID = SelText(Ix_ID)
+        f.m_strMaker = SelText(Ix_Maker)
+        f.m_strModel = SelText(Ix_Mode)
+        f.m_strNum = SelText(Ix_SN)
+        f.m_iType = TypeToInt(SelText(Ix_Type))
         f.m_strUser = SelText(Ix_User)
         f.m_strUseDateS = SelText(Ix_DateS)
         f.m_strUseDateE = SelText(Ix_DateE)
-        f.m_strNO1 = SelText(Ix_Invalid)
-        f.m_strNO2 = SelText(Ix_Note)
-        f.m_intFunctin = FunctionToInt(SelText(Ix_Function))
+        f.m_strInvalid = SelText(Ix_Invalid)
+        f.m_strNote = SelText(Ix_Note)
+        f.m_iFunction = FunctionToInt(SelText(Ix_Function))
         SplitLogonData(SelText(Ix_Logon), f.m_strLogonUser, f.m_strLogonDom)
         Return f
     End Function

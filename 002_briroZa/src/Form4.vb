@@ -7,18 +7,18 @@ Imports ADODB
 ''' </summary>
 Public Class Form4
     Public m_iMode As Integer
-    Public m_strData0 As String
-    Public m_strData1 As String
-    Public m_strData2 As String
-    Public m_strData3 As String
-    Public m_strData4 As String
-    Public m_iType1 As Integer
+    Public m_strPurchase As String
+    Public m_strID As String
+    Public m_strMaker As String
+    Public m_strModel As String
+    Public m_strNum As String
+    Public m_iType As Integer
     Public m_strUser As String
     Public m_strUseDateS As String
     Public m_strUseDateE As String
-    Public m_strNO1 As String
-    Public m_strNO2 As String
-    Public m_intFunctin As Integer
+    Public m_strInvalid As String
+    Public m_strNote As String
+    Public m_iFunction As Integer
     Public m_strLogonUser As String
     Public m_strLogonDom As String
     Public m_OyaForm1 As briroZa.Form1
@@ -27,8 +27,8 @@ Public Class Form4
     Private m_frmJ As FormJ = Nothing
     Public m_cn As ADODB.Connection = Nothing
 
-    Public m_Opt1 As String
-    Public m_Opt2 As Integer
+    Public m_strNumPrefix As String
+    Public m_iLastNum As Integer
 
     Private Sub Form4_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         g_Log.Print(LL_INFO, "------------------------------------------- Form4_FormClosed")
@@ -46,17 +46,17 @@ Public Class Form4
 
         g_Log.Print(LL_INFO, "Form4_Load -------------------------------------------")
 
-        If m_strData0 = "" Then
+        If m_strPurchase = "" Then
             TxtData5.Text = Now()
         Else
-            TxtData5.Text = m_strData0
+            TxtData5.Text = m_strPurchase
         End If
-        TxtData1.Text = m_strData1
-        TxtData2.Text = m_strData2
-        TxtData3.Text = m_strData3
-        TxtData4.Text = m_strData4
+        TxtData1.Text = m_strID
+        TxtData2.Text = m_strMaker
+        TxtData3.Text = m_strModel
+        TxtData4.Text = m_strNum
 
-        If m_iType1 = 0 Then
+        If m_iType = 0 Then
             Radio1.Checked = True
         Else
             Radio2.Checked = True
@@ -66,7 +66,7 @@ Public Class Form4
         ' An empty stored period falls back to the global default start and end.
         DTUseStart.Value = CType(IIf(m_strUseDateS = "", g_strUSBStart, m_strUseDateS), DateTime)
         DTUseEnd.Value = CType(IIf(m_strUseDateE = "", g_strUSBEnd, m_strUseDateE), DateTime)
-        If m_strNO1 = "" Then
+        If m_strInvalid = "" Then
             ' Disable (3) and re-enable (5) default the date to now. Other modes leave it blank.
             If m_iMode = 3 Or m_iMode = 5 Then
                 TxtNO1.Text = Now()
@@ -74,12 +74,12 @@ Public Class Form4
                 TxtNO1.Text = ""
             End If
         Else
-            TxtNO1.Text = m_strNO1
+            TxtNO1.Text = m_strInvalid
         End If
 
-        TxtNO2.Text = m_strNO2
+        TxtNO2.Text = m_strNote
 
-        Select Case m_intFunctin
+        Select Case m_iFunction
             Case 1
                 ChkMemory.Checked = True
             Case 2
@@ -101,7 +101,7 @@ Public Class Form4
                 GroupUSB.Enabled = True
             Case 1  '更新
                 ' A record with a disable date keeps its identifying fields locked during update.
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     TxtData2.ReadOnly = False
                     TxtData3.ReadOnly = False
                     TxtData4.ReadOnly = False
@@ -130,7 +130,7 @@ Public Class Form4
 
         Select Case m_iMode
             Case 1      '更新
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     GroupOK.Enabled = True
                     ' An update of a record with no user locks the usage period. The same rule
                     ' applies to the function and logon groups below.
@@ -149,7 +149,7 @@ Public Class Form4
 
         Select Case m_iMode
             Case 1      '更新（無効化情報表示のみ）
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     GroupNO.Enabled = False
                 Else
                     GroupNO.Enabled = True
@@ -180,7 +180,7 @@ Public Class Form4
                 ChkAttest.Enabled = g_bFuncAttest
                 ChkMemory.Enabled = g_bFuncMemory
             Case 1      '更新
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     GroupFunction.Enabled = True
                     If TxtUser.Text = "" Then
                         GroupFunction.Enabled = False
@@ -204,7 +204,7 @@ Public Class Form4
             Case 0      '追加
                 GroupLogon.Enabled = False
             Case 1      '更新
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     ' Logon details can be edited only when logon authentication is available at
                     ' all.
                     GroupLogon.Enabled = g_bFuncAttest
@@ -234,10 +234,10 @@ Public Class Form4
             TxtData4b.Visible = True
             TxtData4a.Location = New Point(82, 103)
             TxtData4b.Location = New Point(186, 103)
-            TxtData4a.Text = m_Opt1
+            TxtData4a.Text = m_strNumPrefix
             ' The default serial is the last used number plus one, padded to three digits. For
-            ' example, m_Opt2 = 41 gives "042", and 999 gives "1000".
-            TxtData4b.Text = String.Format("{0:000}", m_Opt2 + 1)
+            ' example, m_iLastNum = 41 gives "042", and 999 gives "1000".
+            TxtData4b.Text = String.Format("{0:000}", m_iLastNum + 1)
         Else
             ButtonRef.Visible = False
             TxtData4.Visible = True
@@ -250,7 +250,7 @@ Public Class Form4
     Private Sub Form4_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
         Select Case m_iMode
             Case 1  '更新
-                If m_strNO1 = "" Then
+                If m_strInvalid = "" Then
                     TxtData5.Focus()
                 Else
                     TxtNO1.Focus()
@@ -358,8 +358,8 @@ Public Class Form4
             ' If both parts of the management number are blank, the defaults are restored and the
             ' dialog stays open.
             If strWork = "" Then
-                TxtData4a.Text = m_Opt1
-                TxtData4b.Text = String.Format("{0:000}", m_Opt2 + 1)
+                TxtData4a.Text = m_strNumPrefix
+                TxtData4b.Text = String.Format("{0:000}", m_iLastNum + 1)
                 TxtData4a.Focus()
                 Exit Sub
             End If
@@ -400,63 +400,63 @@ Public Class Form4
 
         End If
 
-        m_strData1 = TxtData1.Text
-        m_strData2 = TxtData2.Text
-        m_strData3 = TxtData3.Text
+        m_strID = TxtData1.Text
+        m_strMaker = TxtData2.Text
+        m_strModel = TxtData3.Text
         If m_iMode = 0 Then
             ' In mode 0 the management number is stored as prefix plus serial, for example "ABC" +
             ' "042" = "ABC042".
-            m_strData4 = TxtData4a.Text + TxtData4b.Text
+            m_strNum = TxtData4a.Text + TxtData4b.Text
             Try
                 Dim enc As System.Text.Encoding
                 enc = System.Text.Encoding.GetEncoding("Shift_JIS")
                 Dim iSize = enc.GetByteCount(TxtData4b.Text)
                 ' Shift_JIS gives one byte per single-byte character, so equal counts mean the
                 ' serial holds no full-width characters. Only then is the typed serial kept in
-                ' m_Opt2, so the next default is one past it. CInt failing on other text is
-                ' caught, and m_Opt2 stays as it was.
+                ' m_iLastNum, so the next default is one past it. CInt failing on other text is
+                ' caught, and m_iLastNum stays as it was.
                 If iSize = TxtData4b.Text.Length Then
-                    m_Opt2 = CInt(TxtData4b.Text)
+                    m_iLastNum = CInt(TxtData4b.Text)
                 End If
             Catch ex As Exception
 
             End Try
 
         Else
-            m_strData4 = TxtData4.Text
+            m_strNum = TxtData4.Text
         End If
-        m_strData0 = TxtData5.Text
+        m_strPurchase = TxtData5.Text
         If Radio1.Checked = True Then
-            m_iType1 = 0
+            m_iType = 0
         Else
-            m_iType1 = 1
+            m_iType = 1
         End If
         m_strUser = TxtUser.Text
         m_strUseDateS = DTUseStart.Value.ToString("yyyy/MM/dd HH:mm:ss")
         m_strUseDateE = DTUseEnd.Value.ToString("yyyy/MM/dd HH:mm:ss")
         If bChkNO = True Then
-            m_strNO1 = TxtNO1.Text
+            m_strInvalid = TxtNO1.Text
         Else
             ' Outside modes 3 and 5, the disable date is only rewritten when the record already
             ' had one. A date typed into an empty field is dropped.
-            If m_strNO1 <> "" Then
-                m_strNO1 = TxtNO1.Text
+            If m_strInvalid <> "" Then
+                m_strInvalid = TxtNO1.Text
             Else
             End If
         End If
 
-        m_strNO2 = TxtNO2.Text
+        m_strNote = TxtNO2.Text
 
-        Dim intFunctin As Integer = 0
+        Dim iFunction As Integer = 0
         If ChkMemory.Checked = True Then
             ' Function flags are bits: encryption memory = 1, logon authentication = 2, both = 3.
             ' These are the values decoded in Form4_Load.
-            intFunctin += 1
+            iFunction += 1
         End If
         If ChkAttest.Checked = True Then
-            intFunctin += 2
+            iFunction += 2
         End If
-        m_intFunctin = intFunctin
+        m_iFunction = iFunction
         m_strLogonUser = TxtLogonUser.Text
         m_strLogonDom = TxtLogonDomain.Text
 
@@ -467,9 +467,9 @@ Public Class Form4
                 If m_strLogonUser <> "" Then
                     Dim bf As Boolean = True
                     If IsNothing(m_OyaForm1) = False Then
-                        bf = m_OyaForm1.CheckLogonUser(m_strLogonUser, m_strLogonDom, m_strData1)
+                        bf = m_OyaForm1.CheckLogonUser(m_strLogonUser, m_strLogonDom, m_strID)
                     ElseIf IsNothing(m_OyaForm2) = False Then
-                        bf = m_OyaForm2.CheckLogonUser(m_strLogonUser, m_strLogonDom, m_strData1)
+                        bf = m_OyaForm2.CheckLogonUser(m_strLogonUser, m_strLogonDom, m_strID)
                     Else
                     End If
                     ' Answering No returns without setting DialogResult, so the dialog stays open
