@@ -261,11 +261,11 @@ Partial Public Class Form1
 
 
                 ' Row order: 0 Purchase, 1 Maker, 2 Mode, 3 Num, 4 Type, 5 User, 6 Func, 7 logon,
-                ' 8 start, 9 end, 10 reason. Maker and Mode fall back to m_SelectUSBInfo1 and
-                ' m_SelectUSBInfo2.
+                ' 8 start, 9 end, 10 reason. Maker and Mode fall back to m_SelectUSBMaker and
+                ' m_SelectUSBModel.
                 ListView3.Items(0).SubItems(1).Text = IIf(IsDBNull(rs.Fields(1).Value), "", rs.Fields(1).Value)
-                ListView3.Items(1).SubItems(1).Text = IIf(IsDBNull(rs.Fields(2).Value), m_SelectUSBInfo1, rs.Fields(2).Value)
-                ListView3.Items(2).SubItems(1).Text = IIf(IsDBNull(rs.Fields(3).Value), m_SelectUSBInfo2, rs.Fields(3).Value)
+                ListView3.Items(1).SubItems(1).Text = IIf(IsDBNull(rs.Fields(2).Value), m_SelectUSBMaker, rs.Fields(2).Value)
+                ListView3.Items(2).SubItems(1).Text = IIf(IsDBNull(rs.Fields(3).Value), m_SelectUSBModel, rs.Fields(3).Value)
                 ListView3.Items(3).SubItems(1).Text = IIf(IsDBNull(rs.Fields(4).Value), "", rs.Fields(4).Value)
                 If IsDBNull(rs.Fields(5).Value) = True Then
                     ListView3.Items(4).SubItems(1).Text = ""
@@ -311,8 +311,8 @@ Partial Public Class Form1
                 m_bFindUSBKey = True
             Else
                 ListView3.Items(0).SubItems(1).Text = ""
-                ListView3.Items(1).SubItems(1).Text = m_SelectUSBInfo1
-                ListView3.Items(2).SubItems(1).Text = m_SelectUSBInfo2
+                ListView3.Items(1).SubItems(1).Text = m_SelectUSBMaker
+                ListView3.Items(2).SubItems(1).Text = m_SelectUSBModel
 
                 ListView3.Items(3).SubItems(1).Text = ""
                 ListView3.Items(4).SubItems(1).Text = ""
@@ -346,7 +346,7 @@ Partial Public Class Form1
         Dim ret_val As Boolean
         Dim work As String = ""
         Dim sql_val As String
-        Dim cnt As Integer = 0
+        Dim iUpMode As Integer = 0
         Dim intFunction As Integer = 0
         'Logon user name & domain
         Dim strLogonUser As String = ""
@@ -371,7 +371,7 @@ Partial Public Class Form1
         ' and UseDateE are not touched. A new stick is inserted with the default period
         ' g_strUSBStart to g_strUSBEnd.
         If m_bFindUSBKey = True Then
-            cnt = 1
+            iUpMode = 1
             sql_val = String.Format("[Purchase]=#{0}#,[Maker]='{1}',[Mode]='{2}',[Num]='{3}',[Type]={4},[User]='{5}',[PCs]=0,[Halt]=0,[LastDate]=#{6}#,[Func]={7},[LogonUser]='{8}',[LogonDom]='{9}'", _
                 ListView3.Items(0).SubItems(1).Text, _
                 SqlText(ListView3.Items(1).SubItems(1).Text), _
@@ -385,7 +385,7 @@ Partial Public Class Form1
                 SqlText(strLogonDomain))
             work = String.Format("UPDATE USBData SET {0} WHERE [ID]='{1}'", sql_val, SqlText(m_SelectUSBID))
         Else
-            cnt = 0
+            iUpMode = 0
             work = "INSERT INTO USBData([ID],[Purchase],[Maker],[Mode],[Num],[Type],[User],[PCs],[LastDate],[Func],[UseDateS],[UseDateE]) "
             sql_val = String.Format("SELECT '{0}',#{1}#,'{2}','{3}','{4}',{5},'{6}',0,#{7}#,{8},#{9}#,#{10}#", _
                 SqlText(m_SelectUSBID), _
@@ -422,8 +422,7 @@ Partial Public Class Form1
         '******** ログデータ ********
         work = "INSERT INTO LogData([UpDate],[UpHost],[UpUser],[UpMode],[ID],[Purchase],[Maker],[Mode],[Num],[Type],[PCs],[Func],[LogonUser],[LogonDom]) "
         ' The placeholders are out of order: {6}-{9} fill UpDate, UpHost, UpUser and UpMode.
-        ' UpMode is cnt, which is 0 for a new registration and 1 for an update. User changes log
-        ' 2.
+        ' iUpMode is 0 for a new registration and 1 for an update. User changes log 2.
         sql_val = String.Format("SELECT #{6}#,'{7}','{8}',{9},'{0}',#{1}#,'{2}','{3}','{4}',{5},0,{10},'{11}','{12}'", _
             SqlText(m_SelectUSBID), _
             ListView3.Items(0).SubItems(1).Text, _
@@ -433,7 +432,7 @@ Partial Public Class Form1
             TypeToInt(ListView3.Items(4).SubItems(1).Text), _
             Now(), _
             SqlText(My.Computer.Name), SqlText(My.User.Name), _
-            cnt, _
+            iUpMode, _
             intFunction, _
             SqlText(strLogonUser), SqlText(strLogonDomain))
         work &= sql_val

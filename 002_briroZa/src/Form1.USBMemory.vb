@@ -174,13 +174,13 @@ Partial Public Class Form1
 
     Private Sub SelectDrive()
         m_SelectUSBID = ""
-        m_SelectUSBInfo1 = ""
-        m_SelectUSBInfo2 = ""
+        m_SelectUSBMaker = ""
+        m_SelectUSBModel = ""
         For Each item As ListViewItem In ListView2.Items
             If item.Text = ComboDrive.Text Then
                 m_SelectUSBID = item.SubItems(1).Text
-                m_SelectUSBInfo1 = item.SubItems(2).Text
-                m_SelectUSBInfo2 = item.SubItems(3).Text
+                m_SelectUSBMaker = item.SubItems(2).Text
+                m_SelectUSBModel = item.SubItems(3).Text
             End If
         Next
         TxtUSBID.Text = m_SelectUSBID
@@ -468,8 +468,8 @@ Partial Public Class Form1
             f.m_iMode = 0
             f.m_cn = m_cn
             f.m_strID = m_SelectUSBID
-            f.m_strMaker = m_SelectUSBInfo1
-            f.m_strModel = m_SelectUSBInfo2
+            f.m_strMaker = m_SelectUSBMaker
+            f.m_strModel = m_SelectUSBModel
             f.m_iFunction = 1
             f.m_iLastNum = m_iLastNum
             If f.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Return False

@@ -36,8 +36,8 @@ Partial Public Class Form1
 
     Private m_strUSBInfoFile As String
     Private m_SelectUSBID As String
-    Private m_SelectUSBInfo1 As String
-    Private m_SelectUSBInfo2 As String
+    Private m_SelectUSBMaker As String
+    Private m_SelectUSBModel As String
     Private m_bFindUSBKey As Boolean
     Private m_strUserName As String
 
