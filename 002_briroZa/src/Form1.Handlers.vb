@@ -178,7 +178,6 @@ Partial Public Class Form1
 
     Private Sub 変更EToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 変更EToolStripMenuItem.Click
         Dim FORM4 As Form4
-        Dim iType1 As Integer
         Dim strLogonUser As String
         Dim strLogonDom As String
 
@@ -369,9 +368,9 @@ Partial Public Class Form1
             If strHash <> "" Then
                 ' Passing Nothing as the key removes the whole section named by the hash from
                 ' Setting6.dat.
-                Dim b As Boolean = WritePrivateProfileString(strHash, Nothing, Nothing, filename)
+                WritePrivateProfileString(strHash, Nothing, Nothing, filename)
                 ' A call with all arguments null flushes the cached profile file to disk.
-                b = WritePrivateProfileString(vbNullString, vbNullString, vbNullString, filename)
+                WritePrivateProfileString(vbNullString, vbNullString, vbNullString, filename)
             End If
         End If
 

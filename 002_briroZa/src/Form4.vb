@@ -381,8 +381,8 @@ Public Class Form4
         If bChkNO2 = True Then
             ' The period may start and end at the same instant. Only a start after the end is
             ' rejected.
-            If Date.Parse(CType(DTUseStart.Value, DateTime)) >
-                Date.Parse(CType(DTUseEnd.Value, DateTime)) Then
+            If Date.Parse(DTUseStart.Value) >
+                Date.Parse(DTUseEnd.Value) Then
                 DTUseEnd.Focus()
                 Exit Sub
             End If

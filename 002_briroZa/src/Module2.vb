@@ -156,12 +156,12 @@ Module Module2
         '拡張モード
         GetPrivateProfileString("Debug", "briroZaExtend", "0", strBuffer, strBuffer.Capacity, strSettingFile)
         strTemp = strBuffer.ToString
-        g_bExtendMode = CBool(IIf(strTemp = "1", True, False))
+        g_bExtendMode = (strTemp = "1")
 
         '\\ 部署ＤＢの拡張ＵＳＢ制限拡張
         GetPrivateProfileString("System", "RefUSBInfo", "0", strBuffer, strBuffer.Capacity, strSettingFile)
         strTemp = strBuffer.ToString
-        g_bExpand1 = CBool(IIf(strTemp = "1", True, False))
+        g_bExpand1 = (strTemp = "1")
 
         ' These are reset first because GetFunction only turns a flag on when it finds a non-empty
         ' value. It leaves a flag alone when the read throws.
@@ -242,7 +242,7 @@ Module Module2
         ' The key is this computer's name, so only "1" under its own name marks it as excepted.
         GetPrivateProfileString("Except", My.Computer.Name, "", strBuffer, strBuffer.Capacity, strFile)
         strTemp = strBuffer.ToString
-        g_bExceptPC = CBool(IIf(strTemp = "1", True, False))
+        g_bExceptPC = (strTemp = "1")
 
         '// サーバーのデバッグ情報
         strFile = String.Format("\\{0}\{1}\Env\Setting4.ini", g_ServerName, g_ShareName)
@@ -261,7 +261,7 @@ Module Module2
             If Directory.Exists(strSysDir) = False Then Directory.CreateDirectory(strSysDir)
             WritePrivateProfileString("Info", "AllowMente", "0", strFile)
         End If
-        g_bOpt1 = CBool(IIf(strAllowMente = "1", True, False))
+        g_bOpt1 = (strAllowMente = "1")
 
     End Sub
 
@@ -297,7 +297,7 @@ Module Module2
         '// Autorunファイルを作成するかどうか
         GetPrivateProfileString("System", "UseAutorun", "0", strBuffer, strBuffer.Capacity, strFile)
         strTemp = strBuffer.ToString
-        g_bUseAutorun = CBool(IIf(strTemp = "1", True, False))
+        g_bUseAutorun = (strTemp = "1")
 
         '// 制限するファイルサイズ
         GetPrivateProfileString("System", "SystemFileSize", "8192", strBuffer, strBuffer.Capacity, strFile)
@@ -310,7 +310,7 @@ Module Module2
         ' // PCの拡張制限
         GetPrivateProfileString("System", "Extend", "0", strBuffer, strBuffer.Capacity, strFile)
         strTemp = strBuffer.ToString
-        g_bRestrain = CBool(IIf(strTemp = "1", True, False))
+        g_bRestrain = (strTemp = "1")
         GetPrivateProfileString("System", "ExtendData", "", strBuffer, strBuffer.Capacity, strFile)
         g_strRestriction = strBuffer.ToString
         '<--
@@ -1000,7 +1000,7 @@ Module Module2
         ' 初期化
         If strData = "" Then
             strUser = ""            '\\ ユーザー
-            strDomain = ""          '\\ εәίΐη
+            strDomain = ""          '\\ ドメイン
             Exit Sub
         End If
 
@@ -1008,13 +1008,13 @@ Module Module2
         Select Case strArray.Length
             Case 2
                 strUser = strArray(0)       '\\ ユーザー
-                strDomain = strArray(1)     '\\ εәίΐη
+                strDomain = strArray(1)     '\\ ドメイン
             Case 1
                 strUser = strArray(0)       '\\ ユーザー
-                strDomain = ""              '\\ εәίΐη
+                strDomain = ""              '\\ ドメイン
             Case Else
                 strUser = ""            '\\ ユーザー
-                strDomain = ""          '\\ εәίΐη
+                strDomain = ""          '\\ ドメイン
         End Select
 
     End Sub
@@ -1114,7 +1114,6 @@ Module Module2
         Dim sr As StreamReader
         Dim sw As StreamWriter
         Dim strLocker As String
-        Dim strReturn As String
         Dim strFileName As String
         Dim strMsg As String = ""
 
@@ -1439,7 +1438,6 @@ Module Module2
         Dim rs As New ADODB.Recordset
         Dim cn As New ADODB.Connection
         Dim strSql As String
-        Dim bCopy As Boolean
         Try
             cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strFile & _
                                   ";Jet OLEDB:Database Password=" & DB_PASSWORD
@@ -1534,7 +1532,6 @@ Module Module2
         Dim rs As New ADODB.Recordset
         Dim cn As New ADODB.Connection
         Dim strSql As String
-        Dim bCopy As Boolean
         Try
             cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strFile & _
                                   ";Jet OLEDB:Database Password=" & DB_PASSWORD
@@ -1640,7 +1637,7 @@ Module Module2
             byInfo(i) = byAry(119 - i)
         Next i
 
-        Length = CInt(byAry(120))
+        Length = byAry(120)
 
         ' The 120 bytes decode as 60 UTF-16 characters. The loop below keeps the even positions 0,
         ' 2 ... 58, which gives 30 characters.
@@ -1779,9 +1776,7 @@ Module Module2
                 sb.Append(bytValue.ToString("x2"))
             Next
 
-            Dim strHash As String = sb.ToString().ToUpper
-
-            Return strHash
+            Return sb.ToString().ToUpper
         Catch ex As Exception
             Return ""
         End Try
