@@ -5,11 +5,11 @@ Partial Public Class Form5
     ' 使用記録の検索条件: Form6 gets the previous ones back on the next search.
     Private m_strStart As String = ""
     Private m_strEnd As String = ""
-    Private m_strCondition1 As String = ""      '// ファイル名
-    Private m_strCondition2 As String = ""      '// 使用者
-    Private m_strCondition3 As String = ""      '// コンピューター名
-    Private m_strCondition4 As String = ""      '// 操作 (LogData.DataType の一覧 "1,2")
-    Private m_strCondition5 As String = ""      '// グループ (LogData.Location, "" は全て)
+    Private m_strFile As String = ""            '// ファイル名
+    Private m_strUser As String = ""            '// 使用者
+    Private m_strPC As String = ""              '// コンピューター名
+    Private m_strDataType As String = ""        '// 操作 (LogData.DataType の一覧 "1,2")
+    Private m_strGroup As String = ""           '// グループ (LogData.Location, "" は全て)
 #End Region
 
     ''' <summary>
@@ -19,24 +19,24 @@ Partial Public Class Form5
         Dim f As New Form6
         f.m_strStart = m_strStart
         f.m_strEnd = m_strEnd
-        f.m_strCondition1 = m_strCondition1
-        f.m_strCondition2 = m_strCondition2
-        f.m_strCondition3 = m_strCondition3
-        f.m_strCondition4 = m_strCondition4
+        f.m_strFile = m_strFile
+        f.m_strUser = m_strUser
+        f.m_strPC = m_strPC
+        f.m_strDataType = m_strDataType
         ' グループ: 全て, then the locations whose logs CollectLog reads; the previous choice selected.
         f.CmbGroup.Items.Add("")
         For Each loc As _Location In LogLocations()
             f.CmbGroup.Items.Add(loc.m_strLocation)
         Next
-        f.CmbGroup.SelectedIndex = Math.Max(0, f.CmbGroup.Items.IndexOf(m_strCondition5))
+        f.CmbGroup.SelectedIndex = Math.Max(0, f.CmbGroup.Items.IndexOf(m_strGroup))
         If f.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
         m_strStart = f.m_strStart
         m_strEnd = f.m_strEnd
-        m_strCondition1 = f.m_strCondition1
-        m_strCondition2 = f.m_strCondition2
-        m_strCondition3 = f.m_strCondition3
-        m_strCondition4 = f.m_strCondition4
-        m_strCondition5 = f.CmbGroup.Text
+        m_strFile = f.m_strFile
+        m_strUser = f.m_strUser
+        m_strPC = f.m_strPC
+        m_strDataType = f.m_strDataType
+        m_strGroup = f.CmbGroup.Text
 
         Me.Cursor = Cursors.WaitCursor
         Call CollectLog()
@@ -53,21 +53,21 @@ Partial Public Class Form5
         values.Add(Date.Parse(m_strStart).Date)
         values.Add(Date.Parse(m_strEnd).Date.AddDays(1))
         Dim strIn As String = ""
-        For Each s As String In m_strCondition4.Split(","c)
+        For Each s As String In m_strDataType.Split(","c)
             strIn &= IIf(strIn = "", "?", ",?")
             values.Add(CInt(s))
         Next
         strSQL &= " AND [DataType] In (" & strIn & ")"
-        Dim cond() As String = {"[FileName]", m_strCondition1, "[UserName]", m_strCondition2, "[PCName]", m_strCondition3}
+        Dim cond() As String = {"[FileName]", m_strFile, "[UserName]", m_strUser, "[PCName]", m_strPC}
         For i As Integer = 0 To 4 Step 2
             If cond(i + 1) <> "" Then
                 strSQL &= " AND " & cond(i) & " Like ?"
                 values.Add("%" & cond(i + 1) & "%")
             End If
         Next
-        If m_strCondition5 <> "" Then
+        If m_strGroup <> "" Then
             strSQL &= " AND [Location] = ?"
-            values.Add(m_strCondition5)
+            values.Add(m_strGroup)
         End If
         strSQL &= " Order By [DateTime] DESC"
 

@@ -8,11 +8,11 @@ Public Class Form6
     ''' </summary>
     Public m_strStart As String
     Public m_strEnd As String
-    Public m_strCondition1 As String
-    Public m_strCondition2 As String
-    Public m_strCondition3 As String
-    Public m_strCondition4 As String
-    Public m_strCondition5 As String
+    Public m_strFile As String
+    Public m_strUser As String
+    Public m_strPC As String
+    Public m_strDataType As String
+    Public m_strGroup As String
 
     '
     ' [機能]
@@ -40,37 +40,37 @@ Public Class Form6
         m_strStart = DTStart.Value.ToString("yyyy/MM/dd ")
         m_strEnd = DTEnd.Value.ToString("yyyy/MM/dd")
 
-        m_strCondition1 = TxtFile.Text
+        m_strFile = TxtFile.Text
 
-        m_strCondition2 = TxtUser.Text
-        m_strCondition3 = TxtPC.Text
+        m_strUser = TxtUser.Text
+        m_strPC = TxtPC.Text
         '
         'イベント
         '
-        m_strCondition4 = ""
+        m_strDataType = ""
         If ChkOp1.Checked Then
-            m_strCondition4 = m_strCondition4 & "0,"
+            m_strDataType = m_strDataType & "0,"
         End If
         '
         'USBメモリ
         If ChkOp2.Checked Then
-            m_strCondition4 = m_strCondition4 & "1,"
+            m_strDataType = m_strDataType & "1,"
         End If
         '
         'ファイル操作
         If ChkOp3.Checked Then
-            m_strCondition4 = m_strCondition4 & "2,"
+            m_strDataType = m_strDataType & "2,"
         End If
         '
         'システム通知
         If ChkOp4.Checked Then
-            m_strCondition4 = m_strCondition4 & "3,"
+            m_strDataType = m_strDataType & "3,"
         End If
-        Dim i As Integer = m_strCondition4.Length
+        Dim i As Integer = m_strDataType.Length
         If i > 0 Then
             ' Drops the trailing comma, so ChkOp2 plus ChkOp3 gives "1,2". The check above ensures
             ' at least one code, so this is never empty here.
-            m_strCondition4 = m_strCondition4.Substring(0, i - 1)
+            m_strDataType = m_strDataType.Substring(0, i - 1)
         End If
         Me.DialogResult = DialogResult.OK
         Me.Close()
@@ -107,15 +107,15 @@ Public Class Form6
             ChkOp3.Enabled = True
             ChkOp4.Enabled = True
             TxtFile.Enabled = True
-            TxtFile.Text = m_strCondition1
+            TxtFile.Text = m_strFile
         End If
 
-        TxtFile.Text = m_strCondition1
-        TxtUser.Text = m_strCondition2
-        TxtPC.Text = m_strCondition3
+        TxtFile.Text = m_strFile
+        TxtUser.Text = m_strUser
+        TxtPC.Text = m_strPC
 
         ' With no saved event list, one default kind is checked for each enabled feature.
-        If m_strCondition4 = "" Then
+        If m_strDataType = "" Then
             If g_bFuncAttest Then
                 ChkOp1.Checked = True
             End If
@@ -125,16 +125,16 @@ Public Class Form6
 
         Else
             ' Reads back the codes 0 to 3 that ButtonOK_Click writes as a comma list.
-            If m_strCondition4.IndexOf("0") >= 0 Then
+            If m_strDataType.IndexOf("0") >= 0 Then
                 ChkOp1.Checked = True
             End If
-            If m_strCondition4.IndexOf("1") >= 0 Then
+            If m_strDataType.IndexOf("1") >= 0 Then
                 ChkOp2.Checked = True
             End If
-            If m_strCondition4.IndexOf("2") >= 0 Then
+            If m_strDataType.IndexOf("2") >= 0 Then
                 ChkOp3.Checked = True
             End If
-            If m_strCondition4.IndexOf("3") >= 0 Then
+            If m_strDataType.IndexOf("3") >= 0 Then
                 ChkOp4.Checked = True
             End If
         End If
