@@ -72,7 +72,7 @@ Public Class Form3
         ButtonDown.Enabled = False
         m_bEdit = False
         ' An empty share name falls back to the default share before the fields are filled.
-        If m_strShareName = "" Then m_strShareName = ("wbWorkSS$")
+        If m_strShareName = "" Then m_strShareName = DEFAULT_SHARNAME
 
         TxtShare.Text = m_strShareName
         TxtHost.Text = m_strServerName
@@ -110,18 +110,18 @@ Public Class Form3
         ' Rows are read in Num order, which SaveInfo writes as the list index, so the list order
         ' survives a save and reload.
         sSQL = "SELECT [Name],[Server],[Share],[Select] From LocationData Order By [Num]"
-        Dim cn As ADODB.Recordset = New ADODB.Recordset
+        Dim rs As ADODB.Recordset = New ADODB.Recordset
 
         Try
-            cn.Open(sSQL, g_cnRef, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-            Do Until cn.EOF
+            rs.Open(sSQL, g_cnRef, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+            Do Until rs.EOF
                 Dim chk As String
                 Dim Item As ListViewItem
                 ' NULL fields become empty text, and a NULL Select is read as unchecked.
-                Dim val1 As String = IIf(IsDBNull(cn.Fields(0).Value), "", cn.Fields(0).Value)
-                Dim val2 As String = IIf(IsDBNull(cn.Fields(1).Value), "", cn.Fields(1).Value)
-                Dim val3 As String = IIf(IsDBNull(cn.Fields(2).Value), "", cn.Fields(2).Value)
-                chk = IIf(IsDBNull(cn.Fields(3).Value), False, cn.Fields(3).Value)
+                Dim val1 As String = IIf(IsDBNull(rs.Fields(0).Value), "", rs.Fields(0).Value)
+                Dim val2 As String = IIf(IsDBNull(rs.Fields(1).Value), "", rs.Fields(1).Value)
+                Dim val3 As String = IIf(IsDBNull(rs.Fields(2).Value), "", rs.Fields(2).Value)
+                chk = IIf(IsDBNull(rs.Fields(3).Value), False, rs.Fields(3).Value)
 
 
                 Item = New ListViewItem(val1)
@@ -129,14 +129,14 @@ Public Class Form3
                 Item.SubItems.Add(val3)
                 If chk Then Item.Checked = True
                 ListView1.Items.Add(Item)
-                cn.MoveNext()
+                rs.MoveNext()
             Loop
         Catch ex As Exception
             ' On failure the error is logged and the rows read so far stay in the list.
             g_Log.Print(LL_ERR, " *Form3::LoadInfo() [{0}] {1}", sSQL, ex.Message)
         End Try
-        If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()
-        cn = Nothing
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
+        rs = Nothing
         Return iResult
     End Function
     ''' <summary>Returns False, with the form left open, when the list could not be saved.</summary>
@@ -279,7 +279,7 @@ Public Class Form3
         Select Case iMode
             Case 1
                 f.m_strLocationName = ListView1.Items(m_iSelectItem).SubItems(0).Text
-                f.m_strSeverName = ListView1.Items(m_iSelectItem).SubItems(1).Text
+                f.m_strServerName = ListView1.Items(m_iSelectItem).SubItems(1).Text
                 f.m_strShareName = ListView1.Items(m_iSelectItem).SubItems(2).Text
             Case 2
                 ' A delete asks for no confirmation and opens no dialog.
@@ -288,7 +288,7 @@ Public Class Form3
                 Exit Sub
             Case Else
                 f.m_strLocationName = ""
-                f.m_strSeverName = ""
+                f.m_strServerName = ""
                 f.m_strShareName = ""
         End Select
         f.m_List = ListView1
@@ -298,13 +298,13 @@ Public Class Form3
             Select Case iMode
                 Case 1
                     ListView1.Items(m_iSelectItem).SubItems(0).Text = f.m_strLocationName
-                    ListView1.Items(m_iSelectItem).SubItems(1).Text = f.m_strSeverName
+                    ListView1.Items(m_iSelectItem).SubItems(1).Text = f.m_strServerName
                     ListView1.Items(m_iSelectItem).SubItems(2).Text = f.m_strShareName
                 Case 2
                 Case Else
                     Dim Item As ListViewItem
                     Item = New ListViewItem(f.m_strLocationName)
-                    Item.SubItems.Add(f.m_strSeverName)
+                    Item.SubItems.Add(f.m_strServerName)
                     Item.SubItems.Add(f.m_strShareName)
                     ' New rows are added at the end, unchecked.
                     ListView1.Items.Add(Item)

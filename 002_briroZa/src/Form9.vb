@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class Form9
     Public m_strLocationName As String
-    Public m_strSeverName As String
+    Public m_strServerName As String
     Public m_strShareName As String
     ''' <summary>
     ''' Form3's list of reference servers; a name and server pair already in it is refused, except
@@ -15,7 +15,7 @@ Public Class Form9
     Private Sub Form9_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = IIf(m_iMode = 1, "参照サーバーの編集", "参照サーバーの追加")
         TxtLocation.Text = m_strLocationName
-        TxtHost.Text = m_strSeverName
+        TxtHost.Text = m_strServerName
         ' An empty share falls back to the default share.
         If m_strShareName = "" Then m_strShareName = DEFAULT_SHARNAME
         TxtShare.Text = m_strShareName
@@ -49,7 +49,7 @@ Public Class Form9
         End If
 
         m_strLocationName = TxtLocation.Text
-        m_strSeverName = TxtHost.Text
+        m_strServerName = TxtHost.Text
         m_strShareName = TxtShare.Text
         Me.DialogResult = DialogResult.OK
         Me.Close()

@@ -65,7 +65,7 @@ Module Module2
 
     Public g_strUser As String                          '// ユーザー
     Public g_strPass As String                          '// パスワード
-    Public g_bSeverOS As Boolean                        '// サーバーOS
+    Public g_bServerOS As Boolean                        '// サーバーOS
     Public g_bUseAutorun As Boolean                     '// autorunを使用するかどうか
     Public g_strDefaultFunctionValue As String          '// グローバルな機能の値
     Public g_bExceptPC As Boolean                       '// 例外用指定

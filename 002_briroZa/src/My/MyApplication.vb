@@ -16,26 +16,26 @@ Namespace My
             ' Otherwise the base is two folders above the executable.
             Dim nIndex As Integer = g_AppPath.IndexOf("WinBird")
             If (nIndex > 0) Then
-                Dim oldPes As String = g_AppPath.Substring(0, nIndex + 7)
+                Dim strBase As String = g_AppPath.Substring(0, nIndex + 7)
                 ' 指定のファイルが保存されているパス名を求める
-                g_DataPath = String.Format("{0}\Data\{1}", oldPes, "wbWorkSS")
+                g_DataPath = String.Format("{0}\Data\{1}", strBase, PROJECT_DIRECTORY)
 
-                g_EnvPath = String.Format("{0}\Env\{1}", oldPes, "wbWorkSS")
+                g_EnvPath = String.Format("{0}\Env\{1}", strBase, PROJECT_DIRECTORY)
 
             Else
-                g_DataPath = String.Format("{0}\..\..\Data\{1}", g_AppPath, "wbWorkSS")
+                g_DataPath = String.Format("{0}\..\..\Data\{1}", g_AppPath, PROJECT_DIRECTORY)
                 g_DataPath = System.IO.Path.GetFullPath(g_DataPath)
 
-                g_EnvPath = String.Format("{0}\..\..\Env\{1}", g_AppPath, "wbWorkSS")
+                g_EnvPath = String.Format("{0}\..\..\Env\{1}", g_AppPath, PROJECT_DIRECTORY)
                 g_EnvPath = System.IO.Path.GetFullPath(g_EnvPath)
             End If
 
             ' CreateDirectory also creates any missing parent folders.
             If Directory.Exists(g_DataPath) = False Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(g_DataPath)
+                Directory.CreateDirectory(g_DataPath)
             End If
             If Directory.Exists(g_EnvPath) = False Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(g_EnvPath)
+                Directory.CreateDirectory(g_EnvPath)
             End If
 
             Dim strRet As String = ""
@@ -54,8 +54,8 @@ Namespace My
             g_OSType = Nothing
             ' Only the first three characters are compared. Any version other than 6.0, 6.1 or 6.2
             ' leaves g_OSType as Nothing.
-            Dim iii As String = strOSVer.Substring(0, 3)
-            Select Case iii
+            Dim strMajorMinor As String = strOSVer.Substring(0, 3)
+            Select Case strMajorMinor
                 Case "6.0"
                     g_OSType = 1
                 Case "6.1"
@@ -67,14 +67,14 @@ Namespace My
             g_OSVersion = String.Format("{0} <{1}>", strOSVer, g_OSType)
             ' The default is server. Only a successful call reporting product type 1, a
             ' workstation, clears it.
-            g_bSeverOS = True
+            g_bServerOS = True
             osInfo = New OSVERSIONINFOEX()
             ' GetVersionEx needs the size field set to the structure size before the call.
             osInfo.dwOSVersionInfoSize = 156
             iRet = GetVersionEx(osInfo)
             If 0 <> iRet Then
                 If 1 = osInfo.wProductType Then
-                    g_bSeverOS = False
+                    g_bServerOS = False
                 End If
             End If
 
