@@ -130,7 +130,7 @@ Partial Public Class Form1
         Call LoadInfoDB(g_ServerName, g_ShareName, "")
 
         ' Each of the 99 entries, 0 to 98, gets sHDD and sMAC arrays with four slots, 0 to 3.
-        For I = 0 To 98
+        For I = 0 To MAX_PC_DATA - 1
             ReDim m_dtPCInfo(I).sHDD(3)
             ReDim m_dtPCInfo(I).sMAC(3)
         Next

@@ -60,7 +60,7 @@ Public Class FormC
                 Dim strFunc As String       '機能
                 Dim strPCs As String        '許可PC
 
-                Dim nPCs As Integer         '許可PC
+                Dim nFunc As Integer        '機能
 
                 While Not .EOF
                     ' NULL becomes an empty string, so every row gets all 15 cells and stays
@@ -83,14 +83,13 @@ Public Class FormC
                     If Not IsDBNull(.Fields(13).Value) AndAlso Not IsDBNull(.Fields(14).Value) Then     'nNull(13):使用可能期間( From～To )
                         strUse = String.Format("{0} - {1}", .Fields(13).Value, .Fields(14).Value)           'nNull(14):使用可能期間(    ～To )
                     End If
-                    ' nPCs holds [Func], not [PCs]. A NULL or non-numeric value becomes 0 instead
-                    ' of stopping the load.
+                    ' A NULL or non-numeric [Func] becomes 0 instead of stopping the load.
                     Try
-                        nPCs = IIf(IsDBNull(.Fields(15).Value), 0, .Fields(15).Value)
+                        nFunc = IIf(IsDBNull(.Fields(15).Value), 0, .Fields(15).Value)
                     Catch y As Exception
-                        nPCs = 0
+                        nFunc = 0
                     End Try
-                    strFunc = FunctionToString(nPCs)                                    '機能
+                    strFunc = FunctionToString(nFunc)                                   '機能
                     strPCs = IIf(IsDBNull(.Fields(16).Value), "", .Fields(16).Value)    '許可PC
 
                     ' Sub-items must be added in the same order as the designer's column headers.

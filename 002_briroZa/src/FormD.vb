@@ -21,7 +21,7 @@ Public Class FormD
         Me.ListView1.Columns.Add("MAC-4", 30)
 
         Dim i As Integer
-        For i = 0 To 98
+        For i = 0 To MAX_PC_DATA - 1
             Dim lvItem1 As New ListViewItem(CStr(i + 1))
             Dim lvItem2 As New ListViewItem(CStr(i + 1))
             With Me.form

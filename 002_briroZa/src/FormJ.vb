@@ -30,10 +30,10 @@ Public Class FormJ
             Do Until RS.EOF
                 ' NULL columns become empty strings, so a missing user shows as a blank cell.
                 Dim sID As String = IIf(IsDBNull(RS.Fields(0).Value), "", RS.Fields(0).Value)
-                Dim sName As String = IIf(IsDBNull(RS.Fields(1).Value), "", RS.Fields(1).Value)
-                Dim sBusyo As String = IIf(IsDBNull(RS.Fields(2).Value), "", RS.Fields(2).Value)
-                Dim itm As New ListViewItem(sName)
-                itm.SubItems.Add(sBusyo)
+                Dim sNum As String = IIf(IsDBNull(RS.Fields(1).Value), "", RS.Fields(1).Value)
+                Dim sUser As String = IIf(IsDBNull(RS.Fields(2).Value), "", RS.Fields(2).Value)
+                Dim itm As New ListViewItem(sNum)
+                itm.SubItems.Add(sUser)
                 List1.Items.Add(itm)
                 RS.MoveNext()
             Loop

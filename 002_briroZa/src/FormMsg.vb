@@ -37,7 +37,7 @@ Public Class FormMsg
         '閉じるボタンを押されたとき、
         If Not m_bClose Then
             '無視する
-            If Me.m_iButton = 0 Then
+            If Me.m_iButton = MessageBoxButtons.OK Then
                 ' m_iButton 0 is MessageBoxButtons.OK.
                 Me.DialogResult = DialogResult.OK
                 Exit Sub
