@@ -36,9 +36,6 @@ Partial Public Class Form1
                     cLetter = GetDriveLetter(iDriveLetter)
 
                     ' Print out the currently inserted drive.
-                    strMessage = String.Format("USB Flash Drive Plugged Into {0}:", _
-                        cLetter(0).ToString.ToUpper)
-
                     strMessage = String.Format("挿入 --  {0}", _
                         cLetter(0).ToString.ToUpper)
 

@@ -37,7 +37,7 @@ Public Class Form5
     Private Function LoadServerParam() As Boolean
         If g_ServerName = "" Then Return True
         If Not CheckServer() Then Return True
-        InitParam2()
+        InitServerParam()
         LoadParam(g_ServerName, g_ShareName)
         Dim strExec As String = CheckExecControler(g_ServerName, g_ShareName, True, 0, True)
         Return strExec = "" Or strExec = "**"

@@ -85,8 +85,8 @@ Module Module2
     Public g_strWorkPath As String                      '// ワークパス    
     Public g_debug_Loop As Integer                      '// ループ制御    
     Public g_CALDARA As Boolean = False                   '// Kanie用改造
-    Public g_bOpt1 As Boolean = False
-    Public g_bExpand1 As Boolean = False
+    Public g_bAllowMente As Boolean = False
+    Public g_bRefUSBInfo As Boolean = False
 
     Private Const WM_CLOSE As Integer = 16
 
@@ -161,7 +161,7 @@ Module Module2
         '\\ 部署ＤＢの拡張ＵＳＢ制限拡張
         GetPrivateProfileString("System", "RefUSBInfo", "0", strBuffer, strBuffer.Capacity, strSettingFile)
         strTemp = strBuffer.ToString
-        g_bExpand1 = (strTemp = "1")
+        g_bRefUSBInfo = (strTemp = "1")
 
         ' These are reset first because GetFunction only turns a flag on when it finds a non-empty
         ' value. It leaves a flag alone when the read throws.
@@ -221,7 +221,7 @@ Module Module2
 
 
     '=== パラメータの初期設定 ===========================================================================
-    Public Sub InitParam2()
+    Public Sub InitServerParam()
 
         On Error Resume Next
 
@@ -252,7 +252,7 @@ Module Module2
         ' 毎分０サーバーの動作を許可[0]/[1] 許可:拡張モード
         Dim strAllowMente As String
         ' AllowMente is read from Setting4.ini. The default "x" marks a missing key. In that case
-        ' the key is written as "0" so it exists next time, and g_bOpt1 stays False.
+        ' the key is written as "0" so it exists next time, and g_bAllowMente stays False.
         GetPrivateProfileString("Info", "AllowMente", "x", strBuffer, strBuffer.Capacity, strFile)
         strAllowMente = strBuffer.ToString
         If strAllowMente = "x" Then
@@ -261,7 +261,7 @@ Module Module2
             If Directory.Exists(strSysDir) = False Then Directory.CreateDirectory(strSysDir)
             WritePrivateProfileString("Info", "AllowMente", "0", strFile)
         End If
-        g_bOpt1 = (strAllowMente = "1")
+        g_bAllowMente = (strAllowMente = "1")
 
     End Sub
 
