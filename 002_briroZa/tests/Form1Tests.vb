@@ -112,7 +112,7 @@ Public Class Form1Tests
 #End Region
 
     <Fact>
-    Public Sub Job1_Open_ListsMemories_ShowsRecord_AndEmptyRowsForUnregistered()
+    Public Sub Open_ListsMemories_ShowsRecord_AndEmptyRowsForUnregistered()
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim b As String = Stick("B", "SN-B")
@@ -136,7 +136,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job2_Init_RegistersAndPreparesMemory_ThatTheClientChecksAccept()
+    Public Sub Init_RegistersAndPreparesMemory_ThatTheClientChecksAccept()
         Directory.CreateDirectory(Path.GetDirectoryName(EnvFile("Setting4.ini")))
         File.WriteAllText(EnvFile("Setting4.ini"), "[exception]" & vbLf & "file-1=keep.txt" & vbLf)
         Dim a As String = Stick("A", "SN-A")
@@ -164,7 +164,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job2_Init_RefusesInvalid_Unwritable_AndBeyondMaxUSB()
+    Public Sub Init_RefusesInvalid_Unwritable_AndBeyondMaxUSB()
         Setting("USB=1")
         Seed(Share, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim x As String = Stick("X", "SN-X")
@@ -197,7 +197,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job3_Lend_WritesUserToMemoryAndRecord_AsksAboutDuplicateLogon_RemovesSetting6Section()
+    Public Sub Lend_WritesUserToMemoryAndRecord_AsksAboutDuplicateLogon_RemovesSetting6Section()
         Seed(Share, New Object() {"SN-A", "A001", "", Nothing, ""}, New Object() {"SN-B", "B001", "鈴木", Nothing, "yamada"})
         Dim hash As String = makeMD5("SN-A")
         File.WriteAllText(EnvFile("Setting6.dat"), "[" & hash & "]" & vbLf & "Mode=0" & vbLf & "[other]" & vbLf & "Mode=0" & vbLf)
@@ -224,7 +224,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job4_LetThisPC_AddsItToMemoryAndRecord_UpToUserPC_AndFormDShowsIt()
+    Public Sub LetThisPC_AddsItToMemoryAndRecord_UpToUserPC_AndFormDShowsIt()
         Setting("USB=10", "UserPC=1")
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""})
         Dim a As String = Stick("A", "SN-A")
@@ -263,7 +263,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job5_Return_LiftInvalidation_AndChangeFromContextMenu()
+    Public Sub Return_LiftInvalidation_AndChangeFromContextMenu()
         Seed(Share, New Object() {"SN-A", "A001", "佐藤", Nothing, ""}, New Object() {"SN-X", "X001", "", #2021/01/01#, ""})
         Dim a As String = Stick("A", "SN-A")
         Dim x As String = Stick("X", "SN-X")
@@ -301,7 +301,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Job6_Eject_AndSwitchLocation()
+    Public Sub Eject_AndSwitchLocation()
         Dim other As String = Share & "o"
         Seed(Share, New Object() {"SN-A", "A001", "", Nothing, ""})
         Seed(other, New Object() {"SN-A", "OTHER1", "", Nothing, ""})

@@ -83,7 +83,7 @@ Public Class Form2Tests
 #End Region
 
     <Fact>
-    Public Sub Job1_ListShowsStatesFiltersCountsSortsAndSwitchesLocation()
+    Public Sub ListShowsStatesFiltersCountsSortsAndSwitchesLocation()
         SeedStates()
         Dim share2 As String = Share & "2"
         Seed(share2, New Object() {"Z", "900", "", False, Nothing, Future, 1})
@@ -123,7 +123,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job2_AddWithReferenceListEditAndViewInvalid()
+    Public Sub AddWithReferenceListEditAndViewInvalid()
         SeedStates()
         Open(Sub(f)
                  Dim refRows As Integer = -1
@@ -177,7 +177,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job3_UserFunctionLogonAsksWhenLogonUserIsTaken()
+    Public Sub UserFunctionLogonAsksWhenLogonUserIsTaken()
         SeedStates()
         Open(Sub(f)
                  SelectRow(f, "E")
@@ -201,7 +201,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job4_HaltResumeInvalidateLiftDeleteWithTheirCodes()
+    Public Sub HaltResumeInvalidateLiftDeleteWithTheirCodes()
         SeedStates()
         Open(Sub(f)
                  SelectRow(f, "C")
@@ -249,7 +249,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job5_SelectWriteExportImportUpToTheLimit()
+    Public Sub SelectWriteExportImportUpToTheLimit()
         SeedStates()
         ' Another location that holds one memory, with room for one more.
         Dim share2 As String = Share & "2"
@@ -293,7 +293,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job6_HistoryOfOneMemoryAndOfAll()
+    Public Sub HistoryOfOneMemoryAndOfAll()
         SeedStates()
         Open(Sub(f)
                  For Each id As String In {"C", "D"}
@@ -328,7 +328,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub Job7_CloseSavesListsToTheShareAndReleasesTheLock()
+    Public Sub CloseSavesListsToTheShareAndReleasesTheLock()
         SeedStates()
         Open(Sub(f)
                  SelectRow(f, "E")

@@ -6,7 +6,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub Job1_Start_AsksPassword_EndsAfterThreeWrong_AndHoldsEditLock()
+    Public Sub Start_AsksPassword_EndsAfterThreeWrong_AndHoldsEditLock()
         Dim env As String = NewShare()
         Using k As RegistryKey = Registry.LocalMachine.CreateSubKey(KEY)
             k.DeleteValue("ProductKey", False)
@@ -40,7 +40,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ChangePassword()
+    Public Sub ChangePassword()
         NewShare()
         ' The MD5 that was stored before is taken once and stored anew.
         Dim f As Form5 = StartWith("old")
@@ -63,7 +63,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_Settings_ReferenceServersNotRead_OrNotSaved_AreToldAndKeptOpen()
+    Public Sub Settings_ReferenceServersNotRead_OrNotSaved_AreToldAndKeptOpen()
         NewShare()
         Dim f As Form5 = StartWith("pw")
         AddLocation("R", "s1")
@@ -114,7 +114,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_Settings_SavesServerHoldGroupAndReferenceServers()
+    Public Sub Settings_SavesServerHoldGroupAndReferenceServers()
         Dim env As String = NewShare()
         g_ServerName = ""
         g_ShareName = DEFAULT_SHARNAME
@@ -189,7 +189,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job4_AdministratorSavedInSettings_AndShownAgain()
+    Public Sub AdministratorSavedInSettings_AndShownAgain()
         NewShare()
         Dim f As Form5 = StartWith("pw")
         Dim bSave As Boolean = False

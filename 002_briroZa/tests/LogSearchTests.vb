@@ -59,7 +59,7 @@ Public Class LogSearchTests
     End Sub
 
     <Fact>
-    Public Sub Job1_SessionLogsOfTwoHosts_ListedOnceEach()
+    Public Sub SessionLogsOfTwoHosts_ListedOnceEach()
         Dim f As Form5 = Start()
         WriteLog(Share, "PC-A", "V202601011000", True,
                  L(0, 0, "B1", "PC-A", "taro", "KEY-A", "山田太郎"),
@@ -108,7 +108,7 @@ Public Class LogSearchTests
     End Sub
 
     <Fact>
-    Public Sub Job2_EachConditionNarrows_Form6RefusesBadInput()
+    Public Sub EachConditionNarrows_Form6RefusesBadInput()
         Dim f As Form5 = Start()
         WriteLog(Share, "PC-A", "V202601011000", True,
                  L(3, 0, "B1", "PC-A", "taro", "KEY-A", ""),
@@ -165,7 +165,7 @@ Public Class LogSearchTests
     End Sub
 
     <Fact>
-    Public Sub Job3_RowsPastRetentionGone_ChangedRetentionApplies()
+    Public Sub RowsPastRetentionGone_ChangedRetentionApplies()
         Dim f As Form5 = Start("30")
         WriteLog(Share, "PC-A", "V202601011000", True,
                  L(40, 0, "D", "d40"), L(10, 0, "D", "d10"), L(0, 0, "D", "d0"))
@@ -184,7 +184,7 @@ Public Class LogSearchTests
     End Sub
 
     <Fact>
-    Public Sub Job4_CheckedReferenceLocationCollected_UncheckedNot()
+    Public Sub CheckedReferenceLocationCollected_UncheckedNot()
         Dim f As Form5 = Start()
         Dim strOwn As String = Share
         NewShare(False)
