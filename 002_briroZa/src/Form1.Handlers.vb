@@ -36,14 +36,11 @@ Partial Public Class Form1
                     cLetter = GetDriveLetter(iDriveLetter)
 
                     ' Print out the currently inserted drive.
-                    strMessage = String.Format("USB Flash Drive Plugged Into {0}:", _
-                        cLetter(0).ToString.ToUpper)
-
                     strMessage = String.Format("挿入 --  {0}", _
                         cLetter(0).ToString.ToUpper)
 
                     ListBox1.Items.Insert(0, strMessage)
-                    g_Log.Print(9, " >Form1::デバイスの挿入({0})", iDriveLetter.ToString)
+                    g_Log.Print(LL_INFO, " >Form1::デバイスの挿入({0})", iDriveLetter.ToString)
 
 
                     ' Each arrival ORs its unit mask bit into m_iDeviceAdd, so plugs that land
@@ -112,7 +109,7 @@ Partial Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim I As Integer
 
-        g_Log.Print(9, "Form1_Load -------------------------------------------")
+        g_Log.Print(LL_INFO, "Form1_Load -------------------------------------------")
 
         Label2.Text = g_OSVersion
         m_strUSBInfoFile = String.Format("{0}\aaa.txt", g_DataPath)
@@ -130,7 +127,7 @@ Partial Public Class Form1
         Call LoadInfoDB(g_ServerName, g_ShareName, "")
 
         ' Each of the 99 entries, 0 to 98, gets sHDD and sMAC arrays with four slots, 0 to 3.
-        For I = 0 To 98
+        For I = 0 To MAX_PC_DATA - 1
             ReDim m_dtPCInfo(I).sHDD(3)
             ReDim m_dtPCInfo(I).sMAC(3)
         Next
@@ -150,7 +147,7 @@ Partial Public Class Form1
         ' g_ShareName values used at load.
         Call SaveInfoDB(m_SelectDB.m_strServer, m_SelectDB.m_strShare)
 
-        g_Log.Print(9, "------------------------------------------- Form1_Closed")
+        g_Log.Print(LL_INFO, "------------------------------------------- Form1_Closed")
     End Sub
 
     Private Sub 最新の情報に更新RToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles USBメモリ情報の更新ToolStripMenuItem.Click
@@ -178,21 +175,20 @@ Partial Public Class Form1
 
     Private Sub 変更EToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 変更EToolStripMenuItem.Click
         Dim FORM4 As Form4
-        Dim iType1 As Integer
         Dim strLogonUser As String
         Dim strLogonDom As String
 
         FORM4 = New Form4()
         FORM4.m_iMode = 1
-        FORM4.m_strData1 = m_SelectUSBID
-        ' ListView3 rows are read by fixed index: 0 data0, 1 to 3 data2 to data4, 4 type, 5 user,
-        ' 6 function, 7 logon user and domain in one string, 8 start date and 9 end date.
+        FORM4.m_strID = m_SelectUSBID
+        ' ListView3 rows are read by fixed index: 0 purchase, 1 to 3 maker, model and number, 4 type,
+        ' 5 user, 6 function, 7 logon user and domain in one string, 8 start date and 9 end date.
         ' Reordering the rows breaks this handler and ButtonUser_Click.
-        FORM4.m_strData2 = ListView3.Items(1).SubItems(1).Text
-        FORM4.m_strData3 = ListView3.Items(2).SubItems(1).Text
-        FORM4.m_strData4 = ListView3.Items(3).SubItems(1).Text
-        FORM4.m_iType1 = TypeToInt(ListView3.Items(4).SubItems(1).Text)
-        FORM4.m_strData0 = ListView3.Items(0).SubItems(1).Text
+        FORM4.m_strMaker = ListView3.Items(1).SubItems(1).Text
+        FORM4.m_strModel = ListView3.Items(2).SubItems(1).Text
+        FORM4.m_strNum = ListView3.Items(3).SubItems(1).Text
+        FORM4.m_iType = TypeToInt(ListView3.Items(4).SubItems(1).Text)
+        FORM4.m_strPurchase = ListView3.Items(0).SubItems(1).Text
         FORM4.m_strUser = ListView3.Items(5).SubItems(1).Text
 
         strLogonUser = ""
@@ -200,18 +196,18 @@ Partial Public Class Form1
         ' Row 7 holds user and domain together and is split here; MakeLogonUser joins them again
         ' when the dialog returns.
         Call SplitLogonData(ListView3.Items(7).SubItems(1).Text, strLogonUser, strLogonDom)
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
         FORM4.m_strLogonUser = strLogonUser
         FORM4.m_strLogonDom = strLogonDom
 
         If FORM4.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' Row 5 (user) and rows 8 and 9 (dates) are not written back in this mode.
-            ListView3.Items(1).SubItems(1).Text = FORM4.m_strData2
-            ListView3.Items(2).SubItems(1).Text = FORM4.m_strData3
-            ListView3.Items(3).SubItems(1).Text = FORM4.m_strData4
-            ListView3.Items(4).SubItems(1).Text = TypeToString(FORM4.m_iType1)
-            ListView3.Items(0).SubItems(1).Text = FORM4.m_strData0
-            ListView3.Items(6).SubItems(1).Text = FunctionToString(FORM4.m_intFunctin)
+            ListView3.Items(1).SubItems(1).Text = FORM4.m_strMaker
+            ListView3.Items(2).SubItems(1).Text = FORM4.m_strModel
+            ListView3.Items(3).SubItems(1).Text = FORM4.m_strNum
+            ListView3.Items(4).SubItems(1).Text = TypeToString(FORM4.m_iType)
+            ListView3.Items(0).SubItems(1).Text = FORM4.m_strPurchase
+            ListView3.Items(6).SubItems(1).Text = FunctionToString(FORM4.m_iFunction)
             ListView3.Items(7).SubItems(1).Text = MakeLogonUser(FORM4.m_strLogonUser, FORM4.m_strLogonDom)
 
             Call DB_USBData()
@@ -274,7 +270,7 @@ Partial Public Class Form1
 
     Private Sub ButtonUser_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUser.Click
         Dim FORM4 As Form4
-        Dim intFunctin As Integer
+        Dim iFunction As Integer
         Dim filename As String
         Dim strDrive As String
         Dim strName As String
@@ -292,22 +288,22 @@ Partial Public Class Form1
         FORM4.m_OyaForm1 = Me
 
         FORM4.m_iMode = 4
-        FORM4.m_strData0 = ListView3.Items(0).SubItems(1).Text
-        FORM4.m_strData1 = m_SelectUSBID
+        FORM4.m_strPurchase = ListView3.Items(0).SubItems(1).Text
+        FORM4.m_strID = m_SelectUSBID
 
-        FORM4.m_strData2 = ListView3.Items(1).SubItems(1).Text
-        FORM4.m_strData3 = ListView3.Items(2).SubItems(1).Text
-        FORM4.m_strData4 = ListView3.Items(3).SubItems(1).Text
-        FORM4.m_iType1 = TypeToInt(ListView3.Items(4).SubItems(1).Text)
+        FORM4.m_strMaker = ListView3.Items(1).SubItems(1).Text
+        FORM4.m_strModel = ListView3.Items(2).SubItems(1).Text
+        FORM4.m_strNum = ListView3.Items(3).SubItems(1).Text
+        FORM4.m_iType = TypeToInt(ListView3.Items(4).SubItems(1).Text)
 
         FORM4.m_strUser = ListView3.Items(5).SubItems(1).Text
 
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
 
         strLogonUser = ""
         strLogonDom = ""
         Call SplitLogonData(ListView3.Items(7).SubItems(1).Text, strLogonUser, strLogonDom)
-        FORM4.m_intFunctin = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
+        FORM4.m_iFunction = FunctionToInt(ListView3.Items(6).SubItems(1).Text)
         FORM4.m_strLogonUser = strLogonUser
         FORM4.m_strLogonDom = strLogonDom
 
@@ -323,7 +319,7 @@ Partial Public Class Form1
         strName = FORM4.m_strUser
         strDateS = FORM4.m_strUseDateS
         strDateE = FORM4.m_strUseDateE
-        intFunctin = FORM4.m_intFunctin
+        iFunction = FORM4.m_iFunction
         strLogonUser = FORM4.m_strLogonUser
         strLogonDom = FORM4.m_strLogonDom
         FORM4 = Nothing
@@ -355,7 +351,7 @@ Partial Public Class Form1
         ' record does not name a user the stick does not carry.
         If SaveSystemInfo(filename) = True Then
 
-            DB_SetUserName3(m_SelectUSBID, strName, strDateS, strDateE, intFunctin, strLogonUser, strLogonDom)
+            DB_SetUserName3(m_SelectUSBID, strName, strDateS, strDateE, iFunction, strLogonUser, strLogonDom)
         End If
 
         Call GetSystemInfo()
@@ -369,9 +365,9 @@ Partial Public Class Form1
             If strHash <> "" Then
                 ' Passing Nothing as the key removes the whole section named by the hash from
                 ' Setting6.dat.
-                Dim b As Boolean = WritePrivateProfileString(strHash, Nothing, Nothing, filename)
+                WritePrivateProfileString(strHash, Nothing, Nothing, filename)
                 ' A call with all arguments null flushes the cached profile file to disk.
-                b = WritePrivateProfileString(vbNullString, vbNullString, vbNullString, filename)
+                WritePrivateProfileString(vbNullString, vbNullString, vbNullString, filename)
             End If
         End If
 
