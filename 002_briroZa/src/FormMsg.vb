@@ -38,7 +38,6 @@ Public Class FormMsg
         If Not m_bClose Then
             '無視する
             If Me.m_iButton = MessageBoxButtons.OK Then
-                ' m_iButton 0 is MessageBoxButtons.OK.
                 Me.DialogResult = DialogResult.OK
                 Exit Sub
             End If
